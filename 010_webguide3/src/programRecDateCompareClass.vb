@@ -1,0 +1,21 @@
+Imports System.Web
+Public Class programRecDateCompareClass
+    Implements IComparer
+
+    Private response As HttpResponse
+    Public Sub New(ByVal response As HttpResponse)
+        Me.response = response
+    End Sub
+
+    Public Function Compare(ByVal x As Object, ByVal y As Object) As Integer Implements IComparer.Compare
+        Try
+            ' CInt(True) is -1 in VB, so this gives -1 when x starts earlier, otherwise 0.
+            Return CInt(DateTime.Compare(CType(x, ehiProxy.IRecordingScheduleItem).StartTime, CType(y, ehiProxy.IRecordingScheduleItem).StartTime) < 0)
+        Catch ex As Exception
+
+            ' Items that fail the cast count as equal.
+            Return 0
+        End Try
+    End Function
+
+End Class

@@ -1,0 +1,29 @@
+Imports System.Xml
+
+Public Class utility
+
+    Public Shared Function GetString(ByRef application As System.Web.HttpApplicationState, ByVal key As String) As String
+        Try
+            Dim stringdoc As XmlDocument = application("strings")
+            Dim node As XmlNode = stringdoc.SelectSingleNode("strings/string[@id='" & key & "']")
+            If Not (node Is Nothing) Then
+                Return node.InnerText
+            Else
+                Return "Unknown String"
+            End If
+        Catch ex As Exception
+            Return "Unknown String"
+        End Try
+    End Function
+
+    Public Shared Function FormatTooltip(ByVal starttime As Date, ByVal endtime As Date, ByVal callsign As String, ByVal number As String) As String
+        Dim tooltip As String = Format(starttime.ToLocalTime, "f") & " - " & Format(endtime.ToLocalTime, "t")
+        If callsign <> "" Then
+            tooltip = tooltip & " (" & callsign & ")"
+        Else
+            tooltip = tooltip & " (" & number & ")"
+        End If
+        Return tooltip
+    End Function
+
+End Class
