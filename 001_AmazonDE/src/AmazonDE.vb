@@ -391,7 +391,9 @@ Public Class AmazonDE
             Next
 
             For Each strGenre As String In hshGenres.Values
-
+                Dim nodGenre As XmlNode = xmlResult.CreateElement("Genre")
+                nodGenre.InnerText = strGenre
+                nodGenres.AppendChild(nodGenre)
             Next
 
             nodTitleRoot.AppendChild(nodGenres)

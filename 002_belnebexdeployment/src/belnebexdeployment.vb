@@ -514,9 +514,9 @@ Imports Microsoft.Win32
 
             Dim strApplicationTitle As String = "BelneBex"
             'Load the language 
-            If IO.File.Exists(TargetDir & "Localization\Localization_" & strLanguageCode & ".xml") Then
+            If IO.File.Exists(TargetDir & "Localization\localization_" & strLanguageCode & ".xml") Then
                 Dim docLanguage As XmlDocument = New XmlDocument()
-                docLanguage.Load(TargetDir & "Localization\Localization_" & strLanguageCode & ".xml")
+                docLanguage.Load(TargetDir & "Localization\localization_" & strLanguageCode & ".xml")
 
                 ' Falls back to "BelneBex" when either the language file or this string is
                 ' missing.

@@ -6,27 +6,27 @@ internal partial class Module
 {
 	[SuppressUnmanagedCodeSecurity]
 	[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
-	public unsafe static extern int CoInitializeEx(void* root, uint dwCoInit);
+	public unsafe static partial int CoInitializeEx(void* root, uint dwCoInit);
 
 	[SuppressUnmanagedCodeSecurity]
 	[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
-	public unsafe static extern int CoCreateInstance(_GUID* clsid, IUnknown* punkOuter, uint dwClsContext, _GUID* riid, void** ppv);
+	public unsafe static partial int CoCreateInstance(_GUID* clsid, IUnknown* punkOuter, uint dwClsContext, _GUID* riid, void** ppv);
 
 	[SuppressUnmanagedCodeSecurity]
 	[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
-	public static extern unsafe int MultiByteToWideChar(uint CodePage, uint dwFlags, sbyte* lpMultiByteStr, int cbMultiByte, ushort* lpWideCharStr, int cchWideChar);
+	public static unsafe partial int MultiByteToWideChar(uint CodePage, uint dwFlags, sbyte* lpMultiByteStr, int cbMultiByte, ushort* lpWideCharStr, int cchWideChar);
 
 	[SuppressUnmanagedCodeSecurity]
 	[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
-	public unsafe static extern void CoUninitialize();
+	public unsafe static partial void CoUninitialize();
 
 	[SuppressUnmanagedCodeSecurity]
 	[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
-	public static extern unsafe void* @new(uint num1);
+	public static unsafe partial void* @new(uint num1);
 
 	[SuppressUnmanagedCodeSecurity]
 	[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
-	public static extern unsafe void delete(void* ptr);
+	public static unsafe partial void delete(void* ptr);
 
 	/// <summary>
 	/// Zeroes the first four 32-bit fields so release logic sees no interfaces before any are

@@ -43,7 +43,7 @@ Partial Public Class AddMovie
     End Sub
 
 #Region "Private functions"
-    Public Function GetNodeAttribute(ByVal Node As XmlNode, ByVal AttributeName As String, ByVal DefaultValue As String) As String
+    Public Function GetNodeAttribute(ByVal Node As XmlNode, ByVal AttributeName As String, Optional ByVal DefaultValue As String = "") As String
         If Not Node Is Nothing Then
             Dim Attr As XmlAttribute
 

@@ -309,6 +309,22 @@ Partial Public Class Collection
         Return bolFailed
     End Function
 
+    Public Function AddTitle(ByVal strDataProviderName As String, ByVal strIdentifier As String, Optional ByVal bolOnline As Boolean = False, Optional ByVal strFolder As String = "", Optional ByVal intCollectionNumber As Integer = 0) As Boolean
+        If hshDataProviders.Count = 0 Then LoadDataProviders()
+        If Not hshDataProviders.ContainsKey(strDataProviderName) Then Return False
+        objAddThreadArguments = New AddTitleThreadArguments With {.objDataProvider = hshDataProviders(strDataProviderName), .strIdentifier = strIdentifier, .bolOnline = bolOnline, .strFolder = strFolder, .intCollectionNumber = intCollectionNumber}
+        Call New Thread(AddressOf objAddThreadArguments.Start).Start()
+        Return True
+    End Function
+
+    Public Function UpdateTitle(ByVal intTitleId As Integer, ByVal strDataProviderName As String, ByVal strIdentifier As String) As Boolean
+        If hshDataProviders.Count = 0 Then LoadDataProviders()
+        If Not hshDataProviders.ContainsKey(strDataProviderName) Then Return False
+        objUpdateThreadArguments = New UpdateTitleThreadArguments With {.objDataProvider = hshDataProviders(strDataProviderName), .strIdentifier = strIdentifier, .intTitleId = intTitleId}
+        Call New Thread(AddressOf objUpdateThreadArguments.Start).Start()
+        Return True
+    End Function
+
     Public Function AddTitleProcessDescription() As String
         Return objAddThreadArguments.strProcessDescription
     End Function

@@ -66,6 +66,12 @@ Partial Public Class ListTemplate
         container.Controls.Add(lc)
     End Sub
 
+    Private Sub Template_Binding(ByVal sender As Object, ByVal e As EventArgs)
+        Dim lc As Literal = CType(sender, Literal)
+        container = lc.NamingContainer
+        lc.Text = ExpandVariables(_TemplateCode)
+    End Sub
+
     Public Function ExpandVariables(ByVal strText As String)
         ' This matches placeholders such as #{ItemNumber}, and group 1 holds the name between
         ' the braces.

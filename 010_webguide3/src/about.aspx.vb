@@ -64,7 +64,7 @@ Public Class about
 
         Trace.IsEnabled = False
 
-        Environment.CurrentDirectory = New DirectoryInfo(Environment.GetFolderPath(Environment.SpecialFolder.System)).Parent.FullName & "\ehome"
+        Environment.CurrentDirectory = New DirectoryInfo(utility.GetFolderPath(Environment.SpecialFolder.System)).Parent.FullName & "\ehome"
 
         Guide.Initialize()
 

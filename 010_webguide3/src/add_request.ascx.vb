@@ -74,7 +74,7 @@ Public Class add_request
         End If
 
         ' Make sure to set the current dir to the guide data
-        Environment.CurrentDirectory = New DirectoryInfo(Environment.GetFolderPath(Environment.SpecialFolder.System)).Parent.FullName + "\ehome"
+        Environment.CurrentDirectory = New DirectoryInfo(utility.GetFolderPath(Environment.SpecialFolder.System)).Parent.FullName + "\ehome"
 
         ' Initialize the guide object
         Guide.Initialize()

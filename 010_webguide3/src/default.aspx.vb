@@ -1,4 +1,4 @@
-Imports System.Web
+Imports HttpUtility = System.Web.HttpUtility
 Imports System.Web.UI
 Imports System.Web.UI.WebControls
 

@@ -126,7 +126,7 @@ Public Class edit_request
         ' Environment.CurrentDirectory is process-wide, so this changes it for every request in
         ' the worker process. The path is the parent of the system folder plus "\ehome"; for
         ' example, C:\WINDOWS\system32 gives C:\WINDOWS\ehome.
-        Environment.CurrentDirectory = New DirectoryInfo(Environment.GetFolderPath(Environment.SpecialFolder.System)).Parent.FullName & "\ehome"
+        Environment.CurrentDirectory = New DirectoryInfo(utility.GetFolderPath(Environment.SpecialFolder.System)).Parent.FullName & "\ehome"
 
         Microsoft.Ehome.Epg.Guide.Initialize()
         Dim ta As New Microsoft.Ehome.Epg.Ehepgdat

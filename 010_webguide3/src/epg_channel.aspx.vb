@@ -85,7 +85,7 @@ Public Class epg_channel
         ' This is the ehome folder beside the system folder, e.g. C:\Windows\System32 gives
         ' C:\Windows\ehome. It is set before Guide.Initialize. It changes the working directory
         ' for the whole process, not just this request.
-        Environment.CurrentDirectory = New DirectoryInfo(Environment.GetFolderPath(Environment.SpecialFolder.System)).Parent.FullName & "\ehome"
+        Environment.CurrentDirectory = New DirectoryInfo(utility.GetFolderPath(Environment.SpecialFolder.System)).Parent.FullName & "\ehome"
         Guide.Initialize() ' don't forget!
 
         Dim ehepg_data As New Ehepgdat

@@ -85,7 +85,7 @@ End If
     Try
         ' The working directory becomes the ehome folder beside the system folder. For example,
         ' C:\Windows\system32 gives C:\Windows\ehome.
-        Environment.CurrentDirectory = New DirectoryInfo(Environment.GetFolderPath(Environment.SpecialFolder.System)).Parent.FullName & "\ehome"
+        Environment.CurrentDirectory = New DirectoryInfo(utility.GetFolderPath(Environment.SpecialFolder.System)).Parent.FullName & "\ehome"
         Microsoft.Ehome.Epg.Guide.Initialize()
         Dim epg_data As New Microsoft.Ehome.Epg.Ehepgdat
         Dim application_guide As Microsoft.Ehome.Epg.Guide
@@ -166,7 +166,7 @@ End Sub
 'DO A FULL PAGE LOAD
 Public Sub doLoad()
 
-        Environment.CurrentDirectory = New DirectoryInfo(Environment.GetFolderPath(Environment.SpecialFolder.System)).Parent.FullName & "\ehome"
+        Environment.CurrentDirectory = New DirectoryInfo(utility.GetFolderPath(Environment.SpecialFolder.System)).Parent.FullName & "\ehome"
         Microsoft.Ehome.Epg.Guide.Initialize()
         Dim e As New Microsoft.Ehome.Epg.Ehepgdat
         g = Microsoft.Ehome.Epg.Guide.CurrentEPG()

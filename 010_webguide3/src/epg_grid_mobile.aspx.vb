@@ -72,7 +72,7 @@ Public Class epg_grid_mobile
         Try
             ' For a system folder of C:\Windows\System32, this makes C:\Windows\ehome the current
             ' directory before the guide is initialised.
-            System.Environment.CurrentDirectory = (New System.IO.DirectoryInfo(System.Environment.GetFolderPath(Environment.SpecialFolder.System))).Parent.FullName & "\ehome"
+            System.Environment.CurrentDirectory = (New System.IO.DirectoryInfo(utility.GetFolderPath(Environment.SpecialFolder.System))).Parent.FullName & "\ehome"
             Guide.Initialize()
             Dim ehe As New Microsoft.Ehome.Epg.Ehepgdat
             Dim g As Guide = Guide.CurrentEPG
@@ -119,7 +119,7 @@ Public Class epg_grid_mobile
 
     End Sub
     Public Sub doLoad()
-        System.Environment.CurrentDirectory = (New System.IO.DirectoryInfo(System.Environment.GetFolderPath(Environment.SpecialFolder.System))).Parent.FullName & "\ehome"
+        System.Environment.CurrentDirectory = (New System.IO.DirectoryInfo(utility.GetFolderPath(Environment.SpecialFolder.System))).Parent.FullName & "\ehome"
         Guide.Initialize()
         Dim ehe As New Microsoft.Ehome.Epg.Ehepgdat
         g = Guide.CurrentEPG

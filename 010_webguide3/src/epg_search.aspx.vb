@@ -105,7 +105,7 @@ Public Class epg_search
         Page.RegisterOnSubmitStatement("wait_div", "document.all.wait_div.style.display='block';")
     End Sub
     Private Sub populateCategories()
-        System.Environment.CurrentDirectory = (New System.IO.DirectoryInfo(System.Environment.GetFolderPath _
+        System.Environment.CurrentDirectory = (New System.IO.DirectoryInfo(utility.GetFolderPath _
             (System.Environment.SpecialFolder.System))).Parent.FullName & "\ehome"
         Guide.Initialize()
         Dim guidedata As New Ehepgdat
@@ -136,7 +136,7 @@ Public Class epg_search
     End Sub
 
     Public Function getGenre(ByVal id As Integer) As ehiProxy.Genre
-        System.Environment.CurrentDirectory = (New System.IO.DirectoryInfo(System.Environment.GetFolderPath _
+        System.Environment.CurrentDirectory = (New System.IO.DirectoryInfo(utility.GetFolderPath _
             (System.Environment.SpecialFolder.System))).Parent.FullName & "\ehome"
         Guide.Initialize()
         Dim guidedata As New Ehepgdat
@@ -159,7 +159,7 @@ Public Class epg_search
         Dim query As String = ""
         didSearch = True
         Trace.Write("1")
-        System.Environment.CurrentDirectory = (New System.IO.DirectoryInfo(System.Environment.GetFolderPath _
+        System.Environment.CurrentDirectory = (New System.IO.DirectoryInfo(utility.GetFolderPath _
             (System.Environment.SpecialFolder.System))).Parent.FullName & "\ehome"
         Guide.Initialize()
         Dim guidedata As New Ehepgdat
@@ -347,7 +347,7 @@ Public Class epg_search
     End Function
 
     Private Sub category_list_ItemCommand(ByVal source As Object, ByVal e As System.Web.UI.WebControls.DataListCommandEventArgs) Handles category_list.ItemCommand
-        System.Environment.CurrentDirectory = (New System.IO.DirectoryInfo(System.Environment.GetFolderPath _
+        System.Environment.CurrentDirectory = (New System.IO.DirectoryInfo(utility.GetFolderPath _
             (System.Environment.SpecialFolder.System))).Parent.FullName & "\ehome"
         Guide.Initialize()
         Dim guidedata As New Ehepgdat
@@ -364,7 +364,7 @@ Public Class epg_search
     End Sub
 
     Private Sub subcategory_list_ItemCommand(ByVal source As Object, ByVal e As System.Web.UI.WebControls.DataListCommandEventArgs) Handles subcategory_list.ItemCommand
-        System.Environment.CurrentDirectory = (New System.IO.DirectoryInfo(System.Environment.GetFolderPath _
+        System.Environment.CurrentDirectory = (New System.IO.DirectoryInfo(utility.GetFolderPath _
            (System.Environment.SpecialFolder.System))).Parent.FullName & "\ehome"
         Guide.Initialize()
         Dim guidedata As New Ehepgdat

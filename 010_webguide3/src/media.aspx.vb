@@ -205,7 +205,7 @@ Public Class media
         If root Is Nothing OrElse root = "" Then Return False
         Try
             root = Path.GetFullPath(root)
-            If Not root.EndsWith("\") Then root = root & "\"
+            If Not root.EndsWith(Path.DirectorySeparatorChar) Then root = root & Path.DirectorySeparatorChar
             Dim full As String = Path.GetFullPath(candidate)
             Return full.Length >= root.Length AndAlso String.Compare(full, 0, root, 0, root.Length, True) = 0
         Catch ex As Exception

@@ -79,7 +79,7 @@ Public Class mobile_program_info
         ' C:\Windows\System32 gives C:\Windows\ehome. This sets the current directory for the
         ' whole process, not just this request.
         System.Environment.CurrentDirectory = _
-            New System.IO.DirectoryInfo(System.Environment.GetFolderPath(System.Environment.SpecialFolder.System)).Parent.FullName + "\ehome"
+            New System.IO.DirectoryInfo(utility.GetFolderPath(System.Environment.SpecialFolder.System)).Parent.FullName + "\ehome"
         Microsoft.Ehome.Epg.Guide.Initialize()
         Dim x As New Microsoft.Ehome.Epg.Ehepgdat
         g = Microsoft.Ehome.Epg.Guide.CurrentEPG

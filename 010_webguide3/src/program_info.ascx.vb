@@ -81,7 +81,7 @@ Public Class program_info
         ' every request in the worker process, not just this one. It is set to the "ehome" folder
         ' beside the system folder before the guide is initialized.
         Environment.CurrentDirectory = New DirectoryInfo( _
-            Environment.GetFolderPath(Environment.SpecialFolder.System) _
+            utility.GetFolderPath(Environment.SpecialFolder.System) _
             ).Parent.FullName & "\" & "ehome"
         Microsoft.Ehome.Epg.Guide.Initialize()
         Dim dat As New Microsoft.Ehome.Epg.Ehepgdat

@@ -99,7 +99,7 @@ Public Class recommend
         End If
 
         'initialize MCE
-        Environment.CurrentDirectory = New DirectoryInfo(System.Environment.GetFolderPath(System.Environment.SpecialFolder.System)).Parent.FullName & "\ehome"
+        Environment.CurrentDirectory = New DirectoryInfo(utility.GetFolderPath(System.Environment.SpecialFolder.System)).Parent.FullName & "\ehome"
         Microsoft.Ehome.Epg.Guide.Initialize()
         Dim db As New Microsoft.Ehome.Epg.Ehepgdat
         Dim g As Microsoft.Ehome.Epg.Guide = Microsoft.Ehome.Epg.Guide.CurrentEPG

@@ -321,7 +321,7 @@ Public Class settings
         End Try
     End Sub
     Private Sub button_update_guide_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles button_update_guide.Click
-        Environment.CurrentDirectory = New DirectoryInfo(Environment.GetFolderPath(Environment.SpecialFolder.System)).Parent.FullName & "\ehome"
+        Environment.CurrentDirectory = New DirectoryInfo(utility.GetFolderPath(Environment.SpecialFolder.System)).Parent.FullName & "\ehome"
         Microsoft.Ehome.Epg.Guide.Initialize()
         'create ehepgdat run object via resource manager
         Dim pEhepgdat As ehiProxy.IEhepgdat

@@ -102,7 +102,7 @@ Public Class TopList
         dr("datetime") = Now()
         dt.Rows.Add(dr)
 
-        Environment.CurrentDirectory = New DirectoryInfo(Environment.GetFolderPath(Environment.SpecialFolder.System)).Parent.FullName & "\ehome"
+        Environment.CurrentDirectory = New DirectoryInfo(utility.GetFolderPath(Environment.SpecialFolder.System)).Parent.FullName & "\ehome"
 
         Guide.Initialize()
         Dim epgData As New Ehepgdat()

@@ -16,6 +16,13 @@ Public Class utility
         End Try
     End Function
 
+    ' The Windows system folder; where the host has none (Mono gives ""), MCE_SYSTEM_FOLDER names it.
+    Public Shared Function GetFolderPath(ByVal folder As Environment.SpecialFolder) As String
+        Dim path As String = Environment.GetFolderPath(folder)
+        If path = "" Then path = Environment.GetEnvironmentVariable("MCE_SYSTEM_FOLDER")
+        Return path
+    End Function
+
     Public Shared Function FormatTooltip(ByVal starttime As Date, ByVal endtime As Date, ByVal callsign As String, ByVal number As String) As String
         Dim tooltip As String = Format(starttime.ToLocalTime, "f") & " - " & Format(endtime.ToLocalTime, "t")
         If callsign <> "" Then

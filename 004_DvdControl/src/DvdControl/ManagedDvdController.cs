@@ -80,6 +80,6 @@ public partial class ManagedDvdController
 	public void __dtor()
 	{
 		GC.SuppressFinalize(this);
-		Finalize();
+		unsafe { if (m_pDvdController != null) Module.DvdControllerDeletingDestruct(m_pDvdController, 1u); m_pDvdController = null; }
 	}
 }

@@ -1,0 +1,93 @@
+#!/bin/bash
+# Serves the web guide: fastcgi-mono-server4 (restarted whenever it exits, e.g. after a web.config
+# change) behind nginx on 127.0.0.1. Runs in the background and returns once the site answers.
+# Usage: serve.sh [start|stop]   Settings (environment): WEBGUIDE_PORT (8090), WEBGUIDE_FCGI_PORT (9123),
+# WEBGUIDE_SITE (the site folder, default src/ beside this script), WEBGUIDE_RUN (pids, logs, recorder state).
+HERE="$(cd "$(dirname "$0")" && pwd)"
+ROOT="$(cd "$HERE/.." && pwd)"
+PORT="${WEBGUIDE_PORT:-8090}"
+FCGI_PORT="${WEBGUIDE_FCGI_PORT:-9123}"
+SITE="$(cd "${WEBGUIDE_SITE:-$HERE/src}" && pwd)"
+RUN="${WEBGUIDE_RUN:-$ROOT/out/webguide}"
+MEDIA=/tmp/webguide3-media
+
+stop() {
+    touch "$RUN/stop"
+    [ -f "$RUN/supervisor.pid" ] && kill "$(cat "$RUN/supervisor.pid")" 2>/dev/null
+    [ -f "$RUN/fastcgi.pid" ] && kill "$(cat "$RUN/fastcgi.pid")" 2>/dev/null
+    [ -f "$RUN/nginx.pid" ] && kill "$(cat "$RUN/nginx.pid")" 2>/dev/null
+    for i in $(seq 50); do
+        (exec 3<>/dev/tcp/127.0.0.1/$PORT) 2>/dev/null || (exec 3<>/dev/tcp/127.0.0.1/$FCGI_PORT) 2>/dev/null || break
+        sleep 0.1
+    done
+    rm -f "$RUN/supervisor.pid" "$RUN/fastcgi.pid" "$RUN/nginx.pid"
+}
+
+mkdir -p "$RUN/state" "$RUN/registry" "$RUN/tmp"
+if [ "$1" = "stop" ]; then stop; exit 0; fi
+stop
+rm -f "$RUN/stop"
+
+[ -f "$SITE/bin/webguide3.dll" ] || dotnet build "$HERE/src/webguide3.vbproj" -nologo -v q || exit 1
+
+# Sample media for the media page (the folders web.config names).
+mkdir -p "$MEDIA/videos/Holiday" "$MEDIA/music" "$MEDIA/pictures"
+[ -f "$MEDIA/videos/Welcome.wmv" ] || echo "sample video" > "$MEDIA/videos/Welcome.wmv"
+[ -f "$MEDIA/videos/Holiday/Beach.wmv" ] || echo "sample holiday video" > "$MEDIA/videos/Holiday/Beach.wmv"
+[ -f "$MEDIA/music/Song.mp3" ] || echo "sample song" > "$MEDIA/music/Song.mp3"
+[ -f "$MEDIA/pictures/Photo.jpg" ] || cp "$SITE/images/button.gif" "$MEDIA/pictures/Photo.jpg"
+
+export LANG=en_US.UTF-8
+export MONO_IOMAP=all
+export MCE_SYSTEM_FOLDER="$ROOT/stubs/MediaCenter/system32"   # the Media Center stand-in's ehome folder is beside it
+export MCE_STATE_FOLDER="${MCE_STATE_FOLDER:-$RUN/state}"
+export MONO_REGISTRY_PATH="${MONO_REGISTRY_PATH:-$RUN/registry}"
+export no_proxy="localhost,127.0.0.1"
+
+cat > "$RUN/nginx.conf" <<EOF
+worker_processes 1;
+pid $RUN/nginx.pid;
+error_log $RUN/nginx_error.log;
+events { worker_connections 64; }
+http {
+    include /etc/nginx/mime.types;
+    default_type application/octet-stream;
+    access_log $RUN/nginx_access.log;
+    client_body_temp_path $RUN/tmp/body; fastcgi_temp_path $RUN/tmp/fastcgi; proxy_temp_path $RUN/tmp/proxy;
+    uwsgi_temp_path $RUN/tmp/uwsgi; scgi_temp_path $RUN/tmp/scgi;
+    server {
+        listen 127.0.0.1:$PORT;
+        root $SITE;
+        index default.aspx;
+        location ~ (/bin/|/obj/|\.config$|\.vb$|\.vbproj$|\.ascx$) { return 404; }
+        location ~ \.(aspx|asax|axd)$ {
+            fastcgi_pass 127.0.0.1:$FCGI_PORT;
+            include /etc/nginx/fastcgi_params;
+            fastcgi_param SCRIPT_FILENAME \$document_root\$fastcgi_script_name;
+            fastcgi_param PATH_INFO "";
+        }
+    }
+}
+EOF
+
+# Supervisor: starts the FastCGI server again whenever it exits, until "stop".
+(
+    while [ ! -f "$RUN/stop" ]; do
+        (cd "$SITE" && exec fastcgi-mono-server4 --applications=/:"$SITE" --socket=tcp:127.0.0.1:$FCGI_PORT \
+            --logfile="$RUN/fastcgi.log" --loglevels=Standard >> "$RUN/fastcgi.out" 2>&1) &
+        echo $! > "$RUN/fastcgi.pid"
+        wait $!
+        sleep 0.5
+    done
+) < /dev/null > /dev/null 2>&1 &
+echo $! > "$RUN/supervisor.pid"
+
+nginx -c "$RUN/nginx.conf" || { stop; exit 1; }
+
+for i in $(seq 150); do
+    code=$(curl -s -o /dev/null -w '%{http_code}' "http://127.0.0.1:$PORT/about.aspx")
+    [ "$code" = "200" -o "$code" = "302" ] && { echo "web guide: http://127.0.0.1:$PORT/"; exit 0; }
+    sleep 0.2
+done
+echo "web guide did not answer; see $RUN" >&2
+exit 1

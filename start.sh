@@ -1,0 +1,48 @@
+#!/bin/bash
+# Starts one program of this repository on Mono with what it needs from stubs/.
+# Usage: ./start.sh belnebex | wizard | webguide | collection OPERATION [ARGS...] | setup [--uninstall] | webstandin
+# Build first: dotnet build BelneBex.sln  (or bash .ci/run, which builds and tests)
+ROOT="$(cd "$(dirname "$0")" && pwd)"
+INSTALL="$ROOT/out/BelneBex"
+export MONO_IOMAP=all
+export MONO_REGISTRY_PATH="${MONO_REGISTRY_PATH:-$ROOT/out/registry}"
+export WEBSTANDIN_PORT="${WEBSTANDIN_PORT:-8089}"
+export http_proxy="http://127.0.0.1:$WEBSTANDIN_PORT"
+export no_proxy="localhost"
+
+webstandin() {
+    # the local stand-in for the web sites the code reads
+    if ! (exec 3<>/dev/tcp/127.0.0.1/$WEBSTANDIN_PORT) 2>/dev/null; then
+        (cd "$ROOT/stubs/WebStandIn" && nohup mono bin/WebStandIn.exe "$WEBSTANDIN_PORT" > "$ROOT/out/webstandin.log" 2>&1 &)
+        for i in $(seq 50); do (exec 3<>/dev/tcp/127.0.0.1/$WEBSTANDIN_PORT) 2>/dev/null && break; sleep 0.2; done
+    fi
+}
+
+setup() {
+    # the Windows Installer's part: database, registry, then the project's Installer class
+    mono "$ROOT/002_belnebexdeployment/src/SetupHost/bin/SetupHost.exe" "$INSTALL/" "$@"
+}
+
+mkdir -p "$ROOT/out"
+cmd="$1"; shift
+case "$cmd" in
+    belnebex)
+        webstandin
+        [ -f "$INSTALL/belnebex.mdb" ] || setup
+        cd "$INSTALL" && exec mono belnebex.exe "$@" ;;
+    collection)
+        webstandin
+        [ -f "$INSTALL/belnebex.mdb" ] || setup
+        cd "$INSTALL" && exec mono CollectionHost.exe "$@" ;;
+    setup)
+        setup "$@" ;;
+    wizard)
+        cd "$ROOT/010_webguide3/src/bin" && exec mono MCEWizard.exe "$@" ;;
+    webguide)
+        webstandin
+        exec bash "$ROOT/010_webguide3/serve.sh" "$@" ;;
+    webstandin)
+        webstandin ;;
+    *)
+        echo "usage: $0 belnebex|wizard|webguide|collection OP [ARGS]|setup [--uninstall]|webstandin"; exit 2 ;;
+esac
