@@ -23,6 +23,15 @@ setup() {
     mono "$ROOT/002_belnebexdeployment/src/SetupHost/bin/SetupHost.exe" "$INSTALL/" "$@"
 }
 
+mediacenter() {
+    # the Media Center PC's own registry key: where it records TV (Mono keeps the registry in files)
+    local key="$MONO_REGISTRY_PATH/LocalMachine/software/microsoft/windows/currentversion/media center/service/recording"
+    if [ ! -f "$key/values.xml" ]; then
+        mkdir -p "$key" "$ROOT/out/Recorded TV"
+        printf '<values>\n<value name="RecordPath"\ntype="string">%s</value>\n</values>\n' "$ROOT/out/Recorded TV" > "$key/values.xml"
+    fi
+}
+
 mkdir -p "$ROOT/out"
 cmd="$1"; shift
 case "$cmd" in
@@ -37,6 +46,8 @@ case "$cmd" in
     setup)
         setup "$@" ;;
     wizard)
+        mediacenter
+        export PATH="$ROOT/stubs/WindowsTools:$PATH" NET_SHARES="$ROOT/out/net-shares" EXPLORER_LOG="$ROOT/out/explorer.log"
         cd "$ROOT/010_webguide3/src/bin" && exec mono MCEWizard.exe "$@" ;;
     webguide)
         webstandin

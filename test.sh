@@ -5,13 +5,14 @@ cd "$ROOT"
 export MONO_IOMAP=all
 dotnet build BelneBex.sln -nologo -v q || { echo "0 passed, 1 failed"; exit 1; }
 if [ -z "${DISPLAY:-}" ]; then
-    Xvfb :91 -screen 0 1280x1024x24 >/dev/null 2>&1 &
+    Xvfb :91 -noreset -screen 0 1280x1024x24 >/dev/null 2>&1 &
     XVFB=$!; export DISPLAY=:91; sleep 1
 fi
 passed=0; failed=0
 for proj in tests/*/*.vbproj tests/*/*.csproj; do
     [ -f "$proj" ] || continue
-    out=$(dotnet test "$proj" --no-build -nologo 2>&1); echo "$out" | tail -30
+    reg=$(mktemp -d)  # each test project gets a registry of its own
+    out=$(MONO_REGISTRY_PATH=$reg dotnet test "$proj" --no-build -nologo 2>&1); rm -rf "$reg"; echo "$out" | tail -30
     p=$(echo "$out" | grep -oE "Passed: +[0-9]+" | grep -oE "[0-9]+" | paste -sd+ | bc); f=$(echo "$out" | grep -oE "Failed: +[0-9]+" | grep -oE "[0-9]+" | paste -sd+ | bc)
     [ -z "$p$f" ] && f=1
     passed=$((passed + ${p:-0})); failed=$((failed + ${f:-0}))

@@ -452,14 +452,18 @@ Partial Public Class Collection
 #Region "External player"
 
     ''' <summary>
-    ''' Runs on a thread other than the polling thread. The flag is set only after ehshell.exe is
-    ''' idle, so the polling loop ends with the shell ready.
+    ''' Runs on a thread other than the polling thread. The flag is set after ehshell.exe is idle,
+    ''' or could not be started, so the polling loop ends with the shell ready if there is one.
     ''' </summary>
     Private Shared Sub ExternalPlayer_Exited(ByVal sender As Object, ByVal e As EventArgs)
         WriteLog("Player Exited, Starting ehshell.exe.")
         Dim p As Process
-        p = Process.Start("C:\WINDOWS\eHome\ehshell.exe")
-        p.WaitForInputIdle()
+        Try
+            p = Process.Start("C:\WINDOWS\eHome\ehshell.exe")
+            p.WaitForInputIdle()
+        Catch ex As Exception
+            WriteLog("Could not start ehshell.exe: " & ex.Message)
+        End Try
         bolExternalPlayerExited = True
     End Sub
 

@@ -342,7 +342,7 @@ Partial Public Class Collection
                     Try
                         Dim drive As WMPLib.IWMPCdrom
                         objMediaPlayer = New WMPLib.WindowsMediaPlayerClass
-                        drive = objMediaPlayer.cdromCollection.getByDriveSpecifier(strDiscDrive.Substring(0, 2))
+                        drive = objMediaPlayer.cdromCollection.getByDriveSpecifier(strDiscDrive.TrimEnd("\"c))
                         Dim mediaList As WMPLib.IWMPPlaylist = drive.Playlist
                         dvdName = mediaList.Item(0).getItemInfo("Name")
                     Catch dvdNameEx As Exception

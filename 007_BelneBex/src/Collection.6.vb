@@ -325,7 +325,7 @@ Partial Public Class Collection
                             Dim strDiscDrive As String = alItems.Item(intItemNumber - 1)
                             Dim strPopupKey As String
 
-                            strPopupKey = strDiscDrive.Substring(0, 1)
+                            strPopupKey = strDiscDrive.TrimEnd("\"c, ":"c)
 
                             Dim strItemName As String
                             strItemName = GetVolumeName(strDiscDrive) & " (" & strDiscDrive & ")"
@@ -389,7 +389,7 @@ Partial Public Class Collection
                                                     strCoverPath = "http://images.windowsmedia.com/dvdcover/" & xmlDiscNode.SelectSingleNode("largeCoverParams").InnerText
                                                     Dim objStream As System.IO.Stream = Nothing
                                                     Try
-                                                        objStream = Common.DownloadWebDataStream(strItemCover, 5, 1000, 0)
+                                                        objStream = Common.DownloadWebDataStream(strCoverPath, 5, 1000, 0)
                                                     Catch ex As Exception
 
                                                     End Try

@@ -361,6 +361,7 @@ Partial Public Class Collection
         'Set global variables
         strSourceDriveShared = strSourceDrive
         strTargetFolderShared = strTargetFolder
+        bolFinished = False
 
         'Create thread
         Common.WriteLog("Copy - Creating DVD Thread")
@@ -405,16 +406,14 @@ Partial Public Class Collection
 
         'Initialise variables
         intTotalFinishedBytes = 0
-        ' Progress and flags are reset only after sizing, so IsFinished still shows the previous
-        ' copy's state while the files are being measured.
+        ' Progress and the failed flag are reset only after sizing; Copy has cleared IsFinished.
         datCopyStarted = Now
         bolFinished = False
         bolFailed = False
 
         For Each strSourceFile In arrFiles
-            ' Keeps the text after the last backslash, e.g. "D:\VIDEO_TS\VTS_01_1.VOB" gives
-            ' "VTS_01_1.VOB".
-            Dim strFilename = Right(strSourceFile, Len(strSourceFile) - InStrRev(strSourceFile, "\"))
+            ' Keeps the file name, e.g. "D:\VIDEO_TS\VTS_01_1.VOB" gives "VTS_01_1.VOB".
+            Dim strFilename = Path.GetFileName(strSourceFile)
             Common.WriteLog("CopyThread - CopyFile '" & strSourceFile & "' - TargetFolder '" & strTargetFolder & "\" & strFilename & "'")
             If CopyFile(strSourceFile, strTargetFolder & "\" & strFilename) = False Then
                 Common.WriteLog("CopyThread - Copy Failed")

@@ -54,7 +54,7 @@ Namespace Global.System.Data.OleDb
                 If mtcCall.Groups(1).Value.ToUpperInvariant() = "IIF" Then
                     strCall = "(CASE WHEN " & lstArgs(0) & " THEN " & lstArgs(1) & " ELSE " & lstArgs(2) & " END)"
                 Else
-                    strCall = "(SUBSTR(" & lstArgs(0) & ", 1, " & lstArgs(1) & "))"
+                    strCall = "(SUBSTR(" & lstArgs(0) & ", 1, " & lstArgs(1) & ") COLLATE NOCASE)"
                 End If
                 s = s.Substring(0, mtcCall.Index) & strCall & s.Substring(intClose + 1)
                 mtcCall = Match(s, "\b(IIF|LEFT)\s*\(", NoCase)
@@ -76,7 +76,7 @@ Namespace Global.System.Data.OleDb
                 Dim intOpen As Integer = mtsGroup(k).Index
                 Dim intClose As Integer = ScopeEnd(s, intOpen + 1, False)
                 If IsMatch(s.Substring(0, intOpen), "\bUNION(\s+ALL)?\s*$", NoCase) OrElse IsMatch(s.Substring(intClose + 1), "^\s*UNION\b", NoCase) Then
-                    s = s
+                    s = s.Substring(0, intOpen) & "SELECT * FROM " & s.Substring(intOpen)
                 End If
             Next
 

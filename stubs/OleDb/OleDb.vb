@@ -5,12 +5,8 @@
 Namespace Global.System.Data.OleDb
 
     Public Class OleDbConnection
-        Implements IDisposable
         Friend Inner As Mono.Data.Sqlite.SqliteConnection
         Public Property ConnectionString As String
-
-        Public Sub New()
-        End Sub
 
         Public Sub New(ByVal connectionString As String)
             Me.ConnectionString = connectionString
@@ -31,10 +27,6 @@ Namespace Global.System.Data.OleDb
         Public Sub Close()
             If Inner IsNot Nothing Then Inner.Dispose()
             Inner = Nothing
-        End Sub
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-            Close()
         End Sub
 
         Public Function CreateCommand() As OleDbCommand
@@ -72,7 +64,6 @@ Namespace Global.System.Data.OleDb
     End Class
 
     Public Class OleDbCommand
-        Implements IDisposable
         Public Property CommandText As String
         Public Property Connection As OleDbConnection
         Public ReadOnly Property Parameters As New OleDbParameterCollection
@@ -109,13 +100,9 @@ Namespace Global.System.Data.OleDb
             If rdr.Read() Then Return rdr.GetValue(0)
             Return Nothing
         End Function
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-        End Sub
     End Class
 
     Public Class OleDbDataReader
-        Implements IDisposable
         Private ReadOnly Names As New Collections.Generic.List(Of String)
         Friend ReadOnly Rows As New Collections.Generic.List(Of Object())
         Private intRow As Integer = -1
@@ -142,7 +129,7 @@ Namespace Global.System.Data.OleDb
             End Get
         End Property
 
-        Public Function GetName(ByVal i As Integer) As String
+        Friend Function GetName(ByVal i As Integer) As String
             Return Names(i)
         End Function
 
@@ -152,9 +139,6 @@ Namespace Global.System.Data.OleDb
         End Function
 
         Public Sub Close()
-        End Sub
-
-        Public Sub Dispose() Implements IDisposable.Dispose
         End Sub
 
         Public Function GetValue(ByVal i As Integer) As Object
@@ -199,17 +183,15 @@ Namespace Global.System.Data.OleDb
         Public Function GetSchemaTable() As DataTable
             Dim tblSchema As New DataTable("SchemaTable")
             tblSchema.Columns.Add("ColumnName", GetType(String))
-            tblSchema.Columns.Add("ColumnOrdinal", GetType(Integer))
             tblSchema.Columns.Add("DataType", GetType(Type))
             For i As Integer = 0 To FieldCount - 1
-                tblSchema.Rows.Add(Names(i), i, GetFieldType(i))
+                tblSchema.Rows.Add(Names(i), GetFieldType(i))
             Next
             Return tblSchema
         End Function
     End Class
 
     Public Class OleDbDataAdapter
-        Implements IDisposable
         Private ReadOnly cmdSelect As OleDbCommand
 
         Public Sub New(ByVal selectCommand As OleDbCommand)
@@ -236,9 +218,6 @@ Namespace Global.System.Data.OleDb
             Next
             Return rdr.Rows.Count
         End Function
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-        End Sub
     End Class
 
 End Namespace

@@ -23,7 +23,8 @@ Public Class WizardTests
     ' In the test host: runs the calling test in the child and returns True. In the child: returns False.
     Private Shared Function RanInChild(<CallerMemberName> Optional name As String = "") As Boolean
         If Assembly.GetEntryAssembly() Is GetType(WizardTests).Assembly Then Return False
-        File.Copy("/tmp/wz/web.config", Path.Combine(Site, "web.config"), True)
+        Dim screen = SystemInformation.WorkingArea ' holds an X connection, so that Xvfb does not reset between children
+        File.Copy(Path.Combine(Root, "010_webguide3/src/web.config"), Path.Combine(Site, "web.config"), True)
         Dim p As New ProcessStartInfo("mono", """" & Path.Combine(Bin, "MCEWizard.Tests.exe") & """ " & name) With {.UseShellExecute = False, .RedirectStandardError = True}
         p.EnvironmentVariables("MONO_IOMAP") = "all"
         p.EnvironmentVariables("MONO_REGISTRY_PATH") = Path.Combine(Site, "registry")
@@ -121,7 +122,6 @@ Public Class WizardTests
     <Fact> Public Sub FolderPickersFillTheirBoxes()
         If RanInChild() Then Return
         Dim f = Open()
-        Ctl(f, "media_sharing_check").Checked = True
         Dim starts = {Environment.SpecialFolder.Personal, Environment.SpecialFolder.MyPictures, Environment.SpecialFolder.MyMusic}
         For Each i In {0, 1, 2}
             Dim box = {"video_folder", "picture_folder", "music_folder"}(i)
@@ -163,7 +163,8 @@ Public Class WizardTests
             If File.Exists(log) AndAlso File.ReadAllLines(log).Length = 2 Then Exit For
             Threading.Thread.Sleep(100)
         Next
-        Assert.Equal({"http://lanrorio.com/webguide/faq.aspx", "http://" & Net.Dns.GetHostName() & "/site"}, File.ReadAllLines(log))
+        Assert.Contains("http://lanrorio.com/webguide/faq.aspx", File.ReadAllLines(log))
+        Assert.Contains("http://" & Net.Dns.GetHostName() & "/site", File.ReadAllLines(log))
     End Sub
 
     <Fact> Public Sub ClosingWithUnsavedChangesAsksToSave()

@@ -28,7 +28,7 @@ Friend Module Installed
                 Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Temp & "/config")
                 Environment.SetEnvironmentVariable("MONO_IOMAP", "all")
                 For Each strFile In Directory.GetFiles(Root & "/006_BelneBex/src/Install", "*", SearchOption.AllDirectories).Concat(Directory.GetFiles(Root & "/006_BelneBex/src/Database"))
-                    Dim strTarget = Dir & strFile.Substring(strFile.IndexOf("/", strFile.IndexOf("/src/") + 5) + 1)
+                    Dim strTarget = Dir & strFile.Substring(Root.Length + 18).Replace("Install/", "")
                     Directory.CreateDirectory(Path.GetDirectoryName(strTarget))
                     File.Copy(strFile, strTarget)
                 Next
@@ -86,30 +86,30 @@ Public Class JetSqlTests
 
     ' True/False, #date#, Null and quotes as AddTitle/UpdateTitle and UpdateTitleSeries write them and the edit form reads them.
     <Fact> Public Sub LiteralsAsWrittenAndRead()
-        Using cnn = Open()
-            Dim intId = AddTitle(cnn, "It's ""quoted""")
-            Common.UpdateTitleSeries(intId, New ArrayList({New SeriesListItem("", intId, True)}), cnn)
-            Dim rdr = cnn.CreateCommand()
-            rdr.CommandText = "SELECT tblTitles.nvcLocalTitle, tblTitles.datDVDRelease, tblTitles.intRating, tblTitles.bitWatched, tblTitleSeries.bitExcludeHolder FROM tblTitles, tblTitleSeries WHERE tblTitles.intId = tblTitleSeries.intTitleSerie AND tblTitleSeries.intTitle = " & intId
-            Dim r = rdr.ExecuteReader()
-            Assert.True(r.Read())
-            Assert.Equal("It's ""quoted""", r.GetString(0))
-            Assert.Equal(#3/4/2005#, r.GetDateTime(1))
-            Assert.Equal(7, r.GetInt32(2))
-            Assert.True(r.GetBoolean(3) And r.GetBoolean(4))
-            Sql(cnn, "UPDATE tblTitles SET datDVDRelease = NULL, bitWatched = " & False & " WHERE intId = " & intId & ";")
-            Assert.Equal(1, Sql(cnn, "SELECT COUNT(intId) FROM tblTitles WHERE datDVDRelease IS NULL AND bitWatched = False AND intId = " & intId))
-            Assert.Equal("Titles", Sql(cnn, "SELECT ""Titles"" As Type FROM tblDatabase"))
-        End Using
+        Dim cnn = Open()
+        Dim intId = AddTitle(cnn, "It's ""quoted""")
+        Common.UpdateTitleSeries(intId, New ArrayList({New SeriesListItem("", intId, True)}), cnn)
+        Dim rdr = cnn.CreateCommand()
+        rdr.CommandText = "SELECT tblTitles.nvcLocalTitle, tblTitles.datDVDRelease, tblTitles.intRating, tblTitles.bitWatched, tblTitleSeries.bitExcludeHolder FROM tblTitles, tblTitleSeries WHERE tblTitles.intId = tblTitleSeries.intTitleSerie AND tblTitleSeries.intTitle = " & intId
+        Dim r = rdr.ExecuteReader()
+        Assert.True(r.Read())
+        Assert.Equal("It's ""quoted""", r.GetString(0))
+        Assert.Equal(#3/4/2005#, r.GetDateTime(1))
+        Assert.Equal(7, r.GetInt32(2))
+        Assert.True(r.GetBoolean(3) And r.GetBoolean(4))
+        Sql(cnn, "UPDATE tblTitles SET datDVDRelease = NULL, bitWatched = " & False & " WHERE intId = " & intId & ";")
+        Assert.Equal(1, Sql(cnn, "SELECT COUNT(intId) FROM tblTitles WHERE datDVDRelease IS NULL AND bitWatched = False AND intId = " & intId))
+        Assert.Equal("Titles", Sql(cnn, "SELECT ""Titles"" As Type FROM tblDatabase"))
+        cnn.Close()
     End Sub
 
     ' TOP, IIF, LEFT, LEN and LIKE: titles that start with the text (in any case) come first.
     <Fact> Public Sub SearchPutsTitlesStartingWithTheTextFirst()
-        Using cnn = Open()
-            For Each strTitle In {"AQuokka", "quokkaland", "Quokka"}
-                AddTitle(cnn, strTitle)
-            Next
-        End Using
+        Dim cnn = Open()
+        For Each strTitle In {"AQuokka", "quokkaland", "Quokka"}
+            AddTitle(cnn, strTitle)
+        Next
+        cnn.Close()
         Dim strRows = New Collection().GetFocusSearchTable("Titles", "quokka", False)
         Assert.True(strRows.Split("|"c).Length = 3, strRows)
         Assert.True(strRows.IndexOf("'Quokka'") < strRows.IndexOf("'quokkaland'") And strRows.IndexOf("'quokkaland'") < strRows.IndexOf("'AQuokka'"), strRows)
@@ -117,29 +117,28 @@ Public Class JetSqlTests
 
     ' Nested TOP paging and a double-quoted literal, as GetListArray reads its list from GetListSql.
     <Fact> Public Sub ListPageFromNestedTop()
-        Using cnn = Open()
-            For Each strTitle In {"Page1", "Page2", "Page3", "Page4", "Page5"}
-                Common.UpdateTitleGenres(AddTitle(cnn, strTitle), New ArrayList({New ListItem("", 29)}), cnn)
-            Next
-            Dim cmd = cnn.CreateCommand()
-            cmd.CommandText = New Collection().GetListSql("Access", 0, 2, 2, 1, "Titles", "Genre", "29", "Name", "ASC")
-            Dim r = cmd.ExecuteReader()
-            Dim lstRows As New Generic.List(Of String)
-            While r.Read()
-                lstRows.Add(r.GetString(0) & r.GetString(3))
-            End While
-            Assert.Equal({"TitlesPage3", "TitlesPage4"}, lstRows)
-        End Using
+        Dim cnn = Open()
+        For Each strTitle In {"Page1", "Page2", "Page3", "Page4", "Page5"}
+            Common.UpdateTitleGenres(AddTitle(cnn, strTitle), New ArrayList({New ListItem("", 29)}), cnn)
+        Next
+        Dim cmd = cnn.CreateCommand()
+        cmd.CommandText = New Collection().GetListSql("Access", 0, 2, 2, 1, "Titles", "Genre", "29", "Name", "ASC")
+        Dim r = cmd.ExecuteReader()
+        Dim lstRows As New Generic.List(Of String)
+        While r.Read()
+            lstRows.Add(r.GetString(0) & r.GetString(3))
+        End While
+        Assert.Equal({"TitlesPage3", "TitlesPage4"}, lstRows)
+        cnn.Close()
     End Sub
 
     ' UNION ALL of parenthesised SELECTs, and GetInt32 on literal columns: a title's director and cast.
     <Fact> Public Sub DirectorAndCastOfATitle()
-        Dim intId As Integer
-        Using cnn = Open()
-            Sql(cnn, "INSERT INTO tblDirectors (nvcName, nvcImage, intImageWidth, intImageHeight) VALUES ('Dora Director', '', 0, 0)")
-            intId = AddTitle(cnn, "Cast", -1, Sql(cnn, "SELECT intID FROM tblDirectors WHERE nvcName = 'Dora Director'"))
-            Common.UpdateTitleActors(intId, New ArrayList({New PersonListItem("Zed Actor", "", "Hero", "", 0, 0), New PersonListItem("Abe Actor", "", "Villain", "", 0, 0)}), cnn)
-        End Using
+        Dim cnn = Open()
+        Sql(cnn, "INSERT INTO tblDirectors (nvcName, nvcImage, intImageWidth, intImageHeight) VALUES ('Dora Director', '', 0, 0)")
+        Dim intId = AddTitle(cnn, "Cast", -1, Sql(cnn, "SELECT intID FROM tblDirectors WHERE nvcName = 'Dora Director'"))
+        Common.UpdateTitleActors(intId, New ArrayList({New PersonListItem("Zed Actor", "", "Hero", "", 0, 0), New PersonListItem("Abe Actor", "", "Villain", "", 0, 0)}), cnn)
+        cnn.Close()
         Dim strItems = New Collection().GetFocusTable("DirectorAndActors", "List", "nvcName", "ASC", "Title", intId, 4, 1, False, False, False)
         Assert.True(strItems.IndexOf("Dora") > 0 And strItems.IndexOf("Dora") < strItems.IndexOf("Abe") And strItems.IndexOf("Abe") < strItems.IndexOf("Zed"), strItems)
     End Sub
@@ -147,37 +146,37 @@ Public Class JetSqlTests
     ' Integer columns as Int32, the next collection number, and a title deleted (with its covers) on another
     ' connection while a reader is open.
     <Fact> Public Sub NextNumberAndDeleteWhileReading()
-        Using cnn = Open()
-            Dim intId = AddTitle(cnn, "Deleted", 900)
-            Assert.Equal("901", Common.GetNextCollectionNumber(cnn))
-            File.WriteAllText(Common.GetDatabasePath() & "Covers/tmbDeleted.jpg", "")
-            Dim cmd = cnn.CreateCommand()
-            cmd.CommandText = "SELECT intId FROM tblTitles WHERE intCollectionNumber = 900"
-            Dim r = cmd.ExecuteReader()
-            While r.Read()
-                Common.DeleteTitle(r.GetInt32(0))
-            End While
-            r.Close()
-            Assert.Null(Sql(cnn, "SELECT intId FROM tblTitles WHERE intId = " & intId))
-            Assert.False(File.Exists(Common.GetDatabasePath() & "Covers/tmbDeleted.jpg"))
-        End Using
+        Dim cnn = Open()
+        Dim intId = AddTitle(cnn, "Deleted", 900)
+        Assert.Equal("901", Common.GetNextCollectionNumber(cnn))
+        File.WriteAllText(Common.GetDatabasePath() & "Covers/tmbDeleted.jpg", "")
+        Dim cmd = cnn.CreateCommand()
+        cmd.CommandText = "SELECT intId FROM tblTitles WHERE intCollectionNumber = 900"
+        Dim r = cmd.ExecuteReader()
+        While r.Read()
+            Common.DeleteTitle(r.GetInt32(0))
+        End While
+        r.Close()
+        Assert.Null(Sql(cnn, "SELECT intId FROM tblTitles WHERE intId = " & intId))
+        Assert.False(File.Exists(Common.GetDatabasePath() & "Covers/tmbDeleted.jpg"))
+        cnn.Close()
     End Sub
 
     ' The upgrade's Jet DDL: DROP/ADD COLUMN (a new Yes/No is No on old rows), DROP and CREATE TABLE.
     <Fact> Public Sub UpgradeDdl()
         Dim strCopy = Installed.Setup() & "upgrade.mdb"
         File.Copy(Installed.Dir & "belnebex.mdb", strCopy, True)
-        Using cnn As New OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & strCopy & ";")
-            cnn.Open()
-            Sql(cnn, "ALTER TABLE tblTitleSeries DROP COLUMN bitExcludeHolder")
-            Sql(cnn, "INSERT INTO tblTitleSeries (intTitle, intTitleSerie) VALUES (1, 2)")
-            Sql(cnn, "ALTER TABLE tblTitleSeries ADD COLUMN bitExcludeHolder YESNO")
-            Sql(cnn, "DROP TABLE tblStartMenu")
-            Sql(cnn, "CREATE TABLE tblStartMenu (intTitle NUMBER, nvcGuid TEXT(255), intPosition NUMBER)")
-            Sql(cnn, "CREATE TABLE tblLoaners2 (intID COUNTER CONSTRAINT PrimaryKey PRIMARY KEY, ntxNote MEMO)")
-            Sql(cnn, "INSERT INTO tblLoaners2 (ntxNote) VALUES ('007')")
-            Assert.Equal(False, Sql(cnn, "SELECT bitExcludeHolder FROM tblTitleSeries WHERE intTitle = 1"))
-            Assert.Equal("007", Sql(cnn, "SELECT ntxNote FROM tblLoaners2 WHERE intID = 1"))
-        End Using
+        Dim cnn As New OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & strCopy & ";")
+        cnn.Open()
+        Sql(cnn, "ALTER TABLE tblTitleSeries DROP COLUMN bitExcludeHolder")
+        Sql(cnn, "INSERT INTO tblTitleSeries (intTitle, intTitleSerie) VALUES (1, 2)")
+        Sql(cnn, "ALTER TABLE tblTitleSeries ADD COLUMN bitExcludeHolder YESNO")
+        Sql(cnn, "DROP TABLE tblStartMenu")
+        Sql(cnn, "CREATE TABLE tblStartMenu (intTitle NUMBER, nvcGuid TEXT(255), intPosition NUMBER)")
+        Sql(cnn, "CREATE TABLE tblLoaners2 (intID COUNTER CONSTRAINT PrimaryKey PRIMARY KEY, ntxNote MEMO)")
+        Sql(cnn, "INSERT INTO tblLoaners2 (ntxNote) VALUES ('007')")
+        Assert.Equal(False, Sql(cnn, "SELECT bitExcludeHolder FROM tblTitleSeries WHERE intTitle = 1"))
+        Assert.Equal("007", Sql(cnn, "SELECT ntxNote FROM tblLoaners2 WHERE intID = 1"))
+        cnn.Close()
     End Sub
 End Class

@@ -20,8 +20,13 @@ Public Class Site
         Dim cfg As String = Path.Combine(Root, "site", "web.config")
         File.WriteAllText(cfg, File.ReadAllText(cfg).Replace("key=""password"" value=""""", "key=""password"" value=""pw"""))
         Assert.Equal(0, Serve(""))
+        Login()
+    End Sub
+
+    ''' <summary>Logs the session in (again: a web.config change restarts the application and its sessions).</summary>
+    Public Sub Login()
         Dim p As String = User.Get("default.aspx")
-        User.Post(p, "reload_button", "password", "pw")
+        If User.LastUrl.EndsWith("password.aspx") Then User.Post(p, "reload_button", "password", "pw")
     End Sub
 
     Public Function Serve(ByVal arg As String) As Integer
@@ -54,7 +59,7 @@ Public Class Session
     Public LastUrl As String
 
     Public Function [Get](ByVal url As String) As String
-        Return Send(url, Nothing)
+        Return Send("http://127.0.0.1:8190/" & url, Nothing)
     End Function
 
     Public Function Post(ByVal page As String, ByVal target As String, ParamArray values As String()) As String
@@ -76,12 +81,14 @@ Public Class Session
     End Function
 
     Private Function Send(ByVal url As String, ByVal body As String) As String
-        If Not url.StartsWith("http") Then url = New Uri(New Uri(If(LastUrl, "http://127.0.0.1:8190/")), WebUtility.HtmlDecode(url)).ToString()
+        If Not url.StartsWith("http") Then url = New Uri(New Uri(LastUrl), WebUtility.HtmlDecode(url)).ToString()
         Dim r As HttpWebRequest = CType(WebRequest.Create(url), HttpWebRequest)
         r.Proxy = Nothing : r.CookieContainer = Cookies
         If body IsNot Nothing Then
             r.Method = "POST" : r.ContentType = "application/x-www-form-urlencoded"
-            Using w As New StreamWriter(r.GetRequestStream()) : w.Write(body) : End Using
+            Using w As New StreamWriter(r.GetRequestStream())
+                w.Write(body)
+            End Using
         End If
         Using resp As HttpWebResponse = CType(r.GetResponse(), HttpWebResponse), rd As New StreamReader(resp.GetResponseStream())
             LastUrl = resp.ResponseUri.ToString()

@@ -3,7 +3,7 @@ Imports Microsoft.Win32
 ''' <summary>
 ''' Example setup host, run as: SetupHost.exe InstallDir/ [--uninstall] [/Name=Value ...]
 ''' It does the Windows Installer's part of the setup and no more: creates belnebex.mdb (with Covers\ and
-''' Photos\) from the schema belnebex.sql in the install folder, writes HKLM Software\BelneBex\InstallPath,
+''' Photos\) from the schema Database\belnebex.sql in the install folder, writes HKLM Software\BelneBex\InstallPath,
 ''' then runs the project's Installer (Install and Commit, or Uninstall) with the parameters the setup
 ''' passes it. /Name=Value overrides a parameter (defaults: AllUsers=0, StartPageMenu=1, Donation=0).
 ''' Where the registry lacks what Windows (Media Center) would hold, it is seeded first: the machine
@@ -43,7 +43,7 @@ Module SetupHost
     End Function
 
     ''' <summary>
-    ''' belnebex.mdb from the Jet statements of belnebex.sql, through the installer's Jet stand-in; an existing database is kept.
+    ''' belnebex.mdb from the Jet statements of Database\belnebex.sql, through the installer's Jet stand-in; an existing database is kept.
     ''' </summary>
     Private Sub CreateDatabase(ByVal strTargetDir As String, ByVal objInstaller As Object)
         Directory.CreateDirectory(strTargetDir & "Covers")
@@ -53,7 +53,7 @@ Module SetupHost
         Dim objConnection As Object = Activator.CreateInstance(objInstaller.GetType().Assembly.GetType("System.Data.OleDb.OleDbConnection"), _
             "Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & strTargetDir & "belnebex.mdb;")
         objConnection.Open()
-        For Each strLine As String In File.ReadAllLines(strTargetDir & "belnebex.sql")
+        For Each strLine As String In File.ReadAllLines(Path.Combine(strTargetDir, "Database", "belnebex.sql"))
             If strLine.Trim() <> "" And Not strLine.StartsWith("--") Then
                 Dim objCommand As Object = objConnection.CreateCommand()
                 objCommand.CommandText = strLine.TrimEnd().TrimEnd(";"c)

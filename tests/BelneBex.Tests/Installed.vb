@@ -1,0 +1,81 @@
+Imports System.Data.OleDb
+Imports System.Net
+Imports System.Reflection
+
+' The windows share one database and one registry: the tests run one after the other.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+' An install of its own for this test run, made as the start script makes it: the build's install folder copied,
+' SetupHost run on it (database, registry), and the web stand-in on a free port, reached through the proxy setting.
+Friend Module Installed
+    Friend ReadOnly Root As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../.."))
+    Friend ReadOnly Temp As String = Path.Combine(Path.GetTempPath(), "belnebex-tests-" & Process.GetCurrentProcess().Id) & "/"
+    Friend ReadOnly Dir As String = Temp & "BelneBex/"
+    ' exceptions that reached the message loop of a window under test
+    Friend ReadOnly Errors As New List(Of Exception)
+    Private bolDone As Boolean
+
+    Friend Function Setup() As String
+        SyncLock Errors
+            If bolDone Then Return Dir
+            bolDone = True
+            ' HKLM follows MONO_REGISTRY_PATH when first used; HKCU lives under HOME, which Mono reads once at start,
+            ' so its folder is set in Mono's registry directly (the child SetupHost gets the same through HOME).
+            Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", Temp & "registry")
+            Environment.SetEnvironmentVariable("HOME", Temp)
+            Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Temp & "config")
+            GetType(Object).Assembly.GetType("Microsoft.Win32.KeyHandler").GetField("user_store", BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, Temp & ".mono/registry")
+            For Each strFolder In {"Modules", "Localization", "ListViews", "Images", "Database"}
+                For Each strFile In Directory.GetFiles(Root & "/out/BelneBex/" & strFolder, "*", SearchOption.AllDirectories)
+                    Dim strTarget = Dir & strFile.Substring(Root.Length + "/out/BelneBex/".Length)
+                    Directory.CreateDirectory(Path.GetDirectoryName(strTarget))
+                    File.Copy(strFile, strTarget)
+                Next
+            Next
+            File.Copy(Root & "/out/BelneBex/belnebex.mcl", Dir & "belnebex.mcl")
+            Directory.CreateDirectory(Dir & "Temp")
+            Dim p As New ProcessStartInfo("mono", """" & Root & "/002_belnebexdeployment/src/SetupHost/bin/SetupHost.exe"" """ & Dir & """") With {.UseShellExecute = False, .RedirectStandardError = True}
+            Using c = Process.Start(p)
+                Dim strError = c.StandardError.ReadToEnd()
+                c.WaitForExit()
+                Assert.True(c.ExitCode = 0, strError)
+            End Using
+            StartWebStandIn()
+            Application.SetUnhandledExceptionMode(UnhandledExceptionMode.CatchException)
+            AddHandler Application.ThreadException, Sub(s, e) Errors.Add(e.Exception)
+        End SyncLock
+        Return Dir
+    End Function
+
+    Private Sub StartWebStandIn()
+        Dim l As New Sockets.TcpListener(IPAddress.Loopback, 0)
+        l.Start()
+        Dim intPort = CType(l.LocalEndpoint, IPEndPoint).Port
+        l.Stop()
+        Dim t As New Threading.Thread(Sub() WebStandIn.WebStandIn.Main({intPort.ToString(), Root & "/stubs/WebStandIn/data.xml"})) With {.IsBackground = True}
+        t.Start()
+        WebRequest.DefaultWebProxy = New WebProxy("http://127.0.0.1:" & intPort & "/")
+        ' as belnebex.exe.config: the providers leave their responses open
+        ServicePointManager.DefaultConnectionLimit = 100
+        For i = 1 To 50
+            Try
+                Using New Sockets.TcpClient("127.0.0.1", intPort)
+                End Using
+                Exit For
+            Catch ex As Sockets.SocketException
+                Threading.Thread.Sleep(100)
+            End Try
+        Next
+    End Sub
+
+    ' The first column of the first row a query gives (Nothing for none), on the database the program uses.
+    Friend Function Scalar(ByVal strSql As String) As Object
+        Dim cnn As New OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & BelneBex.Common.GetDatabasePath() & "belnebex.mdb;")
+        cnn.Open()
+        Dim cmd = cnn.CreateCommand()
+        cmd.CommandText = strSql
+        Dim o = cmd.ExecuteScalar()
+        cnn.Close()
+        Return If(TypeOf o Is DBNull, Nothing, o)
+    End Function
+End Module

@@ -1,0 +1,126 @@
+' One test per page job, through the site as serve.sh serves it (copy of the site, password "pw").
+Public Class PageTests
+    Implements IClassFixture(Of Site)
+    Private ReadOnly S As Site
+    Private ReadOnly U As Session
+
+    Public Sub New(ByVal site As Site)
+        S = site
+        U = site.User
+    End Sub
+
+    Private Function Popup(ByVal id As String, ByVal button As String) As String
+        Dim p As String = U.Get("program_info_popup.aspx?guid=" & id)
+        Return If(button = "", p, U.Post(p, "program_info1$" & button))
+    End Function
+
+    <Fact> Sub Password_RefusesWrongAndAcceptsRight()
+        Dim b As New Session()
+        Dim p As String = b.Get("epg_grid.aspx")
+        Assert.EndsWith("/password.aspx", b.LastUrl)
+        p = b.Post(p, "reload_button", "password", "nope")
+        Assert.Contains("Incorrect Password", p)
+        p = b.Post(p, "reload_button", "password", "pw")
+        Assert.Contains("Recently recorded", p)
+    End Sub
+
+    <Fact> Sub Home_ShowsRecordingsAndConflictIcon()
+        Popup(Site.Entry(2, 1, 6), "button_record")
+        Assert.Contains("Didn't schedule due to conflict", Popup(Site.Entry(4, 1, 6), "button_record"))
+        Dim p As String = U.Get("default.aspx")
+        Assert.Contains("Harbor Lights: ""Fog Warning""", p)
+        Assert.Matches("Coming up.*warning_single.gif.*Morning News", p)
+    End Sub
+
+    <Fact> Sub Grid_PagesThroughTimeWithGenreColours()
+        Dim p As String = U.Get("epg_grid.aspx")
+        Assert.Equal(7, Regex.Matches(p, "class=""grid_channel""").Count)
+        Assert.Contains("grid_kids", p)
+        Dim first As Func(Of String, Date) = Function(x) CDate(Regex.Match(x, "colspan=""6"" class=""search_header"">([^<]*)<").Groups(1).Value)
+        Assert.Equal(90.0, (first(U.Post(p, "time_forward")).Subtract(first(p)).TotalMinutes + 1440) Mod 1440)
+    End Sub
+
+    <Fact> Sub Channel_ListsTheWeekWithNeighbours()
+        Dim p As String = U.Get("epg_channel.aspx?id=4")
+        Assert.Contains("4 - KFOR Four (NBC)", p)
+        Assert.Contains("epg_channel.aspx?id=2", p)
+        Assert.Contains("epg_channel.aspx?id=5", p)
+        Assert.Contains("getInfo(&#39;" & Site.Entry(4, 1, 20) & "&#39;,false)", p)
+    End Sub
+
+    <Fact> Sub ProgramDetails_RecordOnceSeriesAndCancel()
+        Dim id As String = Site.Entry(9, 2, 9)
+        Assert.Contains("recordsingle.gif", Popup(id, "button_record"))
+        Dim p As String = Popup(id, "button_dont_record")
+        Assert.Contains("program_info1$button_record&", p)
+        Assert.Contains("recordseries.gif", Popup(Site.Entry(2, 2, 8), "button_record_series"))
+        Assert.DoesNotContain("recordseries", Popup(Site.Entry(2, 2, 8), "button_cancel_series"))
+    End Sub
+
+    <Fact> Sub About_ShowsVersionGuideDatesAndRegion()
+        Dim p As String = U.Get("about.aspx")
+        Assert.Contains("3.0.15", p)
+        Assert.Contains(">" & Date.Today.AddDays(7).ToShortDateString() & "<", p)
+        Assert.Contains("United States (US)", p)
+    End Sub
+
+    <Fact> Sub Calendar_HandsTheDayToTheField()
+        Assert.Contains("window.parent.setField(&#39;f1&#39;,&#39;3/1/2027", U.Get("dropin_calendar.aspx?selected_date=3/5/2027&field_id=f1"))
+    End Sub
+
+    <Fact> Sub Recordings_ListsAndRemovesAll()
+        Popup(Site.Entry(11, 2, 0), "button_record")
+        Assert.Contains("Harbor Lights", U.Get("recordings.aspx"))
+        Assert.Contains("Summer Road", U.Get("recordings.aspx?scheduled=1"))
+        Dim p As String = U.Get("recordings.aspx?scheduled=1&remove_all=1")
+        Assert.DoesNotContain("getInfo", p)
+        Assert.Contains("Harbor Lights", U.Get("recordings.aspx"))
+    End Sub
+
+    <Fact> Sub RequestAdd_SchedulesManualRecording()
+        Dim p As String = U.Get("request_add.aspx")
+        U.Post(p, "Add_request1$save_button", "Add_request1$recording_title", "Garden Time", "Add_request1$channel_list", "7",
+               "Add_request1$record_date", Date.Today.AddDays(4).ToShortDateString(), "Add_request1$starttime_hour", "9", "Add_request1$starttime_minute", "00",
+               "Add_request1$endtime_hour", "10", "Add_request1$endtime_minute", "00", "Add_request1$frequency_list", "0")
+        Assert.Contains("Garden Time", U.Get("recordings.aspx?scheduled=1"))
+    End Sub
+
+    <Fact> Sub RequestEdit_SavesPadding()
+        Dim p As String = Popup(Site.Entry(5, 3, 6), "button_record")
+        Dim edit As String = Regex.Match(p, "request_edit.aspx\?req_id=\d+").Value
+        p = U.Post(U.Get(edit), "edit_request1$save_button", "edit_request1$post_padding_list", "10")
+        Assert.Matches("<option selected=""selected"" value=""10"">", U.Get(edit))
+    End Sub
+
+    <Fact> Sub Search_FindsByKeywordAndCategory()
+        Assert.Contains("Fog Warning", U.Get("epg_search.aspx?keyword=Harbor%20Lights"))
+        Dim p As String = U.Post(U.Get("epg_search.aspx"), "category_panel_button")
+        p = U.Post(U.Post(p, "category_list$ctl00$ctl00"), "subcategory_list$ctl00$ctl00")
+        Assert.Contains("Summer Road", p)
+        Assert.Matches("found_count"">[1-9]\d* shows found", p)
+    End Sub
+
+    <Fact> Sub Media_BrowsesSubFolderAndDownloads()
+        Dim p As String = U.Post(U.Get("media.aspx"), "folder_list$ctl00$ctl00")
+        Assert.Contains(">Holiday</a>", p)
+        Assert.Equal("sample holiday video" & vbLf, U.Post(p, "item_list$ctl00$ctl00"))
+    End Sub
+
+    <Fact> Sub Settings_SavesWebConfigAndSiteGoesOn()
+        Dim p As String = U.Get("settings.aspx")
+        U.Post(p, "save_button", "use_password", "on", "password", "pw", "homepage_rows", "2", "color_grid", "on")
+        Assert.Contains("key=""homepage_rows"" value=""2""", File.ReadAllText(Path.Combine(S.Root, "site", "web.config")))
+        S.Login()
+        Assert.Contains("3.0.15", U.Get("about.aspx"))
+    End Sub
+
+    <Fact> Sub Mobile_RecordsAndCancels()
+        Assert.Contains("mobile_program_info_popup.aspx?guid=", U.Get("mobile/"))
+        Dim url As String = "mobile/mobile_program_info_popup.aspx?guid=" & Site.Entry(7, 3, 10)
+        U.Post(U.Get(url), "program_info1$button_record")
+        Dim p As String = U.Get(url)
+        Assert.Contains("recordsingle.gif", p)
+        U.Post(p, "program_info1$button_dont_record")
+        Assert.DoesNotContain("recordsingle.gif", U.Get(url))
+    End Sub
+End Class
