@@ -21,6 +21,8 @@ webstandin() {
 setup() {
     # the Windows Installer's part: database, registry, then the project's Installer class
     mono "$ROOT/002_belnebexdeployment/src/SetupHost/bin/SetupHost.exe" "$INSTALL/" "$@"
+    # the installer removes an old belnebex.exe.config (after importing its settings): lay the program's own again
+    cp "$ROOT/006_BelneBex/src/app.config" "$INSTALL/belnebex.exe.config"
 }
 
 mediacenter() {
