@@ -261,7 +261,7 @@ Partial Public Class AddMovie
             ' Reset before the thread starts, so the polling loop below cannot end at once on a
             ' flag left over from a previous download.
             dprDataProvider.ProcessCompleted = False
-            dprDataProvider.TemporaryStorage = GetInstallPath() & "Temp\"
+            dprDataProvider.TemporaryStorage = GetInstallPath() & "Temp" & Path.DirectorySeparatorChar
 
             ' The range 0–100 matches ProcessCompletePercentage.
             StatusBar.progressBar.Minimum = 0

@@ -137,7 +137,7 @@ Partial Public Class AddMovie
             objReturnData = New XmlDocument
 
             ' Retrieve the person information
-            objReturnData = objData.RetrievePerson(Me.strDirectorIdentifier)
+            If Not objData Is Nothing Then objReturnData = objData.RetrievePerson(Me.strDirectorIdentifier)
 
             Dim strPhotoGuid As String
             Dim sngPhotoHeight As Integer
@@ -195,12 +195,12 @@ Partial Public Class AddMovie
             End If
 
             ' Called whether or not RetrievePerson returned data.
-            objData.ReleasePerson(Me.strDirectorIdentifier)
+            If Not objData Is Nothing Then objData.ReleasePerson(Me.strDirectorIdentifier)
 
             objQueryData = oleConn.CreateCommand
 
             ' Add this director to the table
-            objQueryData.CommandText = "INSERT INTO tblDirectors (nvcName, nvcImage, intImageWidth, intImageHeight, ntxBiography, nvcDataProvider, nvcDataProviderId) VALUES ('" & Common.SecureSQL(Me.strDirectorName) & "', '" & Common.SecureSQL(strPhotoGuid) & "', " & sngPhotoWidth & ", " & sngPhotoHeight & ",'" & Common.SecureSQL(strBio) & "', '" & Common.SecureSQL(objData.ProviderName) & "', '" & Common.SecureSQL(Me.strDirectorIdentifier) & "')"
+            objQueryData.CommandText = "INSERT INTO tblDirectors (nvcName, nvcImage, intImageWidth, intImageHeight, ntxBiography, nvcDataProvider, nvcDataProviderId) VALUES ('" & Common.SecureSQL(Me.strDirectorName) & "', '" & Common.SecureSQL(strPhotoGuid) & "', " & sngPhotoWidth & ", " & sngPhotoHeight & ",'" & Common.SecureSQL(strBio) & "', '" & Common.SecureSQL(Me.strDataProviderName) & "', '" & Common.SecureSQL(Me.strDirectorIdentifier) & "')"
             objQueryData.ExecuteNonQuery()
 
             objQueryData = oleConn.CreateCommand

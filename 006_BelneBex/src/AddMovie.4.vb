@@ -89,7 +89,7 @@ Partial Public Class AddMovie
                               " VALUES ('" & SecureSQL(strDirectorName) & "', '" & SecureSQL(strSQLDirectorBiographyImage) & "', " & _
                               intDirectorBiographyImageWidth & ", " & _
                               intDirectorBiographyImageHeight & "," & _
-                              "'" & SecureSQL(strSQLDirectorBiography) & "', '" & SecureSQL(objDataProvider.ProviderName) & "', '" & SecureSQL(strDirectorIdentifier) & "')"
+                              "'" & SecureSQL(strSQLDirectorBiography) & "', '" & SecureSQL(strDataProviderName) & "', '" & SecureSQL(strDirectorIdentifier) & "')"
             objCmd.ExecuteNonQuery()
 
             objCmd = objOleDbConnection.CreateCommand()

@@ -36,7 +36,7 @@ Partial Public Class Collection
 
             ' The provider stores its downloaded files under the install folder's Temp directory.
             ' The headshot and cover Location paths are read later and point there.
-            objDataProvider.TemporaryStorage = GetInstallPath() & "Temp\"
+            objDataProvider.TemporaryStorage = GetInstallPath() & "Temp" & IO.Path.DirectorySeparatorChar
 
             Dim thrLoadData As New System.Threading.Thread(AddressOf objDataLoader.Start)
             thrLoadData.Start()
@@ -202,7 +202,7 @@ Partial Public Class Collection
                                         'Add people images as well
                                         Dim strImageKey As String = System.Guid.NewGuid.ToString()
                                         strImage = strImageKey
-                                        imgHeadshot.Save(GetDatabasePath() & "Photos\" & strImage & ".jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
+                                        imgHeadshot.Save(GetDatabasePath() & "Photos" & IO.Path.DirectorySeparatorChar & strImage & ".jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
                                         intImageWidth = imgHeadshot.Width
                                         intImageHeight = imgHeadshot.Height
                                         imgHeadshot.Dispose()
@@ -390,10 +390,8 @@ Partial Public Class Collection
                             For Each xmlActor As XmlNode In xmlActors
 
                                 Dim strActor As String = GetNodeAttribute(xmlActor, "Name", "")
-                                ' Every actor node needs a Character child. Without one, the
-                                ' exception jumps to the outer Catch, and the remaining actors are
-                                ' not added.
-                                Dim strCharacter As String = xmlActor.SelectSingleNode("Character").InnerText
+                                ' An actor node without a Character child gets an empty character.
+                                Dim strCharacter As String = If(xmlActor.SelectSingleNode("Character") Is Nothing, "", xmlActor.SelectSingleNode("Character").InnerText)
 
                                 cmdAddTitle = cnnAddTitle.CreateCommand()
                                 cmdAddTitle.CommandText = "SELECT intID FROM tblActors WHERE nvcName = '" & SecureSQL(strActor) & "'"
@@ -439,7 +437,7 @@ Partial Public Class Collection
                                             'Add people images as well
                                             Dim strImageKey As String = System.Guid.NewGuid.ToString()
                                             strImage = strImageKey
-                                            imgHeadshot.Save(GetDatabasePath() & "Photos\" & strImage & ".jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
+                                            imgHeadshot.Save(GetDatabasePath() & "Photos" & IO.Path.DirectorySeparatorChar & strImage & ".jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
                                             intImageWidth = imgHeadshot.Width
                                             intImageHeight = imgHeadshot.Height
 

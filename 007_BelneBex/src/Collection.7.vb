@@ -39,7 +39,7 @@ Partial Public Class Collection
         ' provider cannot return.
         If Not objDataProvider Is Nothing Then
             ' Tell the Data Provider where the temporary storage folder is
-            objDataProvider.TemporaryStorage = GetInstallPath() & "Temp\"
+            objDataProvider.TemporaryStorage = GetInstallPath() & "Temp" & IO.Path.DirectorySeparatorChar
 
             ' Construct xml document instance
             Dim xmlTitleDocument As New XmlDocument

@@ -28,7 +28,7 @@ Partial Public Class Collection
             objDataProvider.ProcessCompleted = False
 
             ' Set before the loader thread starts, so that thread sees this folder.
-            objDataProvider.TemporaryStorage = GetInstallPath() & "Temp\"
+            objDataProvider.TemporaryStorage = GetInstallPath() & "Temp" & IO.Path.DirectorySeparatorChar
 
             Dim thdThread As New System.Threading.Thread(AddressOf objArguments.Start)
             thdThread.Start()
@@ -201,7 +201,7 @@ Partial Public Class Collection
                                     strFileName = guidFileName.ToString
                                     strDirectorImage = strFileName
 
-                                    imgDirectorPhoto.Save(GetDatabasePath() & "Photos\" & strDirectorImage & ".jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
+                                    imgDirectorPhoto.Save(GetDatabasePath() & "Photos" & IO.Path.DirectorySeparatorChar & strDirectorImage & ".jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
 
                                     intDirectorWidth = imgDirectorPhoto.Width
                                     intDirectorHeight = imgDirectorPhoto.Height
@@ -378,7 +378,7 @@ Partial Public Class Collection
                         For Each xmnActor In xmnlActors
                             strActorName = GetNodeAttribute(xmnActor, "Name", "")
 
-                            strActorCharacter = xmnActor.SelectSingleNode("Character").InnerText
+                            strActorCharacter = If(xmnActor.SelectSingleNode("Character") Is Nothing, "", xmnActor.SelectSingleNode("Character").InnerText)
 
                             cmdCommand = cnnDatabase.CreateCommand
                             cmdCommand.CommandText = "SELECT intID FROM tblActors WHERE nvcName = '" & SecureSQL(strActorName) & "'"
@@ -422,7 +422,7 @@ Partial Public Class Collection
                                         strFileName = guidFileName.ToString
                                         strActorImage = strFileName
 
-                                        imgActorPhoto.Save(GetDatabasePath() & "Photos\" & strActorImage & ".jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
+                                        imgActorPhoto.Save(GetDatabasePath() & "Photos" & IO.Path.DirectorySeparatorChar & strActorImage & ".jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
 
                                         intActorWidth = imgActorPhoto.Width
                                         intActorHeight = imgActorPhoto.Height

@@ -363,7 +363,7 @@ Public Class Common
         Dim strFilenameOnline As String = "onl" & strGuid & ".jpg"
         Dim strFilenameOut As String = "out" & strGuid & ".jpg"
 
-        imgImage.Save(GetDatabasePath() & "Covers\" & strFilenameCover, System.Drawing.Imaging.ImageFormat.Jpeg)
+        imgImage.Save(GetDatabasePath() & "Covers" & Path.DirectorySeparatorChar & strFilenameCover, System.Drawing.Imaging.ImageFormat.Jpeg)
 
         Dim intThumbWidth As Integer = 1
         Dim intThumbHeight As Integer = 1
@@ -384,7 +384,7 @@ Public Class Common
         grlThumb = Graphics.FromImage(bmpThumb)
         grlThumb.InterpolationMode = InterpolationMode.HighQualityBicubic
         grlThumb.DrawImage(imgImage, 0, 0, intThumbWidth, intThumbHeight)
-        bmpThumb.Save(GetDatabasePath() & "Covers\" & strFilenameThumb, ImageFormat.Jpeg)
+        bmpThumb.Save(GetDatabasePath() & "Covers" & Path.DirectorySeparatorChar & strFilenameThumb, ImageFormat.Jpeg)
 
         bmpThumb.Dispose()
 
@@ -395,8 +395,8 @@ Public Class Common
         grlOnline = Graphics.FromImage(bmpOnline)
         grlOnline.InterpolationMode = InterpolationMode.HighQualityBicubic
         grlOnline.DrawImage(imgImage, 0, 0, intThumbWidth, intThumbHeight)
-        grlOnline.DrawImage(Image.FromFile(GetInstallPath() & "Images\Online.png"), intThumbWidth - 56, 0, 56, 56)
-        bmpOnline.Save(GetDatabasePath() & "Covers\" & strFilenameOnline, ImageFormat.Jpeg)
+        grlOnline.DrawImage(Image.FromFile(GetInstallPath() & "Images" & Path.DirectorySeparatorChar & "Online.png"), intThumbWidth - 56, 0, 56, 56)
+        bmpOnline.Save(GetDatabasePath() & "Covers" & Path.DirectorySeparatorChar & strFilenameOnline, ImageFormat.Jpeg)
 
         bmpOnline.Dispose()
 
@@ -407,8 +407,8 @@ Public Class Common
         grlSeriesBoxSet = Graphics.FromImage(bmpSeriesBoxSet)
         grlSeriesBoxSet.InterpolationMode = InterpolationMode.HighQualityBicubic
         grlSeriesBoxSet.DrawImage(imgImage, 0, 0, intThumbWidth, intThumbHeight)
-        grlSeriesBoxSet.DrawImage(Image.FromFile(GetInstallPath() & "Images\SeriesBoxSet.png"), intThumbWidth - 56, 0, 56, 56)
-        bmpSeriesBoxSet.Save(GetDatabasePath() & "Covers\" & strFilenameSeriesBoxSet, ImageFormat.Jpeg)
+        grlSeriesBoxSet.DrawImage(Image.FromFile(GetInstallPath() & "Images" & Path.DirectorySeparatorChar & "SeriesBoxSet.png"), intThumbWidth - 56, 0, 56, 56)
+        bmpSeriesBoxSet.Save(GetDatabasePath() & "Covers" & Path.DirectorySeparatorChar & strFilenameSeriesBoxSet, ImageFormat.Jpeg)
 
         bmpSeriesBoxSet.Dispose()
 
@@ -419,8 +419,8 @@ Public Class Common
         grlOut = Graphics.FromImage(bmpOut)
         grlOut.InterpolationMode = InterpolationMode.HighQualityBicubic
         grlOut.DrawImage(imgImage, 0, 0, intThumbWidth, intThumbHeight)
-        grlOut.DrawImage(Image.FromFile(GetInstallPath() & "Images\Out.png"), intThumbWidth - 56, 0, 56, 56)
-        bmpOut.Save(GetDatabasePath() & "Covers\" & strFilenameOut, ImageFormat.Jpeg)
+        grlOut.DrawImage(Image.FromFile(GetInstallPath() & "Images" & Path.DirectorySeparatorChar & "Out.png"), intThumbWidth - 56, 0, 56, 56)
+        bmpOut.Save(GetDatabasePath() & "Covers" & Path.DirectorySeparatorChar & strFilenameOut, ImageFormat.Jpeg)
 
         bmpOut.Dispose()
     End Sub
@@ -734,7 +734,7 @@ Public Class Common
                             Dim idName As Guid = Guid.NewGuid
                             Dim strGuid As String = idName.ToString
 
-                            imgCover.Save(Common.GetDatabasePath & "Photos\" & strGuid & ".jpg", ImageFormat.Jpeg)
+                            imgCover.Save(Common.GetDatabasePath & "Photos" & Path.DirectorySeparatorChar & strGuid & ".jpg", ImageFormat.Jpeg)
                             actItem.ImageFile = strGuid
                             actItem.ImageWidth = imgCover.Width
                             actItem.ImageHeight = imgCover.Height

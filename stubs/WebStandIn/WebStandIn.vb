@@ -496,7 +496,7 @@ Public Module WebStandIn
                 SyncLock Sent
                     Sent(param("client_id")) = items
                 End SyncLock
-                result = If(items.Tables.Contains("schedules"), items.Tables("schedules").Rows.Count, 0).ToString()
+                result = ""   ' the web guide takes any answer but an empty one for an error
             Case "GetScheduleItems"
                 result = TopList(Nothing)
             Case "GetScheduleItemsByRegion"

@@ -29,10 +29,10 @@ Friend Module Installed
                 For Each strFile In Directory.GetFiles(Root & "/out/BelneBex/" & strFolder, "*", SearchOption.AllDirectories)
                     Dim strTarget = Dir & strFile.Substring(Root.Length + "/out/BelneBex/".Length)
                     Directory.CreateDirectory(Path.GetDirectoryName(strTarget))
-                    File.Copy(strFile, strTarget)
+                    IO.File.Copy(strFile, strTarget)
                 Next
             Next
-            File.Copy(Root & "/out/BelneBex/belnebex.mcl", Dir & "belnebex.mcl")
+            IO.File.Copy(Root & "/out/BelneBex/belnebex.mcl", Dir & "belnebex.mcl")
             Directory.CreateDirectory(Dir & "Temp")
             Dim p As New ProcessStartInfo("mono", """" & Root & "/002_belnebexdeployment/src/SetupHost/bin/SetupHost.exe"" """ & Dir & """") With {.UseShellExecute = False, .RedirectStandardError = True}
             Using c = Process.Start(p)
@@ -41,6 +41,8 @@ Friend Module Installed
                 Assert.True(c.ExitCode = 0, strError)
             End Using
             StartWebStandIn()
+            ' the culture the start script gives the program: English with day/month dates, as Allocine writes them
+            Globalization.CultureInfo.DefaultThreadCurrentCulture = New Globalization.CultureInfo("en-GB")
             Application.SetUnhandledExceptionMode(UnhandledExceptionMode.CatchException)
             AddHandler Application.ThreadException, Sub(s, e) Errors.Add(e.Exception)
         End SyncLock

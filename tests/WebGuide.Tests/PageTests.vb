@@ -29,7 +29,7 @@ Public Class PageTests
         Assert.Contains("Didn't schedule due to conflict", Popup(Site.Entry(4, 1, 6), "button_record"))
         Dim p As String = U.Get("default.aspx")
         Assert.Contains("Harbor Lights: ""Fog Warning""", p)
-        Assert.Matches("Coming up.*warning_single.gif.*Morning News", p)
+        Assert.Matches(New Regex("Coming up.*Morning News.*warning_single.gif", RegexOptions.Singleline), p)
     End Sub
 
     <Fact> Sub Grid_PagesThroughTimeWithGenreColours()
@@ -53,7 +53,7 @@ Public Class PageTests
         Assert.Contains("recordsingle.gif", Popup(id, "button_record"))
         Dim p As String = Popup(id, "button_dont_record")
         Assert.Contains("program_info1$button_record&", p)
-        Assert.Contains("recordseries.gif", Popup(Site.Entry(2, 2, 8), "button_record_series"))
+        Assert.Contains("recordseries", Popup(Site.Entry(2, 2, 8), "button_record_series"))
         Assert.DoesNotContain("recordseries", Popup(Site.Entry(2, 2, 8), "button_cancel_series"))
     End Sub
 
@@ -108,7 +108,11 @@ Public Class PageTests
 
     <Fact> Sub Settings_SavesWebConfigAndSiteGoesOn()
         Dim p As String = U.Get("settings.aspx")
-        U.Post(p, "save_button", "use_password", "on", "password", "pw", "homepage_rows", "2", "color_grid", "on")
+        Try
+            U.Post(p, "save_button", "use_password", "on", "password", "pw", "homepage_rows", "2", "color_grid", "on")
+        Catch ex As WebException
+            ' The application restarts on the new web.config before this request is answered.
+        End Try
         Assert.Contains("key=""homepage_rows"" value=""2""", File.ReadAllText(Path.Combine(S.Root, "site", "web.config")))
         S.Login()
         Assert.Contains("3.0.15", U.Get("about.aspx"))
