@@ -682,10 +682,10 @@ Partial Public Class AddMovie
                 End If
 
                 If Not strTarget = "" Then
-                    strTarget = Mid(OpenCoverFile.FileName, 1, InStrRev(OpenCoverFile.FileName, "\") - 1)
+                    strTarget = Mid(OpenCoverFile.FileName, 1, InStrRev(OpenCoverFile.FileName, Path.DirectorySeparatorChar) - 1)
                 End If
                 If Not strTarget = "" Then
-                    strTarget = Mid(strTarget, InStrRev(strTarget, "\") + 1, Len(strTarget) - InStrRev(strTarget, "\"))
+                    strTarget = Mid(strTarget, InStrRev(strTarget, Path.DirectorySeparatorChar) + 1, Len(strTarget) - InStrRev(strTarget, Path.DirectorySeparatorChar))
                 End If
                 txtSearch.Text = strTarget
             End If

@@ -280,7 +280,7 @@ Partial Public Class AddMovie
                         ' and an empty strCoverGuid.
                         If File.Exists(GetDatabasePath() & "Covers\" & objMovieReader.GetString(8) & ".jpg") Then
                             Try
-                                picCover.Image = Image.FromFile(GetDatabasePath() & "Covers\" & objMovieReader.GetString(8) & ".jpg")
+                                picCover.Image = Image.FromFile(GetDatabasePath() & "Covers" & Path.DirectorySeparatorChar & objMovieReader.GetString(8) & ".jpg")
                                 bolCoverChanged = False
                                 strCoverGuid = objMovieReader.GetString(8)
                             Catch exImage As Exception

@@ -519,10 +519,11 @@ Partial Public Class Collection
 
                     Catch ex As Exception
 
-                        ' An exception here is only logged. Execution then continues to the
-                        ' success path, which releases the title and sets bolFailed to False. Rows
-                        ' inserted before the exception stay in the database.
+                        ' An exception here is logged and marks the job failed. Execution then
+                        ' continues to release the title. Rows inserted before the exception stay
+                        ' in the database.
                         WriteLog(ex.Message & " - " & ex.StackTrace)
+                        bolFailed = True
 
                     End Try
 
@@ -573,7 +574,6 @@ Partial Public Class Collection
             strProcessDescription = LocalizationString(10466)
 
             bolFinished = True
-            bolFailed = False
 
         End Sub
 

@@ -78,7 +78,7 @@ Partial Public Class Collection
             ElseIf strFilterType = "Similarity" Then
                 strFilter = ""
             ElseIf strFilterType = "Serie" Then
-                strCriteria = " AND tblTitles.intId IN (SELECT intTitleSerie FROM tblTitleSerie WHERE intTitle = " & ToSqlIdValue(strFilterValue) & ")"
+                strCriteria = " AND tblTitles.intId IN (SELECT intTitleSerie FROM tblTitleSeries WHERE intTitle = " & ToSqlIdValue(strFilterValue) & ")"
             ElseIf strFilterType = "NotWatched" Then
                 strCriteria = " AND tblTitles.bitWatched = 0"
             ElseIf strFilterType = "OnlineTitles" Then
@@ -89,7 +89,7 @@ Partial Public Class Collection
 
             If strFilter = "" Then
                 If strDatabaseType = "SQLServer" Then
-                    strFilter = "tblTitles.intId As ID, tblTitles.intCollectionNumber As CollectionNumber, tblTitles.nvcLocalTitle As Name, tblTitles.nvcCover As Cover, tblTitles.intCoverWidth As CoverWidth, tblTitles.intCoverHeight As CoverHeight, Online = CASE WHEN ((SELECT COUNT(tblDiscs.intId) FROM tblDiscs WHERE tblDiscs.intTitle = tblTitles.intId) = (SELECT COUNT(tblDiscs.intId) FROM tblDiscs WHERE tblDiscs.intTitle = tblTitles.intId AND (tblDiscs.intLocation = 1 OR tblDiscs.intLocation = 2))) THEN 2 WHEN ((SELECT COUNT(tblDiscs.intId) FROM tblDiscs WHERE tblDiscs.intTitle = tblTitles.intId AND (tblDiscs.intLocation = 1 OR tblDiscs.intLocation = 2)) > 0) THEN 1 ELSE 0 END, tblTitles.intRating As Rating, tblTitles.nvcTagLine As TagLine, tblTitles.intProductionYear As ProductionYear, tblCertifications.nvcName As CertificationName, Serie = CASE WHEN tblTitles.intId IN (SELECT DISTINCT tblTitleSeries.intTitle FROM tblTitleSeries) THEN 1 ELSE 0 END FROM tblTitles, tblCertifications WHERE tblCertifications.intId = tblTitles.intCertification  AND tblCertifications.intSort <= " & Str(intMaxRestriction) & " AND tblTitles.intId NOT IN (SELECT DISTINCT tblTitleSeries.intTitleSerie FROM tblTitleSeries)" & strCriteria & " ORDER BY " & strOrderBy & " " & strOrderDirection
+                    strFilter = "tblTitles.intId As ID, tblTitles.intCollectionNumber As CollectionNumber, tblTitles.nvcLocalTitle As Name, tblTitles.nvcCover As Cover, tblTitles.intCoverWidth As CoverWidth, tblTitles.intCoverHeight As CoverHeight, Online = CASE WHEN ((SELECT COUNT(tblDiscs.intId) FROM tblDiscs WHERE tblDiscs.intTitle = tblTitles.intId) = (SELECT COUNT(tblDiscs.intId) FROM tblDiscs WHERE tblDiscs.intTitle = tblTitles.intId AND (tblDiscs.intLocation = 1 OR tblDiscs.intLocation = 2))) THEN 2 WHEN ((SELECT COUNT(tblDiscs.intId) FROM tblDiscs WHERE tblDiscs.intTitle = tblTitles.intId AND (tblDiscs.intLocation = 1 OR tblDiscs.intLocation = 2)) > 0) THEN 1 ELSE 0 END, tblTitles.intRating As Rating, tblTitles.nvcTagLine As TagLine, tblTitles.intProductionYear As ProductionYear, tblCertifications.nvcName As CertificationName, Serie = CASE WHEN tblTitles.intId IN (SELECT DISTINCT tblTitleSeries.intTitle FROM tblTitleSeries) THEN 1 ELSE 0 END FROM tblTitles, tblCertifications WHERE tblCertifications.intId = tblTitles.intCertification  AND tblCertifications.intSort <= " & Str(intMaxRestriction) & " AND tblTitles.intId NOT IN (SELECT DISTINCT tblTitleSeries.intTitleSerie FROM tblTitleSeries WHERE " & IIf(strFilterType = "Serie", "1 = 0", "1 = 1") & ")" & strCriteria & " ORDER BY " & strOrderBy & " " & strOrderDirection
                 ElseIf strDatabaseType = "Access" Then
 
                     Select Case strOrderBy
@@ -100,7 +100,7 @@ Partial Public Class Collection
                         Case "ProductionYear" : strLocalOrder = "tblTitles.intProductionYear"
                     End Select
 
-                    strFilter = "tblTitles.intId As ID, tblTitles.intCollectionNumber As CollectionNumber, tblTitles.nvcLocalTitle As Name, tblTitles.nvcCover As Cover, tblTitles.intCoverWidth As CoverWidth, tblTitles.intCoverHeight As CoverHeight, IIF(((SELECT COUNT(tblDiscs.intId) FROM tblDiscs WHERE tblDiscs.intTitle = tblTitles.intId) = (SELECT COUNT(tblDiscs.intId) FROM tblDiscs WHERE tblDiscs.intTitle = tblTitles.intId AND (tblDiscs.intLocation = 1 OR tblDiscs.intLocation = 2))), 2, IIF(((SELECT COUNT(tblDiscs.intId) FROM tblDiscs WHERE tblDiscs.intTitle = tblTitles.intId AND (tblDiscs.intLocation = 1 OR tblDiscs.intLocation = 2)) > 0),1,0)) As Online, tblTitles.intRating As Rating, tblTitles.nvcTagLine As TagLine, tblTitles.intProductionYear As ProductionYear, tblCertifications.nvcName As CertificationName, IIF(tblTitles.intId IN (SELECT DISTINCT tblTitleSeries.intTitle FROM tblTitleSeries), 1, 0) As Serie FROM tblTitles, tblCertifications WHERE tblCertifications.intId = tblTitles.intCertification  AND tblCertifications.intSort <= " & Str(intMaxRestriction) & " AND tblTitles.intId NOT IN (SELECT DISTINCT tblTitleSeries.intTitleSerie FROM tblTitleSeries)" & strCriteria & " ORDER BY " & strLocalOrder & " " & strOrderDirection
+                    strFilter = "tblTitles.intId As ID, tblTitles.intCollectionNumber As CollectionNumber, tblTitles.nvcLocalTitle As Name, tblTitles.nvcCover As Cover, tblTitles.intCoverWidth As CoverWidth, tblTitles.intCoverHeight As CoverHeight, IIF(((SELECT COUNT(tblDiscs.intId) FROM tblDiscs WHERE tblDiscs.intTitle = tblTitles.intId) = (SELECT COUNT(tblDiscs.intId) FROM tblDiscs WHERE tblDiscs.intTitle = tblTitles.intId AND (tblDiscs.intLocation = 1 OR tblDiscs.intLocation = 2))), 2, IIF(((SELECT COUNT(tblDiscs.intId) FROM tblDiscs WHERE tblDiscs.intTitle = tblTitles.intId AND (tblDiscs.intLocation = 1 OR tblDiscs.intLocation = 2)) > 0),1,0)) As Online, tblTitles.intRating As Rating, tblTitles.nvcTagLine As TagLine, tblTitles.intProductionYear As ProductionYear, tblCertifications.nvcName As CertificationName, IIF(tblTitles.intId IN (SELECT DISTINCT tblTitleSeries.intTitle FROM tblTitleSeries), 1, 0) As Serie FROM tblTitles, tblCertifications WHERE tblCertifications.intId = tblTitles.intCertification  AND tblCertifications.intSort <= " & Str(intMaxRestriction) & " AND tblTitles.intId NOT IN (SELECT DISTINCT tblTitleSeries.intTitleSerie FROM tblTitleSeries WHERE " & IIf(strFilterType = "Serie", "1 = 0", "1 = 1") & ")" & strCriteria & " ORDER BY " & strLocalOrder & " " & strOrderDirection
                 End If
             End If
 
@@ -204,7 +204,7 @@ Partial Public Class Collection
         Try
 
             Dim xmlConfig As New XmlDocument
-            xmlConfig.Load("D:\DVDColProject-1.55\My DVD Collection Deployment\Application\ListViews\" & strListType & ".xml")
+            xmlConfig.Load(Common.GetInstallPath() & "ListViews\" & strListType & ".xml")
             Dim nodView As XmlNode = xmlConfig.SelectSingleNode("view")
             Dim nodListItemTemplate As XmlNode = nodView.SelectSingleNode("ItemTemplate")
 

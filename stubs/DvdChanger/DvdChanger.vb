@@ -2,9 +2,9 @@
 ' offers), as belnebex calls it: HandlerName, LoadDisc(changer name, slot) (0 = loaded), LastError. The changer
 ' named is configured in HKCU Software\BelneBex\DVD Changers\<name> {Type, COM}. The hardware stands as folders:
 ' the changer on serial port COMn is the folder COMn under the folder named by the environment variable
-' DVD_CHANGERS, its discs are its folders Slot1, Slot2, ... and its drive is its folder Drive (a drive table line
-' can name it as a DVD drive). LoadDisc puts a copy of the slot's disc into Drive, in place of the one there, and
-' records each request in the changer's changer.log.
+' DVD_CHANGERS, its discs are its folders Slot1, Slot2, ... and its drive is its folder "Drive:" (named like a drive,
+' so that a drive table line can name it as a DVD drive). LoadDisc puts a copy of the slot's disc into the drive, in
+' place of the one there, and records each request in the changer's changer.log.
 Public Class ChangerHandler
 
     Public ReadOnly Property HandlerName As String = "Sony DVP-CX777ES"
@@ -19,7 +19,7 @@ Public Class ChangerHandler
         File.AppendAllText(Path.Combine(strPort, "changer.log"), "LoadDisc " & strChangerName & " " & strSlot & vbLf)
         Dim strDisc As String = Path.Combine(strPort, "Slot" & strSlot)
         If Not Directory.Exists(strDisc) Then Return Fail("Slot " & strSlot & " of " & strChangerName & " is empty.", 3)
-        Dim strDrive As String = Path.Combine(strPort, "Drive")
+        Dim strDrive As String = Path.Combine(strPort, "Drive:")
         If Directory.Exists(strDrive) Then Directory.Delete(strDrive, True)
         For Each strFile As String In Directory.GetFiles(strDisc, "*", SearchOption.AllDirectories)
             Dim strTarget As String = strDrive & strFile.Substring(strDisc.Length)

@@ -1,8 +1,8 @@
 ' Stand-in for the image mounter program that belnebex starts (setting ImageMounter\Path, arguments from
 ' ParmsMount "-mount 0,"{0}"" and ParmsUnmount "-unmount 0"): ImageMounter.exe -mount N,IMAGE | -unmount N.
-' Virtual drive N is the folder driveN beside this program (a drive table line can name it as a DVD drive):
-' -unmount N takes the disc out (the folder goes away), -mount N,IMAGE makes the ISO 9660 image's files and
-' folders appear in it. What it was asked and what it did are recorded in ImageMounter.log beside it.
+' Virtual drive N is the folder "driveN:" beside this program (named like a drive, so that a drive table line can
+' name it as a DVD drive): -unmount N takes the disc out (the folder goes away), -mount N,IMAGE makes the ISO 9660
+' image's files and folders appear in it. What it was asked and what it did are recorded in ImageMounter.log.
 Module ImageMounter
 
     Private ReadOnly Here As String = AppDomain.CurrentDomain.BaseDirectory
@@ -11,7 +11,7 @@ Module ImageMounter
         Dim strLog As String = Path.Combine(Here, "ImageMounter.log")
         File.AppendAllText(strLog, String.Join(" ", args) & vbLf)
         Try
-            Dim strDrive As String = Path.Combine(Here, "drive" & args(1).Split(","c)(0).Trim())
+            Dim strDrive As String = Path.Combine(Here, "drive" & args(1).Split(","c)(0).Trim() & ":")
             If Directory.Exists(strDrive) Then Directory.Delete(strDrive, True)
             If args(0) = "-mount" Then
                 Dim strImage As String = args(1).Substring(args(1).IndexOf(","c) + 1).Trim(""""c)

@@ -91,6 +91,14 @@ Friend Module Window
                End Sub
     End Function
 
+    ' Reads the text a message box shows, then presses its button.
+    Friend Function Read(ByVal shown As List(Of String), Optional ByVal strButton As String = "OK") As Action(Of Form)
+        Return Sub(d)
+                   shown.Add(String.Join(" ", Controls(d).Select(Function(c) c.Text)))
+                   Press(strButton)(d)
+               End Sub
+    End Function
+
     ' Does something with a dialog of the program, then presses one of its buttons.
     Friend Function Use(Of T As Form)(ByVal act As Action(Of T), Optional ByVal strButton As String = "btnOK") As Action(Of Form)
         Return Sub(d)
@@ -98,4 +106,68 @@ Friend Module Window
                    If strButton <> "" Then Press(strButton)(d)
                End Sub
     End Function
+
+    Friend Function Text(ByVal f As Form, ByVal strName As String) As String
+        Return Field(f, strName).Text
+    End Function
+
+    Friend Function Items(ByVal f As Form, ByVal strName As String) As IEnumerable(Of Object)
+        Return CType(Field(f, strName).Items, Collections.IEnumerable).Cast(Of Object)()
+    End Function
+
+    ' Selects the item shown as strText in a list or combo box of the form.
+    Friend Sub Pick(ByVal f As Form, ByVal strName As String, ByVal strText As String)
+        Field(f, strName).SelectedItem = Items(f, strName).First(Function(i) i.ToString() = strText)
+    End Sub
+
+    ' Adds a title typed by hand, kept "offline" (no disc folder) when it has no disc; returns its id.
+    Friend Function AddTyped(ByVal f As AddMovie, ByVal strTitle As String) As Integer
+        Field(f, "txtLocalTitle").Text = strTitle
+        Field(f, "txtOriginalTitle").Text = strTitle & " (original)"
+        Field(f, "txtProductionYear").Text = "1999"
+        Field(f, "txtRating").Text = "7"
+        Field(f, "txtRuntime").Text = "101"
+        Field(f, "cmbMPAARating").SelectedItem = "PG-13"
+        Field(f, "txtDescription").Text = "Typed by hand."
+        If Field(f, "aryItemDiscs").Count = 0 AndAlso (Field(f, "aryItemSeries").Count = 0 OrElse Not Field(f, "aryItemSeries")(0).ExcludeHolder) Then
+            Answering(Sub() Handle(f, "btnAddTitle_Click"), Press("btnButton2"))
+        Else
+            Handle(f, "btnAddTitle_Click")
+        End If
+        Return Scalar("SELECT intId FROM tblTitles WHERE nvcLocalTitle = '" & strTitle & "' ORDER BY intId DESC")
+    End Function
+
+    ' A file of this test run (folders made as needed); a .jpg one is a small picture.
+    Friend Function NewFile(ByVal strName As String, Optional ByVal strText As String = "") As String
+        Dim strPath = Installed.Temp & "files/" & strName
+        Directory.CreateDirectory(Path.GetDirectoryName(strPath))
+        If strName.EndsWith(".jpg") Then
+            Using b As New Drawing.Bitmap(40, 56)
+                b.Save(strPath, Drawing.Imaging.ImageFormat.Jpeg)
+            End Using
+        Else
+            IO.File.WriteAllText(strPath, strText)
+        End If
+        Return strPath
+    End Function
 End Module
+
+' Each test gets a fresh main window; exceptions that reach a window's message loop fail the test.
+Public MustInherit Class WindowTest
+    Implements IDisposable
+
+    Protected ReadOnly f As AddMovie
+
+    Protected Sub New()
+        Installed.Setup()
+        Installed.Errors.Clear()
+        f = Window.Open()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        For Each w In Application.OpenForms.Cast(Of Form).ToList()
+            w.Close()
+        Next
+        Assert.Empty(Installed.Errors)
+    End Sub
+End Class

@@ -79,7 +79,7 @@ Public Class PlaybackTests
         Assert.Equal("", c.MountISOFile(strImage))
         Assert.True(WaitFor(Function() File.Exists(Dir & "ImageMounter/ImageMounter.log") AndAlso File.ReadAllText(Dir & "ImageMounter/ImageMounter.log").Split(vbLf).Length = 5))
         Assert.Equal({"-unmount 0", "-mount 0," & strImage}, File.ReadAllLines(Dir & "ImageMounter/ImageMounter.log").Where(Function(l) l.StartsWith("-")))
-        Assert.Equal(bytIfo, File.ReadAllBytes(Dir & "ImageMounter/drive0/VIDEO_TS/VIDEO_TS.IFO"))
+        Assert.Equal(bytIfo, File.ReadAllBytes(Dir & "ImageMounter/drive0:/VIDEO_TS/VIDEO_TS.IFO"))
     End Sub
 
     ' The changers as the DVD Changers dialog stores them.
@@ -91,7 +91,7 @@ Public Class PlaybackTests
             regChanger.SetValue("COM", 1)
         Next
         Assert.Equal("", c.LoadChangerDisc("Living Room", "3"))
-        Assert.Equal(File.ReadAllBytes(Dir & "changers/COM1/Slot3/VIDEO_TS/VIDEO_TS.IFO"), File.ReadAllBytes(Dir & "changers/COM1/Drive/VIDEO_TS/VIDEO_TS.IFO"))
+        Assert.Equal(File.ReadAllBytes(Dir & "changers/COM1/Slot3/VIDEO_TS/VIDEO_TS.IFO"), File.ReadAllBytes(Dir & "changers/COM1/Drive:/VIDEO_TS/VIDEO_TS.IFO"))
 
         Assert.Equal("Slot 4 of Living Room is empty.", c.LoadChangerDisc("Living Room", "4"))
         Assert.Equal(c.LocalizationStringCommon(10581), c.LoadChangerDisc("Kitchen", "1"))
