@@ -179,7 +179,7 @@ Partial Public Class AddMovie
                         strPhotoGuid = strPhotoId
 
                         ' Save the photo
-                        imgPhoto.Save(GetDatabasePath() & "Photos\" & strPhotoId & ".jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
+                        imgPhoto.Save(GetDatabasePath() & "Photos" & IO.Path.DirectorySeparatorChar & strPhotoId & ".jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
 
                         sngPhotoWidth = imgPhoto.Width
                         sngPhotoHeight = imgPhoto.Height

@@ -39,7 +39,7 @@ Public Class frmEditPerson
 
         If itmPerson.ImageFile <> "" Then
             If System.IO.File.Exists(CStr(GetDatabasePath & "\Photos\" & itmPerson.ImageFile & ".jpg")) Then
-                picPhoto.Image = Image.FromFile(CType(GetDatabasePath & "\Photos\" & itmPerson.ImageFile & ".jpg", String))
+                picPhoto.Image = Image.FromFile(CType(GetDatabasePath & Path.DirectorySeparatorChar & "Photos" & Path.DirectorySeparatorChar & itmPerson.ImageFile & ".jpg", String))
             End If
         End If
 
@@ -81,7 +81,7 @@ Public Class frmEditPerson
             itmPerson.ImageHeight = picPhoto.Image.Height
             itmPerson.ImageWidth = picPhoto.Image.Width
 
-            picPhoto.Image.Save(CStr(GetDatabasePath & "\Photos\" & Filename & ".jpg"))
+            picPhoto.Image.Save(CStr(GetDatabasePath & Path.DirectorySeparatorChar & "Photos" & Path.DirectorySeparatorChar & Filename & ".jpg"))
             ' Disposing releases the lock on the file the user picked.
             picPhoto.Image.Dispose()
             picPhoto.Image = Nothing

@@ -312,6 +312,8 @@ Partial Public Class Collection
     Public Function AddTitle(ByVal strDataProviderName As String, ByVal strIdentifier As String, Optional ByVal bolOnline As Boolean = False, Optional ByVal strFolder As String = "", Optional ByVal intCollectionNumber As Integer = 0) As Boolean
         If hshDataProviders.Count = 0 Then LoadDataProviders()
         If Not hshDataProviders.ContainsKey(strDataProviderName) Then Return False
+        ' A title the page has already fetched (GetDataProviderTitle) is released first, as the provider retrieves each title once.
+        hshDataProviders(strDataProviderName).ReleaseTitle(strIdentifier)
         objAddThreadArguments = New AddTitleThreadArguments With {.objDataProvider = hshDataProviders(strDataProviderName), .strIdentifier = strIdentifier, .bolOnline = bolOnline, .strFolder = strFolder, .intCollectionNumber = intCollectionNumber}
         Call New Thread(AddressOf objAddThreadArguments.Start).Start()
         Return True
@@ -320,6 +322,7 @@ Partial Public Class Collection
     Public Function UpdateTitle(ByVal intTitleId As Integer, ByVal strDataProviderName As String, ByVal strIdentifier As String) As Boolean
         If hshDataProviders.Count = 0 Then LoadDataProviders()
         If Not hshDataProviders.ContainsKey(strDataProviderName) Then Return False
+        hshDataProviders(strDataProviderName).ReleaseTitle(strIdentifier)
         objUpdateThreadArguments = New UpdateTitleThreadArguments With {.objDataProvider = hshDataProviders(strDataProviderName), .strIdentifier = strIdentifier, .intTitleId = intTitleId}
         Call New Thread(AddressOf objUpdateThreadArguments.Start).Start()
         Return True

@@ -40,8 +40,8 @@ Namespace Global.System.Data.OleDb
             End While
             Dim s As String = sbText.ToString()
 
-            ' Yes/No literals
-            s = Replace(s, "\bTRUE\b", "1", NoCase)
+            ' Yes/No literals (Jet's True is -1)
+            s = Replace(s, "\bTRUE\b", "-1", NoCase)
             s = Replace(s, "\bFALSE\b", "0", NoCase)
 
             ' IIF(c, a, b), LEFT(s, n) (compared without case, as Jet does), LEN(s)

@@ -75,7 +75,7 @@ Namespace Global.System.Data.OleDb
             cmd.CommandText = JetSql.Translate(CommandText)
             For Each prm As OleDbParameter In Parameters.Items
                 Dim prmInner As New Mono.Data.Sqlite.SqliteParameter()
-                prmInner.Value = If(prm.Value Is Nothing, DBNull.Value, prm.Value)
+                prmInner.Value = If(prm.Value Is Nothing, DBNull.Value, If(TypeOf prm.Value Is Boolean, CInt(prm.Value), prm.Value))
                 cmd.Parameters.Add(prmInner)
             Next
             Return cmd

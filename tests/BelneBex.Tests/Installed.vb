@@ -40,6 +40,7 @@ Friend Module Installed
                 c.WaitForExit()
                 Assert.True(c.ExitCode = 0, strError)
             End Using
+            IO.File.Copy(Dir & "belnebex.mdb", Temp & "BelneBex.clean.mdb")
             StartWebStandIn()
             ' the culture the start script gives the program: English with day/month dates, as Allocine writes them
             Globalization.CultureInfo.DefaultThreadCurrentCulture = New Globalization.CultureInfo("en-GB")
@@ -71,8 +72,8 @@ Friend Module Installed
     End Sub
 
     ' The first column of the first row a query gives (Nothing for none), on the database the program uses.
-    Friend Function Scalar(ByVal strSql As String) As Object
-        Dim cnn As New OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & BelneBex.Common.GetDatabasePath() & "belnebex.mdb;")
+    Friend Function Scalar(ByVal strSql As String, Optional ByVal strFolder As String = Nothing) As Object
+        Dim cnn As New OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & If(strFolder, BelneBex.Common.GetDatabasePath()) & "belnebex.mdb;")
         cnn.Open()
         Dim cmd = cnn.CreateCommand()
         cmd.CommandText = strSql

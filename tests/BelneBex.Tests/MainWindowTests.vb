@@ -44,7 +44,7 @@ Public Class MainWindowTests
         Dim n = Scalar("SELECT COUNT(*) FROM tblTitles")
         Dim shown As New List(Of String)
         Answering(Sub() Handle(f, "btnAddTitle_Click"), Read(shown))
-        Assert.Single(shown)
+        Assert.Equal(CStr(f.LocalizationString(10067)), shown.Single())
         Assert.Equal(n, Scalar("SELECT COUNT(*) FROM tblTitles"))
     End Sub
 
@@ -95,6 +95,10 @@ Public Class MainWindowTests
         Assert.True(Scalar("SELECT COUNT(*) FROM tblTitleActor WHERE intTitle = " & intId) > 0)
         Assert.Equal(Row(intId, "nvcDirector"), Scalar("SELECT tblDirectors.nvcName FROM tblDirectors, tblTitles WHERE tblDirectors.intId = intDirector AND tblTitles.intId = " & intId))
         Assert.NotEqual("", Row(intId, "datDVDRelease"))
+        ' the photos the provider gave (Allocine's director and actors) are kept under Photos
+        Dim strPhoto As String = Scalar("SELECT tblDirectors.nvcImage FROM tblDirectors, tblTitles WHERE tblDirectors.intId = intDirector AND tblTitles.intId = " & intId) & Scalar("SELECT MAX(nvcImage) FROM tblActors, tblTitleActor WHERE tblActors.intId = intActor AND intTitle = " & intId)
+        Assert.Equal(strProvider = "Allociné.fr", strPhoto <> "")
+        Assert.Equal(strPhoto.Length \ 36, Directory.GetFiles(Installed.Dir & "Photos").Count(Function(p) strPhoto.Contains(Path.GetFileNameWithoutExtension(p))))
         Assert.Empty(Directory.GetFiles(Installed.Dir & "Temp"))
     End Sub
 End Class

@@ -48,7 +48,7 @@ Friend Module Window
                                If d Is Nothing Then Return
                                seen.Add(d)
                                If queue.Count = 0 Then
-                                   unexpected.Add(d.Text & ": " & String.Join(" ", Controls(d).Select(Function(c) c.Text)))
+                                   unexpected.Add(d.Text & ": " & Message(d))
                                    d.Close()
                                Else
                                    queue.Dequeue()(d)
@@ -82,19 +82,24 @@ Friend Module Window
         Return Type(strPath, "Open")
     End Function
 
-    ' Picks a folder in a folder dialog.
+    ' Picks a folder in a folder dialog (Mono's window of a FolderBrowserDialog, which it names its owner).
     Friend Function Folder(ByVal strPath As String) As Action(Of Form)
         Return Sub(d)
-                   Dim tree = Controls(d).OfType(Of TreeView).First()
-                   tree.GetType().GetProperty("SelectedPath").SetValue(tree, strPath)
+                   CType(d.GetType().GetField("owner", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(d), FolderBrowserDialog).SelectedPath = strPath
                    Press("OK")(d)
                End Sub
+    End Function
+
+    ' The text a message box shows (Mono's keeps it in a field), else the texts of the window's controls.
+    Private Function Message(ByVal d As Form) As String
+        Dim text = d.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+        Return If(text IsNot Nothing, text.GetValue(d), String.Join(" ", Controls(d).Select(Function(c) c.Text)))
     End Function
 
     ' Reads the text a message box shows, then presses its button.
     Friend Function Read(ByVal shown As List(Of String), Optional ByVal strButton As String = "OK") As Action(Of Form)
         Return Sub(d)
-                   shown.Add(String.Join(" ", Controls(d).Select(Function(c) c.Text)))
+                   shown.Add(Message(d))
                    Press(strButton)(d)
                End Sub
     End Function
