@@ -9,6 +9,9 @@ export MONO_REGISTRY_PATH="${MONO_REGISTRY_PATH:-$ROOT/out/registry}"
 export WEBSTANDIN_PORT="${WEBSTANDIN_PORT:-8089}"
 export http_proxy="http://127.0.0.1:$WEBSTANDIN_PORT"
 export no_proxy="localhost"
+# the Windows tools the programs start (browser, net) and the culture of a European PC (providers give dd/MM/yyyy dates)
+export PATH="$ROOT/stubs/WindowsTools:$PATH" NET_SHARES="$ROOT/out/net-shares" EXPLORER_LOG="$ROOT/out/explorer.log"
+export LANG=en_GB.UTF-8
 
 webstandin() {
     # the local stand-in for the web sites the code reads
@@ -49,7 +52,6 @@ case "$cmd" in
         setup "$@" ;;
     wizard)
         mediacenter
-        export PATH="$ROOT/stubs/WindowsTools:$PATH" NET_SHARES="$ROOT/out/net-shares" EXPLORER_LOG="$ROOT/out/explorer.log"
         cd "$ROOT/010_webguide3/src/bin" && exec mono MCEWizard.exe "$@" ;;
     webguide)
         webstandin

@@ -25,6 +25,6 @@ Public Class About
 
     'Applies to picDonate
     Private Sub picDonate_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles picDonate.Click
-        System.Diagnostics.Process.Start("https://www.paypal.com/xclick/business=donations%40mail.example&item_name=My+Movies&item_number=1&no_note=1&tax=0")
+        System.Diagnostics.Process.Start("explorer", "https://www.paypal.com/xclick/business=donations%40mail.example&item_name=My+Movies&item_number=1&no_note=1&tax=0")
     End Sub
 End Class

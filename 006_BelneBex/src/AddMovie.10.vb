@@ -18,7 +18,7 @@ Partial Public Class AddMovie
 #Region "Window Styles"
 
     Private Sub mitForum_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mitForum.Click
-        Process.Start("http://www.filmcatalog.example/forum.aspx")
+        Process.Start("explorer", "http://www.filmcatalog.example/forum.aspx")
     End Sub
 
     Private Sub mitAbout_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mitAbout.Click
@@ -56,7 +56,7 @@ Partial Public Class AddMovie
             ' up-to-date message.
             If intWebBelneBexVersion > CDbl(strLocalBelneBexVersion) Then
                 If MsgBox(LocalizationString(10491, ""), MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
-                    Process.Start("http://www.filmcatalog.example/")
+                    Process.Start("explorer", "http://www.filmcatalog.example/")
                 End If
             Else
                 MsgBox(LocalizationString(10492, ""), MsgBoxStyle.OkOnly)
@@ -167,7 +167,7 @@ Partial Public Class AddMovie
 
                 ' Last path segment, e.g. "D:\Films\Alien, The" gives "Alien, The". It is used
                 ' both as the search title and to build the child path below.
-                strDisc = Microsoft.VisualBasic.Right(strDirectory, Len(strDirectory) - InStrRev(strDirectory, "\"))
+                strDisc = Microsoft.VisualBasic.Right(strDirectory, Len(strDirectory) - InStrRev(strDirectory, Path.DirectorySeparatorChar))
 
                 If VideosFound(strDirectory) Then
 
@@ -254,7 +254,7 @@ Partial Public Class AddMovie
 
                 ' Every subfolder is scanned, whether or not this one matched. That includes
                 ' subfolders of a DVD folder, whose VIDEO_TS folder is rejected by VideosFound.
-                IndexDirectory(strSourceDirectory & "\" & strDisc)
+                IndexDirectory(strSourceDirectory & Path.DirectorySeparatorChar & strDisc)
             Next
         End If
 

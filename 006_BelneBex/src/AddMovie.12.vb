@@ -111,6 +111,7 @@ Partial Public Class AddMovie
                         ' Remember id
 
                         Me.strDataProviderId = strId
+                        Me.strDataProviderName = CStr(cmbProvider.SelectedItem)
 
                         ' Load data from id
 

@@ -212,7 +212,7 @@ Partial Public Class AddMovie
         If Directory.Exists(GetInstallPath & "ModuleUpdates") Then
             Dim bolFail As Boolean = False
             For Each strDestination As String In Directory.GetFiles(GetInstallPath & "ModuleUpdates")
-                Dim strModuleFile As String = Microsoft.VisualBasic.Right(strDestination, Len(strDestination) - InStrRev(strDestination, "\"))
+                Dim strModuleFile As String = Microsoft.VisualBasic.Right(strDestination, Len(strDestination) - InStrRev(strDestination, Path.DirectorySeparatorChar))
                 Try
                     File.Copy(strDestination, GetInstallPath & "Modules\" & strModuleFile, True)
                 Catch ex As Exception
@@ -333,7 +333,7 @@ Partial Public Class AddMovie
     Private Function OpenDatabase(Optional ByVal bolRetry As Boolean = False) As String
         If OpenDatabaseFile.ShowDialog Then
             If Not OpenDatabaseFile.FileName = "" Then
-                Dim strDirectoryToCheck As String = Microsoft.VisualBasic.Left(OpenDatabaseFile.FileName, InStrRev(OpenDatabaseFile.FileName, "\"))
+                Dim strDirectoryToCheck As String = Microsoft.VisualBasic.Left(OpenDatabaseFile.FileName, InStrRev(OpenDatabaseFile.FileName, Path.DirectorySeparatorChar))
                 If Directory.Exists(strDirectoryToCheck & "Covers") And Directory.Exists(strDirectoryToCheck & "Photos") Then
                     Return strDirectoryToCheck
                 Else

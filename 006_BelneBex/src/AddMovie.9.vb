@@ -648,18 +648,18 @@ Partial Public Class AddMovie
                                             ' before .jpg, and an unreadable file leaves no image.
                                             If File.Exists(SelectImportFolder.SelectedPath & "\HEADSHOTS\" & strDirector & ".gif") Then
                                                 Try
-                                                    director = Image.FromFile(SelectImportFolder.SelectedPath & "\HEADSHOTS\" & strDirector & ".gif")
+                                                    director = Image.FromFile(SelectImportFolder.SelectedPath & Path.DirectorySeparatorChar & "HEADSHOTS" & Path.DirectorySeparatorChar & strDirector & ".gif")
                                                 Catch
                                                 End Try
                                             ElseIf File.Exists(SelectImportFolder.SelectedPath & "\HEADSHOTS\" & strDirector & ".jpg") Then
                                                 Try
-                                                    director = Image.FromFile(SelectImportFolder.SelectedPath & "\HEADSHOTS\" & strDirector & ".jpg")
+                                                    director = Image.FromFile(SelectImportFolder.SelectedPath & Path.DirectorySeparatorChar & "HEADSHOTS" & Path.DirectorySeparatorChar & strDirector & ".jpg")
                                                 Catch ex4 As Exception
                                                 End Try
                                             End If
                                             If Not director Is Nothing Then
                                                 Dim strPhoto As String = Guid.NewGuid.ToString
-                                                director.Save(GetDatabasePath & "Photos\" & strPhoto & ".jpg", Drawing.Imaging.ImageFormat.Jpeg)
+                                                director.Save(GetDatabasePath & "Photos" & Path.DirectorySeparatorChar & strPhoto & ".jpg", Drawing.Imaging.ImageFormat.Jpeg)
                                                 Dim intDirectorImageWidth As Integer = director.Width
                                                 Dim intDirectorImageHeight As Integer = director.Height
                                                 ocmCommand = ocdConnection.CreateCommand
@@ -688,18 +688,18 @@ Partial Public Class AddMovie
                                                     Dim director As Image = Nothing
                                                     If File.Exists(SelectImportFolder.SelectedPath & "\HEADSHOTS\" & strDirector & ".gif") Then
                                                         Try
-                                                            director = Image.FromFile(SelectImportFolder.SelectedPath & "\HEADSHOTS\" & strDirector & ".gif")
+                                                            director = Image.FromFile(SelectImportFolder.SelectedPath & Path.DirectorySeparatorChar & "HEADSHOTS" & Path.DirectorySeparatorChar & strDirector & ".gif")
                                                         Catch
                                                         End Try
                                                     ElseIf File.Exists(SelectImportFolder.SelectedPath & "\HEADSHOTS\" & strDirector & ".jpg") Then
                                                         Try
-                                                            director = Image.FromFile(SelectImportFolder.SelectedPath & "\HEADSHOTS\" & strDirector & ".jpg")
+                                                            director = Image.FromFile(SelectImportFolder.SelectedPath & Path.DirectorySeparatorChar & "HEADSHOTS" & Path.DirectorySeparatorChar & strDirector & ".jpg")
                                                         Catch ex4 As Exception
                                                         End Try
                                                     End If
                                                     If Not director Is Nothing Then
                                                         Dim strPhoto As String = Guid.NewGuid.ToString
-                                                        director.Save(GetDatabasePath & "Photos\" & strPhoto & ".jpg", Drawing.Imaging.ImageFormat.Jpeg)
+                                                        director.Save(GetDatabasePath & "Photos" & Path.DirectorySeparatorChar & strPhoto & ".jpg", Drawing.Imaging.ImageFormat.Jpeg)
                                                         Dim intDirectorImageWidth As Integer = director.Width
                                                         Dim intDirectorImageHeight As Integer = director.Height
                                                         ocmCommand = ocdConnection.CreateCommand
@@ -743,7 +743,7 @@ Partial Public Class AddMovie
                                         If File.Exists(SelectImportFolder.SelectedPath & "\IMAGES\" & strID & "f.jpg") Then
                                             Dim cover As Image = Nothing
                                             Try
-                                                cover = Image.FromFile(SelectImportFolder.SelectedPath & "\IMAGES\" & strID & "f.jpg")
+                                                cover = Image.FromFile(SelectImportFolder.SelectedPath & Path.DirectorySeparatorChar & "IMAGES" & Path.DirectorySeparatorChar & strID & "f.jpg")
                                             Catch
                                             End Try
                                             If Not cover Is Nothing Then
@@ -883,18 +883,18 @@ Partial Public Class AddMovie
                                                     Dim actor As Image = Nothing
                                                     If File.Exists(SelectImportFolder.SelectedPath & "\HEADSHOTS\" & strActor & ".gif") Then
                                                         Try
-                                                            actor = Image.FromFile(SelectImportFolder.SelectedPath & "\HEADSHOTS\" & strActor & ".gif")
+                                                            actor = Image.FromFile(SelectImportFolder.SelectedPath & Path.DirectorySeparatorChar & "HEADSHOTS" & Path.DirectorySeparatorChar & strActor & ".gif")
                                                         Catch
                                                         End Try
                                                     ElseIf File.Exists(SelectImportFolder.SelectedPath & "\HEADSHOTS\" & strActor & ".jpg") Then
                                                         Try
-                                                            actor = Image.FromFile(SelectImportFolder.SelectedPath & "\HEADSHOTS\" & strActor & ".jpg")
+                                                            actor = Image.FromFile(SelectImportFolder.SelectedPath & Path.DirectorySeparatorChar & "HEADSHOTS" & Path.DirectorySeparatorChar & strActor & ".jpg")
                                                         Catch ex4 As Exception
                                                         End Try
                                                     End If
                                                     If Not actor Is Nothing Then
                                                         Dim strPhoto As String = Guid.NewGuid.ToString
-                                                        actor.Save(GetDatabasePath & "Photos\" & strPhoto & ".jpg", Drawing.Imaging.ImageFormat.Jpeg)
+                                                        actor.Save(GetDatabasePath & "Photos" & Path.DirectorySeparatorChar & strPhoto & ".jpg", Drawing.Imaging.ImageFormat.Jpeg)
                                                         Dim intActorImageWidth As Integer = actor.Width
                                                         Dim intActorImageHeight As Integer = actor.Height
                                                         ocmCommand = ocdConnection.CreateCommand
@@ -916,18 +916,18 @@ Partial Public Class AddMovie
                                                     Dim actor As Image = Nothing
                                                     If File.Exists(SelectImportFolder.SelectedPath & "\HEADSHOTS\" & strActor & ".gif") Then
                                                         Try
-                                                            actor = Image.FromFile(SelectImportFolder.SelectedPath & "\HEADSHOTS\" & strActor & ".gif")
+                                                            actor = Image.FromFile(SelectImportFolder.SelectedPath & Path.DirectorySeparatorChar & "HEADSHOTS" & Path.DirectorySeparatorChar & strActor & ".gif")
                                                         Catch
                                                         End Try
                                                     ElseIf File.Exists(SelectImportFolder.SelectedPath & "\HEADSHOTS\" & strActor & ".jpg") Then
                                                         Try
-                                                            actor = Image.FromFile(SelectImportFolder.SelectedPath & "\HEADSHOTS\" & strActor & ".jpg")
+                                                            actor = Image.FromFile(SelectImportFolder.SelectedPath & Path.DirectorySeparatorChar & "HEADSHOTS" & Path.DirectorySeparatorChar & strActor & ".jpg")
                                                         Catch ex4 As Exception
                                                         End Try
                                                     End If
                                                     If Not actor Is Nothing Then
                                                         Dim strPhoto As String = Guid.NewGuid.ToString
-                                                        actor.Save(GetDatabasePath & "Photos\" & strPhoto & ".jpg", Drawing.Imaging.ImageFormat.Jpeg)
+                                                        actor.Save(GetDatabasePath & "Photos" & Path.DirectorySeparatorChar & strPhoto & ".jpg", Drawing.Imaging.ImageFormat.Jpeg)
                                                         Dim intActorImageWidth As Integer = actor.Width
                                                         Dim intActorImageHeight As Integer = actor.Height
                                                         ocmCommand = ocdConnection.CreateCommand

@@ -778,7 +778,7 @@ Public Class Common
         Dim strTitleId As String
 
         For Each strImage In strFiles
-            strTitleId = Right(strImage, Len(strImage) - InStrRev(strImage, "\"))
+            strTitleId = Right(strImage, Len(strImage) - InStrRev(strImage, Path.DirectorySeparatorChar))
             strTitleId = Left(strTitleId, InStrRev(strTitleId, ".") - 1)
             If Left(strTitleId, 3) = "sbs" Or Left(strTitleId, 3) = "tmb" Or Left(strTitleId, 3) = "onl" Or Left(strTitleId, 3) = "out" Then
                 strTitleId = Right(strTitleId, Len(strTitleId) - 3)

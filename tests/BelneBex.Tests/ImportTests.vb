@@ -63,9 +63,8 @@ Public Class ImportTests
         Field(f, "cmbProvider").SelectedItem = "Amazon DE"
         Dim strLog As String = Nothing
         Answering(Sub() Handle(f, "mitOnlineTitles_Click"), Folder(strRoot.TrimEnd("/"c)), Use(Of ImportStatus)(Sub(d) strLog = Field(d, "txtStatus").Text, "btnClose"))
-        For Each strTitle In {"Die stille Stadt", "Der letzte Orbit"}
-            Dim strLocation As String = Scalar("SELECT nvcLocation FROM tblDiscs WHERE intLocation = 1 AND intTitle = " & Title(strTitle, "intId"))
-            Assert.True(strLocation.EndsWith(strTitle) AndAlso Directory.Exists(strLocation), strTitle & ": " & strLocation)
+        For Each strFolder In {"Die stille Stadt", "Nothing Here/Der letzte Orbit"}
+            Assert.Equal(strRoot & strFolder, Scalar("SELECT nvcLocation FROM tblDiscs, tblTitles WHERE tblTitles.intId = intTitle AND intLocation = 1 AND nvcLocalTitle = '" & Path.GetFileName(strFolder) & "'"))
         Next
         Assert.Contains("Nothing Here", strLog)
     End Sub
@@ -84,8 +83,10 @@ Public Class ImportTests
     <Fact> Public Sub OfflineTitlesFromDataProviderIds()
         Field(f, "cmbProvider").SelectedItem = "OFDb.de"
         Dim strLog = ImportFile("mitTextDataProviderId_Click", NewFile("ids.txt", "7003" & vbTab & "21" & vbLf & "7002" & vbLf))
-        Assert.Equal("21|OFDb.de|7003", String.Join("|", {"intCollectionNumber", "nvcDataProvider", "nvcDataProviderId"}.Select(Function(c) Title("Sturm im Wasserglas", c))))
-        Assert.Equal("7002", Title("Die stille Stadt", "nvcDataProviderId"))
+        Dim id = Function(strId As String, strColumn As String) Scalar("SELECT " & strColumn & " FROM tblTitles WHERE nvcDataProvider = 'OFDb.de' AND nvcDataProviderId = '" & strId & "'")
+        Assert.Equal("Sturm im Wasserglas|21", id("7003", "nvcLocalTitle") & "|" & id("7003", "intCollectionNumber"))
+        Assert.Equal("Die stille Stadt", id("7002", "nvcLocalTitle"))
+        Assert.Contains("""7002""", strLog)
     End Sub
 
     ' A text file gone before the import ends in FileNotFoundException; a DVD Profiler export that is no XML ends in

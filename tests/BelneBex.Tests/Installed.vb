@@ -19,11 +19,16 @@ Friend Module Installed
         SyncLock Errors
             If bolDone Then Return Dir
             bolDone = True
+            ' WinForms connects to the X display first (a first connection made later, after the setup, failed now and then)
+            Dim screen = SystemInformation.WorkingArea
             ' HKLM follows MONO_REGISTRY_PATH when first used; HKCU lives under HOME, which Mono reads once at start,
             ' so its folder is set in Mono's registry directly (the child SetupHost gets the same through HOME).
             Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", Temp & "registry")
             Environment.SetEnvironmentVariable("HOME", Temp)
             Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Temp & "config")
+            ' the browser: the Windows tools' stand-in "explorer", which records the addresses it is given
+            Environment.SetEnvironmentVariable("PATH", Root & "/stubs/WindowsTools:" & Environment.GetEnvironmentVariable("PATH"))
+            Environment.SetEnvironmentVariable("EXPLORER_LOG", Temp & "opened")
             GetType(Object).Assembly.GetType("Microsoft.Win32.KeyHandler").GetField("user_store", BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, Temp & ".mono/registry")
             For Each strFolder In {"Modules", "Localization", "ListViews", "Images", "Database"}
                 For Each strFile In Directory.GetFiles(Root & "/out/BelneBex/" & strFolder, "*", SearchOption.AllDirectories)
@@ -70,6 +75,15 @@ Friend Module Installed
             End Try
         Next
     End Sub
+
+    ' The addresses the browser was given so far (waits for the n-th).
+    Friend Function Opened(ByVal n As Integer) As String()
+        For i = 1 To 50
+            If IO.File.Exists(Temp & "opened") AndAlso IO.File.ReadAllLines(Temp & "opened").Length >= n Then Exit For
+            Threading.Thread.Sleep(100)
+        Next
+        Return If(IO.File.Exists(Temp & "opened"), IO.File.ReadAllLines(Temp & "opened"), {})
+    End Function
 
     ' The first column of the first row a query gives (Nothing for none), on the database the program uses.
     Friend Function Scalar(ByVal strSql As String, Optional ByVal strFolder As String = Nothing) As Object

@@ -13,7 +13,7 @@ Public Class MenuTests
         Directory.CreateDirectory(strOld & "Photos")
         IO.File.Copy(Installed.Temp & "BelneBex.clean.mdb", strOld & "belnebex.mdb")
         For Each strSql In {"ALTER TABLE tblTitles DROP COLUMN intTrailerType", "ALTER TABLE tblTitleSeries DROP COLUMN bitExcludeHolder", "UPDATE tblDatabase SET intVersion = 29",
-                            "INSERT INTO tblTitles (nvcLocalTitle, nvcTrailerUrl, intProductionYear, intCertification, bitWatched) VALUES ('Old Title', 'file:///" & strTrailer & "', 1990, 1, False)"}
+                            "INSERT INTO tblTitles (nvcLocalTitle, nvcTrailerUrl, intProductionYear, intCertification, bitWatched) VALUES ('Old Title', '" & strTrailer & "', 1990, 1, False)"}
             Scalar(strSql, strOld)
         Next
         Try
@@ -45,24 +45,25 @@ Public Class MenuTests
         Assert.Equal(strProgram & "|-mount 0,""{0}""|-unmount 0", String.Join("|", {"Path", "ParmsMount", "ParmsUnmount"}.Select(Function(s) Common.GetUserConfiguration(s, "ImageMounter", ""))))
     End Sub
 
-    ' The version page of the web site (through the web stand-in) is compared with this program's version.
+    ' The version page of the web site (the web stand-in gives this program's own version) is compared with this program's.
     <Fact> Public Sub CheckForUpdatesReadsTheWebVersion()
         Dim shown As New List(Of String)
-        Dim intLocal = Integer.Parse(GetType(AddMovie).Assembly.GetName().Version.ToString().Replace(".", "")) \ 10 - 100
-        Answering(Sub() Handle(f, "mitUpdates_Click"), Read(shown, If(intLocal < 0, "No", "OK")))
-        Assert.Equal(CStr(f.LocalizationString(If(intLocal < 0, 10491, 10492))), shown.Single())
+        Answering(Sub() Handle(f, "mitUpdates_Click"), Read(shown))
+        Assert.Equal(CStr(f.LocalizationString(10492)), shown.Single())
     End Sub
 
-    <Fact> Public Sub AboutShowsTheVersionAndTheDonateLink()
+    ' Support ▸ Forum, then About: its version, and the donate picture, which opens the donation page.
+    <Fact> Public Sub ForumAndAboutWithItsDonateLink()
+        Handle(f, "mitForum_Click")
+        Assert.Equal("http://www.filmcatalog.example/forum.aspx", Opened(1).Last())
         Dim strVersion As String = Nothing
-        Dim bolDonate As Boolean
         Answering(Sub() Handle(f, "mitAbout_Click"), Use(Of About)(Sub(d)
-                                                                      strVersion = Field(d, "lblVersion").Text
-                                                                      bolDonate = Field(d, "picDonate").Visible
+                                                                      strVersion = Field(d, "lblVersion").Text & If(Field(d, "picDonate").Visible, "", " (no donate link)")
+                                                                      Handle(d, "picDonate_Click")
                                                                       Handle(d, "About_Click")
                                                                   End Sub, ""))
-        Assert.StartsWith("BelneBex - Version ", strVersion)
-        Assert.True(bolDonate)
+        Assert.Matches("^BelneBex - Version [0-9]\.[0-9]+$", strVersion)
+        Assert.StartsWith("https://www.paypal.com/", Opened(2).Last())
     End Sub
 
     <Fact> Public Sub ExitClosesTheWindow()

@@ -7,7 +7,6 @@ Friend Module Window
 
     ' The main window, shown, after its Load and the first activation a window manager would give it.
     Friend Function Open() As AddMovie
-        Installed.Setup()
         Dim f As New AddMovie
         f.Show()
         Application.DoEvents()
@@ -28,30 +27,34 @@ Friend Module Window
         Return If(p IsNot Nothing, p.GetValue(o), o.GetType().GetField(strName, Members).GetValue(o))
     End Function
 
-    Friend Sub SetField(ByVal o As Object, ByVal strName As String, ByVal value As Object)
-        o.GetType().GetField(strName, Members).SetValue(o, value)
-    End Sub
-
     Private Function Controls(ByVal c As Control) As IEnumerable(Of Control)
         Return c.Controls.Cast(Of Control).SelectMany(Function(x) {x}.Concat(Controls(x)))
     End Function
 
     ' Runs act and answers each modal window it opens, in turn, with the next answer; a window with no answer
-    ' left is closed and fails the test.
+    ' left, or whose answer fails, is closed and fails the test.
     Friend Sub Answering(ByVal act As Action, ParamArray answers() As Action(Of Form))
         Dim queue As New Queue(Of Action(Of Form))(answers)
         Dim unexpected As New List(Of String)
         Dim seen As New HashSet(Of Form)(Application.OpenForms.Cast(Of Form))
         Dim t As New Timer With {.Interval = 100}
         AddHandler t.Tick, Sub()
+                               seen.RemoveWhere(Function(x) Not x.Visible) ' a dialog shown again is a new question
                                Dim d = Application.OpenForms.Cast(Of Form).LastOrDefault(Function(x) x.Modal AndAlso x.Visible AndAlso Not seen.Contains(x))
                                If d Is Nothing Then Return
                                seen.Add(d)
                                If queue.Count = 0 Then
                                    unexpected.Add(d.Text & ": " & Message(d))
+                                   ' a program that asks again and again would never return: end the test run
+                                   If unexpected.Count > 10 Then Console.Error.WriteLine(String.Join(vbLf, unexpected)) : Environment.Exit(3)
                                    d.Close()
                                Else
-                                   queue.Dequeue()(d)
+                                   Try
+                                       queue.Dequeue()(d)
+                                   Catch ex As Exception ' a failed answer leaves no window open behind it
+                                       unexpected.Add(d.Text & ": " & ex.Message)
+                                       d.Close()
+                                   End Try
                                End If
                            End Sub
         t.Start()
@@ -125,8 +128,8 @@ Friend Module Window
         Field(f, strName).SelectedItem = Items(f, strName).First(Function(i) i.ToString() = strText)
     End Sub
 
-    ' Adds a title typed by hand, kept "offline" (no disc folder) when it has no disc; returns its id.
-    Friend Function AddTyped(ByVal f As AddMovie, ByVal strTitle As String) As Integer
+    ' Adds a title typed by hand; one with no disc is kept in the folder given, else "offline"; returns its id.
+    Friend Function AddTyped(ByVal f As AddMovie, ByVal strTitle As String, Optional ByVal strFolder As String = Nothing) As Integer
         Field(f, "txtLocalTitle").Text = strTitle
         Field(f, "txtOriginalTitle").Text = strTitle & " (original)"
         Field(f, "txtProductionYear").Text = "1999"
@@ -135,7 +138,7 @@ Friend Module Window
         Field(f, "cmbMPAARating").SelectedItem = "PG-13"
         Field(f, "txtDescription").Text = "Typed by hand."
         If Field(f, "aryItemDiscs").Count = 0 AndAlso (Field(f, "aryItemSeries").Count = 0 OrElse Not Field(f, "aryItemSeries")(0).ExcludeHolder) Then
-            Answering(Sub() Handle(f, "btnAddTitle_Click"), Press("btnButton2"))
+            Answering(Sub() Handle(f, "btnAddTitle_Click"), If(strFolder Is Nothing, {Press("btnButton2")}, {Press("btnButton1"), Folder(strFolder)}))
         Else
             Handle(f, "btnAddTitle_Click")
         End If
