@@ -21,6 +21,8 @@ Friend Module Installed
             bolDone = True
             ' WinForms connects to the X display first (a first connection made later, after the setup, failed now and then)
             Dim screen = SystemInformation.WorkingArea
+            ' Mono's file dialogs open on the desktop folder and stop on a message when it is missing
+            Directory.CreateDirectory(Environment.GetFolderPath(Environment.SpecialFolder.Desktop))
             ' HKLM follows MONO_REGISTRY_PATH when first used; HKCU lives under HOME, which Mono reads once at start,
             ' so its folder is set in Mono's registry directly (the child SetupHost gets the same through HOME).
             Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", Temp & "registry")
