@@ -16,7 +16,10 @@ Public Class WizardTests
 
     <STAThread> Public Shared Sub Main(args As String())
         Directory.CreateDirectory(Recorded)
-        Registry.LocalMachine.CreateSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion\Media Center\Service\Recording").SetValue("RecordPath", Recorded)
+        ' written to disk at once, as the start script seeds it: the wizard opens it by a path Mono finds only there
+        Using key = Registry.LocalMachine.CreateSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion\Media Center\Service\Recording")
+            key.SetValue("RecordPath", Recorded) : key.Flush()
+        End Using
         GetType(WizardTests).GetMethod(args(0)).Invoke(New WizardTests, Nothing)
     End Sub
 
