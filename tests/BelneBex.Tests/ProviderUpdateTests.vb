@@ -16,9 +16,9 @@ Public Class ProviderUpdateTests
         l.Start()
         Dim intPort = CType(l.LocalEndpoint, IPEndPoint).Port
         l.Stop()
-        Dim t As New Threading.Thread(Sub() WebStandIn.WebStandIn.Main({intPort.ToString(), Installed.Temp & "update.xml"})) With {.IsBackground = True}
-        t.Start()
-        Threading.Thread.Sleep(1000)
+        ' a process of its own: the stand-in keeps its data in shared fields, which the other tests' stand-in uses
+        Dim standIn = Process.Start(New ProcessStartInfo("mono", """" & Installed.Root & "/stubs/WebStandIn/bin/WebStandIn.exe"" " & intPort & " """ & Installed.Temp & "update.xml""") With {.UseShellExecute = False})
+        Threading.Thread.Sleep(2000)
         Dim proxy = WebRequest.DefaultWebProxy
         WebRequest.DefaultWebProxy = New WebProxy("http://127.0.0.1:" & intPort & "/")
         Try
@@ -35,6 +35,7 @@ Public Class ProviderUpdateTests
             Assert.False(Directory.Exists(Installed.Dir & "ModuleUpdates"))
         Finally
             WebRequest.DefaultWebProxy = proxy
+            standIn.Kill()
         End Try
         Assert.Empty(Installed.Errors)
     End Sub
