@@ -65,7 +65,7 @@ http {
             include /etc/nginx/fastcgi_params;
             fastcgi_param SCRIPT_FILENAME \$document_root\$fastcgi_script_name;
             fastcgi_param PATH_INFO "";
-            # the request that rewrites web.config (settings) gets no answer once the application restarts
+            # a request that rewrites web.config (settings) may get no answer if the application restarts under it
             fastcgi_read_timeout 15s;
         }
     }

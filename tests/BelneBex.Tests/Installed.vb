@@ -58,15 +58,24 @@ Friend Module Installed
     End Function
 
     Private Sub StartWebStandIn()
-        Dim l As New Sockets.TcpListener(IPAddress.Loopback, 0)
-        l.Start()
-        Dim intPort = CType(l.LocalEndpoint, IPEndPoint).Port
-        l.Stop()
+        Dim intPort = FreePort()
         Dim t As New Threading.Thread(Sub() WebStandIn.WebStandIn.Main({intPort.ToString(), Root & "/stubs/WebStandIn/data.xml"})) With {.IsBackground = True}
         t.Start()
         WebRequest.DefaultWebProxy = New WebProxy("http://127.0.0.1:" & intPort & "/")
         ' as belnebex.exe.config: the providers leave their responses open
         ServicePointManager.DefaultConnectionLimit = 100
+        WaitForListener(intPort)
+    End Sub
+
+    Friend Function FreePort() As Integer
+        Dim l As New Sockets.TcpListener(IPAddress.Loopback, 0)
+        l.Start()
+        FreePort = CType(l.LocalEndpoint, IPEndPoint).Port
+        l.Stop()
+    End Function
+
+    ' Waits until something listens on the port (at most 5 s).
+    Friend Sub WaitForListener(ByVal intPort As Integer)
         For i = 1 To 50
             Try
                 Using New Sockets.TcpClient("127.0.0.1", intPort)

@@ -12,13 +12,10 @@ Public Class ProviderUpdateTests
         x.Root.<providers>.@modules = Installed.Dir & "Modules/"
         x.Root.<providers>.<provider>.First(Function(p) p.@module = "OFDB.dll").@moduleversion = "101"
         x.Save(Installed.Temp & "update.xml")
-        Dim l As New Sockets.TcpListener(IPAddress.Loopback, 0)
-        l.Start()
-        Dim intPort = CType(l.LocalEndpoint, IPEndPoint).Port
-        l.Stop()
+        Dim intPort = Installed.FreePort()
         ' a process of its own: the stand-in keeps its data in shared fields, which the other tests' stand-in uses
         Dim standIn = Process.Start(New ProcessStartInfo("mono", """" & Installed.Root & "/stubs/WebStandIn/bin/WebStandIn.exe"" " & intPort & " """ & Installed.Temp & "update.xml""") With {.UseShellExecute = False})
-        Threading.Thread.Sleep(2000)
+        Installed.WaitForListener(intPort)
         Dim proxy = WebRequest.DefaultWebProxy
         WebRequest.DefaultWebProxy = New WebProxy("http://127.0.0.1:" & intPort & "/")
         Try
