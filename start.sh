@@ -16,7 +16,7 @@ export LANG=en_GB.UTF-8
 webstandin() {
     # the local stand-in for the web sites the code reads
     if ! (exec 3<>/dev/tcp/127.0.0.1/$WEBSTANDIN_PORT) 2>/dev/null; then
-        (cd "$ROOT/stubs/WebStandIn" && nohup mono bin/WebStandIn.exe "$WEBSTANDIN_PORT" > "$ROOT/out/webstandin.log" 2>&1 &)
+        (cd "$ROOT/stubs/WebStandIn" && exec nohup mono bin/WebStandIn.exe "$WEBSTANDIN_PORT" > "$ROOT/out/webstandin.log" 2>&1 &)
         for i in $(seq 50); do (exec 3<>/dev/tcp/127.0.0.1/$WEBSTANDIN_PORT) 2>/dev/null && break; sleep 0.2; done
     fi
 }

@@ -294,12 +294,10 @@ Partial Public Class AddMovie
         Dim strCharacter As String = InputBox(Common.LocalizationString(10686, "", False), "Assign actor", itmActor.Character)
 
 
-        ' Provide character
-
-        itmActor.Character = strCharacter
+        ' Provide character on a copy: the item in the Available list stays as it is
 
         ' InputBox returns an empty string on Cancel, so cancelling clears the character.
-        Return itmActor
+        Return New PersonListItem(itmActor.Name, itmActor.Biography, strCharacter, itmActor.ImageFile, itmActor.ImageWidth, itmActor.ImageHeight, itmActor.DataProvider, itmActor.DataProviderId, itmActor.DataLoaded)
 
     End Function
 

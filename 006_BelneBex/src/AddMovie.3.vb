@@ -112,6 +112,7 @@ Partial Public Class AddMovie
             sngHeight = picCover.Image.Height
         End If
 
+        strDirectorName = txtDirector.Text
         intDirectorId = 0
 
         ' Check if this director is in the db

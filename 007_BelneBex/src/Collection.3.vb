@@ -322,6 +322,7 @@ Partial Public Class Collection
         ' display.
         If System.IO.File.Exists(strExternalPlayerPath) Then
 
+            bolExternalPlayerExited = False
             Dim ThreadMount As New System.Threading.Thread(AddressOf ExternalPlayerThread)
             ThreadMount.Name = "ExecuteExternalPlayer " & strExternalPlayerParms
             ThreadMount.Start()

@@ -81,11 +81,22 @@ Namespace Global.System.Data.OleDb
             Next
 
             ' Jet DDL types: COUNTER; TEXT(n) and MEMO compare without case, as in Jet; YESNO is No by default
-            If IsMatch(s, "^\s*(CREATE|ALTER)\s+TABLE\b", NoCase) Then
+            ' and, as in Jet, keeps any non-zero as -1 (two triggers a column, dropped with the column)
+            Dim mtcTable As Text.RegularExpressions.Match = Match(s, "^\s*(CREATE|ALTER)\s+TABLE\s+(\w+)", NoCase)
+            If mtcTable.Success Then
+                Dim strTable As String = mtcTable.Groups(2).Value
+                Dim sbTriggers As New Text.StringBuilder
+                For Each mtcColumn As Text.RegularExpressions.Match In Matches(s, "(\w+)\s+YESNO\b", NoCase)
+                    For Each strEvent As String In {"INSERT", "UPDATE OF " & mtcColumn.Groups(1).Value}
+                        sbTriggers.AppendFormat("; CREATE TRIGGER ""yes/no {0}.{1} {2}"" AFTER {3} ON {0} WHEN NEW.{1} NOT IN (0, -1) BEGIN UPDATE {0} SET {1} = -1 WHERE rowid = NEW.rowid; END", strTable, mtcColumn.Groups(1).Value, strEvent.Split(" "c)(0), strEvent)
+                    Next
+                Next
+                Dim mtcDrop As Text.RegularExpressions.Match = Match(s, "\bDROP\s+COLUMN\s+(\w+)", NoCase)
+                If mtcDrop.Success Then s = String.Format("DROP TRIGGER IF EXISTS ""yes/no {0}.{1} INSERT""; DROP TRIGGER IF EXISTS ""yes/no {0}.{1} UPDATE""; ", strTable, mtcDrop.Groups(1).Value) & s
                 s = Replace(s, "\bCOUNTER(\s+CONSTRAINT\s+\w+)?(\s+PRIMARY\s+KEY)?", "INTEGER PRIMARY KEY AUTOINCREMENT", NoCase)
                 s = Replace(s, "\bTEXT\b(\s*\(\s*\d+\s*\))?", "TEXT$1 COLLATE NOCASE", NoCase)
                 s = Replace(s, "\bMEMO\b", "TEXT COLLATE NOCASE", NoCase)
-                s = Replace(s, "\bYESNO\b", "YESNO DEFAULT 0", NoCase)
+                s = Replace(s, "\bYESNO\b", "YESNO DEFAULT 0", NoCase).TrimEnd(";"c, " "c) & sbTriggers.ToString()
             End If
 
             Return Replace(s, ChrW(1) & "(\d+)" & ChrW(2), Function(m As Text.RegularExpressions.Match) lstLiterals(CInt(m.Groups(1).Value)))
