@@ -29,7 +29,8 @@ setup() {
 }
 
 mediacenter() {
-    # the Media Center PC's own registry key: where it records TV (Mono keeps the registry in files)
+    # the Media Center PC's own registry key: where it records TV (Mono keeps the registry in files); the wizard
+    # shares that folder, the web guide's recorder records into it
     local key="$MONO_REGISTRY_PATH/LocalMachine/software/microsoft/windows/currentversion/media center/service/recording"
     if [ ! -f "$key/values.xml" ]; then
         mkdir -p "$key" "$ROOT/out/Recorded TV"
@@ -55,6 +56,7 @@ case "$cmd" in
         cd "$ROOT/010_webguide3/src/bin" && exec mono MCEWizard.exe "$@" ;;
     webguide)
         webstandin
+        mediacenter
         exec bash "$ROOT/010_webguide3/serve.sh" "$@" ;;
     webstandin)
         webstandin ;;

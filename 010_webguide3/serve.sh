@@ -3,6 +3,7 @@
 # change) behind nginx on 127.0.0.1. Runs in the background and returns once the site answers.
 # Usage: serve.sh [start|stop]   Settings (environment): WEBGUIDE_PORT (8090), WEBGUIDE_FCGI_PORT (9123),
 # WEBGUIDE_SITE (the site folder, default src/ beside this script), WEBGUIDE_RUN (pids, logs, recorder state).
+# MONO_REGISTRY_PATH (default ../out/registry, as ./start.sh: the Media Center's Recording key with its RecordPath).
 HERE="$(cd "$(dirname "$0")" && pwd)"
 ROOT="$(cd "$HERE/.." && pwd)"
 PORT="${WEBGUIDE_PORT:-8090}"
@@ -23,7 +24,7 @@ stop() {
     rm -f "$RUN/supervisor.pid" "$RUN/fastcgi.pid" "$RUN/nginx.pid"
 }
 
-mkdir -p "$RUN/state" "$RUN/registry" "$RUN/tmp"
+mkdir -p "$RUN/state" "$RUN/tmp"
 if [ "$1" = "stop" ]; then stop; exit 0; fi
 stop
 rm -f "$RUN/stop"
@@ -41,7 +42,7 @@ export LANG=en_US.UTF-8
 export MONO_IOMAP=all
 export MCE_SYSTEM_FOLDER="$ROOT/stubs/MediaCenter/system32"   # the Media Center stand-in's ehome folder is beside it
 export MCE_STATE_FOLDER="${MCE_STATE_FOLDER:-$RUN/state}"
-export MONO_REGISTRY_PATH="${MONO_REGISTRY_PATH:-$RUN/registry}"
+export MONO_REGISTRY_PATH="${MONO_REGISTRY_PATH:-$ROOT/out/registry}"
 export no_proxy="localhost,127.0.0.1"
 
 cat > "$RUN/nginx.conf" <<EOF

@@ -204,9 +204,9 @@ Public Class program_info_recorded1
 			
 			' Streaming is offered only when a .wmv or .avi file sits next to the recording under
 			' the same name.
-			If File.Exists(rsi.FileName.ToLower.Replace(".dvr-ms", ".wmv")) = True Then
+			If File.Exists(Replace(rsi.FileName, ".dvr-ms", ".wmv", Compare:=CompareMethod.Text)) = True Then
 				button_stream_holder.Visible = True
-			ElseIf File.Exists(rsi.FileName.ToLower.Replace(".dvr-ms", ".avi")) = True Then
+			ElseIf File.Exists(Replace(rsi.FileName, ".dvr-ms", ".avi", Compare:=CompareMethod.Text)) = True Then
 				button_stream_holder.Visible = True
 			Else
 				button_stream_holder.Visible = False
@@ -291,12 +291,12 @@ Public Class program_info_recorded1
 			If rsi.FileName <> "" Then
 				
 				
-				If File.Exists(rsi.FileName.ToLower.Replace(".dvr-ms", ".wmv")) = True Then
+				If File.Exists(Replace(rsi.FileName, ".dvr-ms", ".wmv", Compare:=CompareMethod.Text)) = True Then
 					' The chosen file and the stream flag are handed to sendFile.aspx through
 					' session state.
-					Session("playfile") = rsi.FileName.ToLower.Replace(".dvr-ms", ".wmv")
-				ElseIf File.Exists(rsi.FileName.ToLower.Replace(".dvr-ms", ".avi")) = True Then
-					Session("playfile") = rsi.FileName.ToLower.Replace(".dvr-ms", ".avi")
+					Session("playfile") = Replace(rsi.FileName, ".dvr-ms", ".wmv", Compare:=CompareMethod.Text)
+				ElseIf File.Exists(Replace(rsi.FileName, ".dvr-ms", ".avi", Compare:=CompareMethod.Text)) = True Then
+					Session("playfile") = Replace(rsi.FileName, ".dvr-ms", ".avi", Compare:=CompareMethod.Text)
 				End If
 				
 				Session("stream") = True

@@ -47,9 +47,12 @@ Friend Class Recorder
         End Get
     End Property
 
+    ''' <summary>The Media Center's RecordPath (its Recording key); without one, recorded_tv in the state folder.</summary>
     Public ReadOnly Property RecordingFolder As String
         Get
-            Return Path.Combine(StateFolder, "recorded_tv")
+            Dim k As RegistryKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion\Media Center\Service\Recording")
+            Dim s As String = If(k Is Nothing, Nothing, CStr(k.GetValue("RecordPath")))
+            Return If(String.IsNullOrEmpty(s), Path.Combine(StateFolder, "recorded_tv"), s)
         End Get
     End Property
 
@@ -105,8 +108,10 @@ Friend Class Recorder
         it.Title = e.Program.Title
         it.EpisodeTitle = e.Program.EpisodeTitle
         it.Description = e.Program.Description
-        it.StartTime = e.StartTime
-        it.EndTime = e.EndTime
+        ' The recorder's item times include the request's padding (seconds; "5 before" is -300).
+        Dim req As RequestBase = FindRequest(requestId)
+        it.StartTime = e.StartTime.AddSeconds(If(req Is Nothing, 0, req.HardPrePadding))
+        it.EndTime = e.EndTime.AddSeconds(If(req Is Nothing, 0, req.HardPostPadding))
         it.CallSign = e.Service.CallSign
         it.ChannelNum = e.Channel.Number
         it.OriginalAir = e.Program.OriginalAirDate

@@ -96,7 +96,7 @@ Namespace ehiProxy
         End Function
 
         Public Function GetNextScheduleEntry() As ScheduleEntry
-            Return Entries.FirstOrDefault(Function(s) s.StartTime > Date.UtcNow)
+            Return Entries.Where(Function(s) s.StartTime > Date.UtcNow).OrderBy(Function(s) s.StartTime).FirstOrDefault()
         End Function
     End Class
 

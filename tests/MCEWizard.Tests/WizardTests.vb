@@ -139,6 +139,14 @@ Public Class WizardTests
         Dim f = Open()
         Answer("Yes", Sub() Handle(f, "share_folder_Click"))
         Assert.Equal("Recorded TV=" & Recorded, File.ReadAllText(Path.Combine(Site, "shares")).Trim())
+        Ctl(f, "TabControl1").SelectedTab = Ctl(f, "share_page")
+        Assert.True(Ctl(f, "share_link").Visible)
+        Handle(f, "share_link_LinkClicked", New LinkLabelLinkClickedEventArgs(Ctl(f, "share_link").Links(0)))
+        For i = 1 To 50
+            If File.Exists(Path.Combine(Site, "opened")) Then Exit For
+            Threading.Thread.Sleep(100)
+        Next
+        Assert.Equal("\\" & Net.Dns.GetHostName() & "\Recorded TV", File.ReadAllText(Path.Combine(Site, "opened")).Trim())
     End Sub
 
     <Fact> Public Sub RefreshLooksUpTheAddresses()

@@ -118,6 +118,22 @@ Public Class PageTests
         Assert.Contains("3.0.15", U.Get("about.aspx"))
     End Sub
 
+    ' The recordings folder (the Media Center's RecordPath) has capitals in its path.
+    <Fact> Sub RecordedShow_OffersStream()
+        Assert.Contains("program_info_recorded1$button_stream", U.Get("program_info_popup.aspx?guid=1&recorded=1"))
+    End Sub
+
+    ' Shared as the wizard shares it, a recorded show offers Delete, which goes through the Recycler.
+    <Fact> Sub RecordedShow_DeletedThroughTheShare()
+        Dim psi As New ProcessStartInfo(Path.Combine(S.Repo, "stubs/WindowsTools/net"), "share ""Recorded TV""=""" & S.Recorded & """") With {.UseShellExecute = False}
+        psi.EnvironmentVariables("NET_SHARES") = Path.Combine(S.Root, "shares")
+        Process.Start(psi).WaitForExit()
+        Dim recording As String = Directory.GetFiles(S.Recorded, "*_2.dvr-ms").Single()
+        U.Post(U.Get("program_info_popup.aspx?guid=2&recorded=1"), "program_info_recorded1$button_delete")
+        Assert.False(File.Exists(recording))
+        Assert.DoesNotContain("getInfo(&#39;2&#39;,true)", U.Get("recordings.aspx"))
+    End Sub
+
     <Fact> Sub Mobile_RecordsAndCancels()
         Assert.Contains("mobile_program_info_popup.aspx?guid=", U.Get("mobile/"))
         Dim url As String = "mobile/mobile_program_info_popup.aspx?guid=" & Site.Entry(7, 3, 10)

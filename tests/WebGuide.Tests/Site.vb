@@ -3,6 +3,7 @@ Public Class Site
     Implements IDisposable
     Public ReadOnly Root As String = Path.Combine(Path.GetTempPath(), "webguide-test-" & Guid.NewGuid().ToString("N"))
     Public ReadOnly Repo As String
+    Public ReadOnly Recorded As String = Path.Combine(Root, "Recorded TV")
     Public ReadOnly User As New Session()
 
     Public Sub New()
@@ -19,6 +20,10 @@ Public Class Site
         Next
         Dim cfg As String = Path.Combine(Root, "site", "web.config")
         File.WriteAllText(cfg, File.ReadAllText(cfg).Replace("key=""password"" value=""""", "key=""password"" value=""pw"""))
+        ' the Media Center's Recording key, as the start script seeds it
+        Dim key As String = Path.Combine(Root, "registry/LocalMachine/software/microsoft/windows/currentversion/media center/service/recording")
+        Directory.CreateDirectory(key)
+        File.WriteAllText(Path.Combine(key, "values.xml"), "<values><value name=""RecordPath"" type=""string"">" & Recorded & "</value></values>")
         Assert.Equal(0, Serve(""))
         Login()
     End Sub
@@ -35,6 +40,7 @@ Public Class Site
         psi.EnvironmentVariables("WEBGUIDE_RUN") = Path.Combine(Root, "run")
         psi.EnvironmentVariables("WEBGUIDE_PORT") = "8190"
         psi.EnvironmentVariables("WEBGUIDE_FCGI_PORT") = "9223"
+        psi.EnvironmentVariables("MONO_REGISTRY_PATH") = Path.Combine(Root, "registry")
         psi.EnvironmentVariables.Remove("MCE_STATE_FOLDER")
         Using p As Process = Process.Start(psi)
             p.WaitForExit()
