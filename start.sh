@@ -11,6 +11,7 @@ export http_proxy="http://127.0.0.1:$WEBSTANDIN_PORT"
 export no_proxy="localhost"
 # the Windows tools the programs start (browser, net) and the culture of a European PC (providers give dd/MM/yyyy dates)
 export PATH="$ROOT/stubs/WindowsTools:$PATH" NET_SHARES="$ROOT/out/net-shares" EXPLORER_LOG="$ROOT/out/explorer.log"
+export HOST_SETUP_LOG="$ROOT/out/host-setup.log"
 export LANG=en_GB.UTF-8
 
 webstandin() {
@@ -37,6 +38,13 @@ mediacenter() {
     fi
 }
 
+aspnetregiis() {
+    # ASP.NET 1.1's aspnet_regiis.exe as the wizard starts it ("\Windows\Microsoft.NET\Framework\v1.1.4322\aspnet_regiis.exe"):
+    # Mono finds that name as written in the working folder (the wizard's), then runs /Windows/... (outside the repository)
+    local stub="$ROOT/stubs/WindowsTools/aspnet_regiis.exe" dir=/Windows/Microsoft.NET/Framework/v1.1.4322
+    mkdir -p "$dir" && ln -sf "$stub" "$dir/" && ln -sf "$stub" "$ROOT/010_webguide3/src/bin/"'\Windows\Microsoft.NET\Framework\v1.1.4322\aspnet_regiis.exe'
+}
+
 mkdir -p "$ROOT/out"
 cmd="$1"; shift
 case "$cmd" in
@@ -52,7 +60,10 @@ case "$cmd" in
         setup "$@" ;;
     wizard)
         mediacenter
-        cd "$ROOT/010_webguide3/src/bin" && exec mono MCEWizard.exe "$@" ;;
+        webstandin
+        aspnetregiis
+        # one wizard at a time, as its named mutex means (on Mono a named mutex is seen by its own process only)
+        cd "$ROOT/010_webguide3/src/bin" && exec flock -n -o "$ROOT/out/wizard.lock" mono MCEWizard.exe "$@" ;;
     webguide)
         webstandin
         exec bash "$ROOT/010_webguide3/serve.sh" "$@" ;;

@@ -1,8 +1,9 @@
 ' Stands in for the web sites and services the programs call: amazon.de's XML API, allocine.fr and
 ' ofdb.de (pages and images), the Media Center DVD-info service and its covers, the web guide's
-' lanrorio.com SOAP service, www.filmcatalog.example (version page) and the product's own web
-' service (the WebService setting). A small HTTP server on 127.0.0.1 that answers by requested host
-' and path from data.xml; callers with fixed host names reach it through http_proxy.
+' lanrorio.com SOAP service, www.filmcatalog.example (version page), whatismyip.com (the caller's own
+' address) and the product's own web service (the WebService setting). A small HTTP server on
+' 127.0.0.1 that answers by requested host and path from data.xml; callers with fixed host names
+' reach it through http_proxy.
 ' Usage: WebStandIn.exe [port (8089)] [data file (..\data.xml beside bin\)]
 
 Public Module WebStandIn
@@ -81,7 +82,7 @@ Public Module WebStandIn
                 Dim query As Dictionary(Of String, String) = ParseQuery(If(q < 0, "", target.Substring(q + 1)))
                 Dim res As Reply = Nothing
                 Try
-                    res = Route(host, Decode(If(q < 0, target, target.Substring(0, q))).Replace("\", "/"), query, body)
+                    res = Route(host, Decode(If(q < 0, target, target.Substring(0, q))).Replace("\", "/"), query, body, CType(client.Client.RemoteEndPoint, IPEndPoint).Address)
                 Catch ex As Exception
                     Console.WriteLine(ex.ToString())
                     res = Text("500 Internal Server Error", "text/plain", ex.Message, Encoding.UTF8)
@@ -220,7 +221,7 @@ Public Module WebStandIn
 
 #End Region
 
-    Private Function Route(ByVal host As String, ByVal p As String, ByVal q As Dictionary(Of String, String), ByVal body As String) As Reply
+    Private Function Route(ByVal host As String, ByVal p As String, ByVal q As Dictionary(Of String, String), ByVal body As String, ByVal caller As IPAddress) As Reply
         Select Case host
             Case "webservices.amazon.de"
                 If p = "/onca/xml" Then Return Amazon(q)
@@ -239,6 +240,8 @@ Public Module WebStandIn
             Case "www.filmcatalog.example"
                 If p = "/version" Then Return Text("200 OK", "text/plain", Data.@version, Encoding.ASCII)
                 If p = "/" OrElse p = "/forum.aspx" Then Return Html("<html><body><h1>Film catalogue</h1><p>Latest version: " & Data.@version & "</p></body></html>", Encoding.UTF8)
+            Case "whatismyip.com"
+                If p = "/" Then Return Html("<html><body><h1>Your IP address is <a href=""javascript:displaycopy('" & caller.ToString() & "')"">" & caller.ToString() & "</a></h1></body></html>", Encoding.ASCII)
             Case Else
                 Return Service(p, q)
         End Select

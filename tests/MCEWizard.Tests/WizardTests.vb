@@ -34,6 +34,7 @@ Public Class WizardTests
         p.EnvironmentVariables("PATH") = Path.Combine(Root, "stubs/WindowsTools") & ":" & p.EnvironmentVariables("PATH")
         p.EnvironmentVariables("NET_SHARES") = Path.Combine(Site, "shares")
         p.EnvironmentVariables("EXPLORER_LOG") = Path.Combine(Site, "opened")
+        p.EnvironmentVariables("HOST_SETUP_LOG") = Path.Combine(Site, "host-setup")
         File.Delete(Path.Combine(Site, "shares")) : File.Delete(Path.Combine(Site, "opened"))
         Using c = Process.Start(p)
             Dim err = c.StandardError.ReadToEndAsync()
@@ -141,13 +142,51 @@ Public Class WizardTests
         Assert.Equal("Recorded TV=" & Recorded, File.ReadAllText(Path.Combine(Site, "shares")).Trim())
     End Sub
 
+    ' The lines a stand-in has written to log so far, once there are n of them (waits at most 5 s).
+    Private Shared Function Lines(log As String, n As Integer) As String()
+        For i = 1 To 50
+            If File.Exists(log) AndAlso File.ReadAllLines(log).Length >= n Then Exit For
+            Threading.Thread.Sleep(100)
+        Next
+        Return If(File.Exists(log), File.ReadAllLines(log), {})
+    End Function
+
+    <Fact> Public Sub LoadPreparesTheHostThroughTheWindowsTools()
+        If RanInChild() Then Return
+        ' aspnet_regiis laid as the start script lays it: its name as written in the working folder, and /Windows/...
+        Process.Start("sh", "-c ""mkdir -p /Windows/Microsoft.NET/Framework/v1.1.4322 && for l in /Windows/Microsoft.NET/Framework/v1.1.4322/ '\Windows\Microsoft.NET\Framework\v1.1.4322\aspnet_regiis.exe'; do ln -sf '" & Root & "/stubs/WindowsTools/aspnet_regiis.exe' $l; done""").WaitForExit()
+        Dim log = Path.Combine(Site, "host-setup")
+        File.Delete(log)
+        Open()
+        Assert.Equal({"cscript \InetPub\AdminScripts\adsutil.vbs set w3svc/MaxConnections 40", "aspnet_regiis.exe -i", "cacls.exe " & Site & "\web.config /E /G ASPNET:F",
+                      "dcomperm -al {FA018B44-5E9F-4875-B127-5085A1B02ABD} set aspnet permit level:la"},
+                     Lines(log, 4).OrderBy(Function(l) CInt(l.Split(" "c)(0))).Select(Function(l) l.Substring(l.IndexOf(" "c) + 1)))
+    End Sub
+
     <Fact> Public Sub RefreshLooksUpTheAddresses()
         If RanInChild() Then Return
+        ' the web stand-in, as the start script starts it for the wizard, answers whatismyip.com with the address it sees
+        Dim l As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0) : l.Start()
+        Dim port = CType(l.LocalEndpoint, Net.IPEndPoint).Port : l.Stop()
+        Dim t As New Threading.Thread(Sub() WebStandIn.WebStandIn.Main({port.ToString(), Path.Combine(Root, "stubs/WebStandIn/data.xml")})) With {.IsBackground = True}
+        t.Start()
+        For i = 1 To 50
+            Try
+                Using New Net.Sockets.TcpClient("127.0.0.1", port)
+                End Using
+                Exit For
+            Catch ex As Net.Sockets.SocketException
+                Threading.Thread.Sleep(100)
+            End Try
+        Next
+        Net.WebRequest.DefaultWebProxy = New Net.WebProxy("http://127.0.0.1:" & port & "/")
         Dim f = Open()
-        Ctl(f, "ip_label").Text = "" : Ctl(f, "internal_host_link").Text = ""
+        Ctl(f, "ip_label").Text = "" : Ctl(f, "host_link").Text = "" : Ctl(f, "internal_host_link").Text = ""
         Handle(f, "Button2_Click")
-        Assert.NotEqual("", Ctl(f, "ip_label").Text)
+        Assert.Contains("127.0.0.1", Ctl(f, "ip_label").Text)
         Assert.Equal("http://" & Net.Dns.GetHostName() & "/site", Ctl(f, "internal_host_link").Text)
+        Handle(f, "host_link_LinkClicked", New LinkLabelLinkClickedEventArgs(Ctl(f, "host_link").Links(0)))
+        Assert.Equal({"http://" & Net.Dns.GetHostByAddress("127.0.0.1").HostName & "/site"}, Lines(Path.Combine(Site, "opened"), 1))
     End Sub
 
     <Fact> Public Sub MoreInfoExplainsTheExchange()
