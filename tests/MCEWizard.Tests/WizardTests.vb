@@ -143,11 +143,7 @@ Public Class WizardTests
         Ctl(f, "TabControl1").SelectedTab = Ctl(f, "share_page")
         Assert.True(Ctl(f, "share_link").Visible)
         Handle(f, "share_link_LinkClicked", New LinkLabelLinkClickedEventArgs(Ctl(f, "share_link").Links(0)))
-        For i = 1 To 50
-            If File.Exists(Path.Combine(Site, "opened")) Then Exit For
-            Threading.Thread.Sleep(100)
-        Next
-        Assert.Equal("\\" & Net.Dns.GetHostName() & "\Recorded TV", File.ReadAllText(Path.Combine(Site, "opened")).Trim())
+        Assert.Equal({"\\" & Net.Dns.GetHostName() & "\Recorded TV"}, Lines(Path.Combine(Site, "opened"), 1))
     End Sub
 
     ' The lines a stand-in has written to log so far, once there are n of them (waits at most 5 s).
