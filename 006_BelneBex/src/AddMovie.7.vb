@@ -556,7 +556,7 @@ Partial Public Class AddMovie
                             strImageTmb = "tmb" + strGuid + ".jpg"
                             strImageOnl = "onl" + strGuid + ".jpg"
                             strImageOut = "out" + strGuid + ".jpg"
-                            Me.picCover.Image.Save(GetDatabasePath() & "NewCovers\" & strImage, Imaging.ImageFormat.Jpeg)
+                            Me.picCover.Image.Save(GetDatabasePath() & "NewCovers" & Path.DirectorySeparatorChar & strImage, Imaging.ImageFormat.Jpeg)
                             Dim intWidth As Integer = Me.picCover.Image.Width
                             Dim intHeight As Integer = Me.picCover.Image.Height
                             Dim intWidthStart As Integer = 1
@@ -572,25 +572,25 @@ Partial Public Class AddMovie
                             Dim g2 As Graphics = Graphics.FromImage(bm2)
                             g2.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
                             g2.DrawImage(Me.picCover.Image, 0, 0, intWidthStart, intHeigthStart)
-                            bm2.Save(GetDatabasePath() & "NewCovers\" & strImageTmb, Imaging.ImageFormat.Jpeg)
+                            bm2.Save(GetDatabasePath() & "NewCovers" & Path.DirectorySeparatorChar & strImageTmb, Imaging.ImageFormat.Jpeg)
                             bm2.Dispose()
 
                             Dim bm3 As Bitmap = New Bitmap(Me.picCover.Image, intWidthStart, intHeigthStart)
                             Dim g3 As Graphics = Graphics.FromImage(bm3)
                             g3.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
                             g3.DrawImage(Me.picCover.Image, 0, 0, intWidthStart, intHeigthStart)
-                            g3.DrawImage(Image.FromFile(Common.GetInstallPath() & "Images\Online.png"), intWidthStart - 56, 0, 56, 56)
+                            g3.DrawImage(Image.FromFile(Common.GetInstallPath() & "Images" & Path.DirectorySeparatorChar & "Online.png"), intWidthStart - 56, 0, 56, 56)
 
-                            bm3.Save(GetDatabasePath() & "NewCovers\" & strImageOnl, Imaging.ImageFormat.Jpeg)
+                            bm3.Save(GetDatabasePath() & "NewCovers" & Path.DirectorySeparatorChar & strImageOnl, Imaging.ImageFormat.Jpeg)
                             bm3.Dispose()
 
                             Dim bm4 As Bitmap = New Bitmap(Me.picCover.Image, intWidthStart, intHeigthStart)
                             Dim g4 As Graphics = Graphics.FromImage(bm4)
                             g4.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
                             g4.DrawImage(Me.picCover.Image, 0, 0, intWidthStart, intHeigthStart)
-                            g4.DrawImage(Image.FromFile(Common.GetInstallPath() & "Images\Out.png"), intWidthStart - 56, 0, 56, 56)
+                            g4.DrawImage(Image.FromFile(Common.GetInstallPath() & "Images" & Path.DirectorySeparatorChar & "Out.png"), intWidthStart - 56, 0, 56, 56)
 
-                            bm4.Save(GetDatabasePath() & "NewCovers\" & strImageOut, Imaging.ImageFormat.Jpeg)
+                            bm4.Save(GetDatabasePath() & "NewCovers" & Path.DirectorySeparatorChar & strImageOut, Imaging.ImageFormat.Jpeg)
                             bm4.Dispose()
 
 
@@ -1401,7 +1401,7 @@ Partial Public Class AddMovie
                 Dim strTitle As String = arReader2.GetString(1)
                 Dim strCover As String = ""
                 If Not arReader2.IsDBNull(2) Then
-                    strCover = GetDatabasePath() & "Covers\" & arReader2.GetString(2) & ".jpg"
+                    strCover = GetDatabasePath() & "Covers" & Path.DirectorySeparatorChar & arReader2.GetString(2) & ".jpg"
                 End If
                 If strCover <> "" Then
                     If System.IO.File.Exists(strCover) Then
@@ -1433,10 +1433,10 @@ Partial Public Class AddMovie
                             Dim g2 As Graphics = Graphics.FromImage(bm2)
                             g2.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
                             g2.DrawImage(Me.picCover.Image, 0, 0, intWidthStart, intHeigthStart)
-                            g2.DrawImage(Image.FromFile(Common.GetInstallPath() & "Images\SeriesBoxSet.png"), intWidthStart - 56, 0, 56, 56)
+                            g2.DrawImage(Image.FromFile(Common.GetInstallPath() & "Images" & Path.DirectorySeparatorChar & "SeriesBoxSet.png"), intWidthStart - 56, 0, 56, 56)
 
 
-                            bm2.Save(GetDatabasePath() & "Covers\" & strImageTmbSerie, Imaging.ImageFormat.Jpeg)
+                            bm2.Save(GetDatabasePath() & "Covers" & Path.DirectorySeparatorChar & strImageTmbSerie, Imaging.ImageFormat.Jpeg)
                             bm2.Dispose()
                             img.Dispose()
                         End If
