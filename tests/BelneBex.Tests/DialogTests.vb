@@ -65,7 +65,7 @@ Public Class DialogTests
         Assert.Equal("1 " & strFolder & "|3 Shelf 3|4 changer a 12", String.Join("|", {1, 3, 4}.Select(Function(i) i & " " & Linked("SELECT nvcLocation FROM tblDiscs WHERE intLocation = " & i, intId) & If(i = 4, " " & Linked("SELECT nvcSlot FROM tblDiscs WHERE intLocation = 4", intId), ""))))
     End Sub
 
-    ' New actors (one with photo and biography) given characters; then the title's actors filtered, edited and ordered.
+    ' New actors (one with photo and biography) given characters, one then edited; then the title's actors filtered, edited and ordered.
     <Fact> Public Sub ActorsAreCreatedAddedEditedAndOrdered()
         Dim strPhoto = NewFile("nina.jpg")
         Dim create = Sub(d As Form, strName As String, strCharacter As String)
@@ -79,6 +79,9 @@ Public Class DialogTests
         Answering(Sub() Handle(f, "btnEditActors_Click"), Use(Of Form)(Sub(d)
                                                                           create(d, "Nina Actor", "The Hero")
                                                                           create(d, "Omar Actor", "The Friend")
+                                                                          ' editing an actor of the Available list leaves the character in the cast
+                                                                          Pick(d, "lstAvailable", "Nina Actor")
+                                                                          Answering(Sub() Handle(d, "btnEditItem_Click"), Press("btnOK"))
                                                                       End Sub))
         Dim intId = AddTyped(f, "Actor Title")
         Assert.Equal("The Hero", Linked("SELECT nvcCharacter FROM tblTitleActor, tblActors WHERE tblActors.intId = intActor AND nvcName = 'Nina Actor'", intId))

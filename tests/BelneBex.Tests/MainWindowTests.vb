@@ -41,6 +41,15 @@ Public Class MainWindowTests
         Assert.Equal(CStr(CInt(strNumber) + 1), Text(f, "txtCollectionNumber"))
     End Sub
 
+    ' Two titles typed with a director each: each title is linked to the director of the name typed.
+    <Fact> Public Sub TypedDirectorIsStoredByName()
+        Dim ids = {"Anna Brook", "Tom Reyes"}.Select(Function(s)
+                                                        Field(f, "txtDirector").Text = s
+                                                        Return AddTyped(f, "Directed by " & s)
+                                                    End Function).ToList()
+        Assert.Equal("Anna Brook|Tom Reyes", String.Join("|", ids.Select(Function(i) Scalar("SELECT tblDirectors.nvcName FROM tblDirectors, tblTitles WHERE tblDirectors.intId = intDirector AND tblTitles.intId = " & i))))
+    End Sub
+
     <Fact> Public Sub AnEmptyTitleIsRefused()
         Dim n = Scalar("SELECT COUNT(*) FROM tblTitles")
         Dim shown As New List(Of String)

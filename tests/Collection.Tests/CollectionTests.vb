@@ -134,6 +134,9 @@ Public Class CollectionTests
         Assert.Equal("1:Alpha", Items(objCollection.GetFocusTable("Titles", "List", "tblTitles.nvcLocalTitle", "ASC", "Filter", "1", 4, 1, False, False, False)))
         Assert.True(objCollection.RemoveFilter(1))
         Assert.Equal("", objCollection.GetFilterNames())
+        ' watched set with 1 counts as Yes, as in Jet: the filter of watched titles lists it
+        Assert.True(objCollection.CreateFilter("Watched", 2, 0, 0, 1900, 2100, 0, 500, 0, 10, 0, 10, "0", "0"))
+        Assert.Equal("2:Beta", Items(objCollection.GetFocusTable("Titles", "List", "tblTitles.nvcLocalTitle", "ASC", "Filter", "2", 4, 1, False, False, False)))
         Assert.Equal({"'Favourites'", "1"}, {objCollection.GetCategoryNames(), objCollection.GetCategoryIds()})
         ' removing a title with its disc folder; its box set goes with it
         Assert.True(objCollection.RemoveTitle(1, True))

@@ -40,6 +40,10 @@ Public Class PlaybackTests
         Assert.Equal("", c.StartExternalPlayer(strMovie))
         Assert.True(WaitFor(Function() c.IsExternalPlayerExited()))
         Assert.Equal("Play" & vbTab & "/play" & vbTab & strMovie & vbLf & "Played" & vbTab & strMovie & vbTab & "5" & vbLf, File.ReadAllText(Dir & "Player/Player.log"))
+        ' a second playback is not reported exited before its player exits
+        Assert.Equal("", c.StartExternalPlayer(strMovie))
+        Assert.False(c.IsExternalPlayerExited())
+        Assert.True(WaitFor(Function() c.IsExternalPlayerExited()))
     End Sub
 
     ' A one-file ISO 9660 image: VIDEO_TS\VIDEO_TS.IFO.
