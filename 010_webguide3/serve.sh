@@ -14,7 +14,7 @@ MEDIA=/tmp/webguide3-media
 stop() {
     touch "$RUN/stop"
     [ -f "$RUN/supervisor.pid" ] && kill "$(cat "$RUN/supervisor.pid")" 2>/dev/null
-    [ -f "$RUN/fastcgi.pid" ] && kill "$(cat "$RUN/fastcgi.pid")" 2>/dev/null
+    [ -f "$RUN/fastcgi.pid" ] && kill "$(cat "$RUN/fastcgi.pid")" 2>/dev/null && kill -CONT "$(cat "$RUN/fastcgi.pid")"
     [ -f "$RUN/nginx.pid" ] && kill "$(cat "$RUN/nginx.pid")" 2>/dev/null
     for i in $(seq 50); do
         (exec 3<>/dev/tcp/127.0.0.1/$PORT) 2>/dev/null || (exec 3<>/dev/tcp/127.0.0.1/$FCGI_PORT) 2>/dev/null || break
@@ -65,23 +65,36 @@ http {
             include /etc/nginx/fastcgi_params;
             fastcgi_param SCRIPT_FILENAME \$document_root\$fastcgi_script_name;
             fastcgi_param PATH_INFO "";
-            # a request that rewrites web.config (settings) may get no answer if the application restarts under it
-            fastcgi_read_timeout 15s;
         }
     }
 }
 EOF
 
-# Supervisor: starts the FastCGI server again whenever it exits, until "stop".
-(
+# Supervisor: holds the FastCGI socket (perl opens it) and runs the FastCGI server on it (as its standard input,
+# --socket=pipe), again whenever it exits or the site's web.config, Global.asax or bin/*.dll change, until "stop".
+# Mono's own restart on such a change is off (MONO_MANAGED_WATCHER): it unloads the application without waiting for the
+# requests in it. The old server is stopped once no request is in flight in it; requests that come meanwhile wait in
+# the socket's queue for the new server.
+supervise() {
+    files() { stat -c %y "$SITE"/web.config "$SITE"/Global.asax "$SITE"/bin/*.dll 2>&1; }
+    busy() { ss -Htnp state established "( sport = :$FCGI_PORT )" | grep -q "pid=$pid,"; }
+    exec 3<&0 < /dev/null
     while [ ! -f "$RUN/stop" ]; do
-        (cd "$SITE" && exec fastcgi-mono-server4 --applications=/:"$SITE" --socket=tcp:127.0.0.1:$FCGI_PORT \
-            --logfile="$RUN/fastcgi.log" --loglevels=Standard >> "$RUN/fastcgi.out" 2>&1) &
-        echo $! > "$RUN/fastcgi.pid"
-        wait $!
+        (cd "$SITE" && MONO_MANAGED_WATCHER=disabled exec fastcgi-mono-server4 --applications=/:"$SITE" --socket=pipe \
+            --logfile="$RUN/fastcgi.log" --loglevels=Standard <&3 >> "$RUN/fastcgi.out" 2>&1) &
+        pid=$!; echo $pid > "$RUN/fastcgi.pid"; old=$(files)
+        while kill -0 $pid 2>/dev/null && [ "$(files)" = "$old" ]; do sleep 0.2; done
+        until kill -STOP $pid 2>/dev/null && sleep 0.05 && ! busy; do
+            kill -CONT $pid 2>/dev/null || break; while busy; do sleep 0.02; done
+        done
+        kill -KILL $pid 2>/dev/null; wait $pid 2>/dev/null
         sleep 0.5
     done
-) < /dev/null > /dev/null 2>&1 &
+}
+export -f supervise; export RUN SITE FCGI_PORT
+perl -MSocket -e 'socket(my $s, PF_INET, SOCK_STREAM, 0); setsockopt($s, SOL_SOCKET, SO_REUSEADDR, 1);
+    bind($s, sockaddr_in(shift, INADDR_LOOPBACK)) && listen($s, 64) && open(STDIN, "<&", $s) or die "$!\n"; exec @ARGV' \
+    $FCGI_PORT bash -c supervise >> "$RUN/fastcgi.out" 2>&1 &
 echo $! > "$RUN/supervisor.pid"
 
 nginx -c "$RUN/nginx.conf" || { stop; exit 1; }

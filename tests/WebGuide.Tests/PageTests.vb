@@ -106,16 +106,27 @@ Public Class PageTests
         Assert.Equal("sample holiday video" & vbLf, U.Post(p, "item_list$ctl00$ctl00"))
     End Sub
 
-    <Fact> Sub Settings_SavesWebConfigAndSiteGoesOn()
-        Dim p As String = U.Get("settings.aspx")
-        Try
-            U.Post(p, "save_button", "use_password", "on", "password", "pw", "homepage_rows", "2", "color_grid", "on")
-        Catch ex As WebException
-            ' The application restarts on the new web.config before this request is answered.
-        End Try
-        Assert.Contains("key=""homepage_rows"" value=""2""", File.ReadAllText(Path.Combine(S.Root, "site", "web.config")))
+    <Fact> Sub Settings_EverySaveAnswersAndAnEarlierPagePostsBack()
+        Dim earlier As String = U.Get("settings.aspx")
+        For Each rows As String In {"2", "3", "5", "6", "8", "10", "2", "3", "5", "6"}
+            U.Post(U.Get("settings.aspx"), "save_button", "use_password", "on", "password", "pw", "homepage_rows", rows, "color_grid", "on")
+            Assert.Matches("/(password\.aspx)?$", U.LastUrl)
+            Assert.Contains("selected=""selected"" value=""" & rows & """", U.Get("settings.aspx"))
+        Next
+        Restarted()
+        U.Post(earlier, "save_button", "use_password", "on", "password", "pw", "color_grid", "on")
+        Assert.Contains("selected=""selected"" value=""4""", U.Get("settings.aspx"))
+        Restarted()
         S.Login()
-        Assert.Contains("3.0.15", U.Get("about.aspx"))
+    End Sub
+
+    ''' <summary>Waits until the site has been started anew since web.config last changed (its log-ins are lost then).</summary>
+    Private Sub Restarted()
+        Dim pid As String = Path.Combine(S.Root, "run", "fastcgi.pid"), cfg As String = Path.Combine(S.Root, "site", "web.config")
+        For i As Integer = 1 To 100
+            If File.GetLastWriteTimeUtc(pid) > File.GetLastWriteTimeUtc(cfg) Then Return
+            Threading.Thread.Sleep(100)
+        Next
     End Sub
 
     <Fact> Sub Mobile_RecordsAndCancels()
