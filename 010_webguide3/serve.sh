@@ -1,6 +1,6 @@
 #!/bin/bash
-# Serves the web guide: fastcgi-mono-server4 (restarted whenever it exits, e.g. after a web.config
-# change) behind nginx on 127.0.0.1. Runs in the background and returns once the site answers.
+# Serves the web guide: fastcgi-mono-server4 (restarted whenever it exits or the site's web.config changes, between
+# requests) behind nginx on 127.0.0.1. Runs in the background and returns once the site answers.
 # Usage: serve.sh [start|stop]   Settings (environment): WEBGUIDE_PORT (8090), WEBGUIDE_FCGI_PORT (9123),
 # WEBGUIDE_SITE (the site folder, default src/ beside this script), WEBGUIDE_RUN (pids, logs, recorder state).
 # MONO_REGISTRY_PATH (default ../out/registry, as ./start.sh: the Media Center's Recording key with its RecordPath).
