@@ -41,9 +41,10 @@ mediacenter() {
 
 aspnetregiis() {
     # ASP.NET 1.1's aspnet_regiis.exe as the wizard starts it ("\Windows\Microsoft.NET\Framework\v1.1.4322\aspnet_regiis.exe"):
-    # Mono finds that name as written in the working folder (the wizard's), then runs /Windows/... (outside the repository)
+    # Mono's Shell finds that name as written in the working folder (the wizard's: out/), then runs /Windows/... (outside
+    # the repository)
     local stub="$ROOT/stubs/WindowsTools/aspnet_regiis.exe" dir=/Windows/Microsoft.NET/Framework/v1.1.4322
-    mkdir -p "$dir" && ln -sf "$stub" "$dir/" && ln -sf "$stub" "$ROOT/010_webguide3/src/bin/"'\Windows\Microsoft.NET\Framework\v1.1.4322\aspnet_regiis.exe'
+    mkdir -p "$dir" && ln -sf "$stub" "$dir/" && ln -sf "$stub" "$ROOT/out/"'\Windows\Microsoft.NET\Framework\v1.1.4322\aspnet_regiis.exe'
 }
 
 mkdir -p "$ROOT/out"
@@ -64,7 +65,7 @@ case "$cmd" in
         webstandin
         aspnetregiis
         # one wizard at a time, as its named mutex means (on Mono a named mutex is seen by its own process only)
-        cd "$ROOT/010_webguide3/src/bin" && exec flock -n -o "$ROOT/out/wizard.lock" mono MCEWizard.exe "$@" ;;
+        cd "$ROOT/out" && exec flock -n -o "$ROOT/out/wizard.lock" mono "$ROOT/010_webguide3/src/bin/MCEWizard.exe" "$@" ;;
     webguide)
         webstandin
         mediacenter
