@@ -204,13 +204,9 @@ Public Class WizardTests
         For Each link In {"faq_link", "internal_host_link"}
             Handle(f, link & "_LinkClicked", New LinkLabelLinkClickedEventArgs(Ctl(f, link).Links(0)))
         Next
-        Dim log = Path.Combine(Site, "opened")
-        For i = 1 To 50
-            If File.Exists(log) AndAlso File.ReadAllLines(log).Length = 2 Then Exit For
-            Threading.Thread.Sleep(100)
-        Next
-        Assert.Contains("http://lanrorio.com/webguide/faq.aspx", File.ReadAllLines(log))
-        Assert.Contains("http://" & Net.Dns.GetHostName() & "/site", File.ReadAllLines(log))
+        Dim opened = Lines(Path.Combine(Site, "opened"), 2)
+        Assert.Contains("http://lanrorio.com/webguide/faq.aspx", opened)
+        Assert.Contains("http://" & Net.Dns.GetHostName() & "/site", opened)
     End Sub
 
     <Fact> Public Sub ClosingWithUnsavedChangesAsksToSave()
