@@ -331,7 +331,7 @@ Partial Public Class AddMovie
         End If
     End Sub
     Private Function OpenDatabase(Optional ByVal bolRetry As Boolean = False) As String
-        If OpenDatabaseFile.ShowDialog Then
+        If OpenDatabaseFile.ShowDialog = DialogResult.OK Then
             If Not OpenDatabaseFile.FileName = "" Then
                 Dim strDirectoryToCheck As String = Microsoft.VisualBasic.Left(OpenDatabaseFile.FileName, InStrRev(OpenDatabaseFile.FileName, Path.DirectorySeparatorChar))
                 If Directory.Exists(strDirectoryToCheck & "Covers") And Directory.Exists(strDirectoryToCheck & "Photos") Then

@@ -6,6 +6,7 @@ Public Class MenuTests
     Inherits WindowTest
 
     ' An older database (version 29, as the upgrade code left it before its last two steps) is opened and upgraded.
+    ' A later Open, refused and then cancelled, keeps it.
     <Fact> Public Sub DatabaseOpenUpgradesAnOlderDatabase()
         Dim strOld = Installed.Temp & "old/"
         Dim strTrailer = NewFile("old trailer.avi")
@@ -23,6 +24,11 @@ Public Class MenuTests
             Assert.Equal(strTrailer & "|1", Scalar("SELECT nvcTrailerUrl FROM tblTitles") & "|" & Scalar("SELECT intTrailerType FROM tblTitles"))
             Assert.Equal(0, Scalar("SELECT COUNT(*) FROM tblTitleSeries WHERE bitExcludeHolder = True"))
             Assert.Equal({"Old Title"}, Items(f, "cmbMovies").Select(Function(i) i.ToString()))
+            ' A pick without Covers and Photos beside it is refused once; Cancel then keeps the open database.
+            Dim shown As New List(Of String)
+            Answering(Sub() Handle(f, "mitDatabaseOpen_Click"), File(NewFile("bad/belnebex.mdb")), Read(shown), Press("Cancel"))
+            Assert.Equal({CStr(f.LocalizationString(10444))}, shown)
+            Assert.Equal(strOld, Common.GetDatabasePath())
         Finally
             Registry.LocalMachine.OpenSubKey("Software\BelneBex", True).SetValue("DatabasePath", Installed.Dir)
         End Try
