@@ -243,24 +243,6 @@ Public Class CollectionTests
 
     ' the web stand-in on the start script's port (or the one already running there)
     Private Shared Function Serve() As Boolean
-        Dim thrServer As New Threading.Thread(Sub()
-                                                  Try
-                                                      WebStandIn.WebStandIn.Main({"8089", Root & "/stubs/WebStandIn/data.xml"})
-                                                  Catch ex As Sockets.SocketException
-                                                  End Try
-                                              End Sub)
-        thrServer.IsBackground = True
-        thrServer.Start()
-        WebRequest.DefaultWebProxy = New WebProxy("http://127.0.0.1:8089/")
-        ServicePointManager.DefaultConnectionLimit = 100
-        Return WaitFor(Function()
-                           Try
-                               Using New Sockets.TcpClient("127.0.0.1", 8089)
-                               End Using
-                               Return True
-                           Catch ex As Sockets.SocketException
-                               Return False
-                           End Try
-                       End Function)
+        Return StartWebStandIn(8089, Root & "/stubs/WebStandIn/data.xml")
     End Function
 End Class

@@ -62,25 +62,6 @@ Friend Module Machine
         MakeDisc(Dir & "changers/COM1/Slot3")
         File.WriteAllText(Dir & "drives.txt", "discs/D:|5|MOON_OVER_LYON" & vbLf & "discs/E:|5|DATA_CD" & vbLf & "discs/F:|5|" & vbLf & "discs/G:|5|OTHER_DISC" & vbLf & "hdd|3|DATA" & vbLf)
 
-        Dim server As New Threading.Thread(Sub()
-                                               Try
-                                                   WebStandIn.WebStandIn.Main({"8189", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data.xml")})
-                                               Catch ex As Sockets.SocketException ' the port is taken: a stand-in already runs there
-                                               End Try
-                                           End Sub)
-        server.IsBackground = True
-        server.Start()
-        WebRequest.DefaultWebProxy = New WebProxy("http://127.0.0.1:8189/")
-        ' as belnebex.exe.config: the code leaves its cover downloads open
-        ServicePointManager.DefaultConnectionLimit = 100
-        Return WaitFor(Function()
-                           Try
-                               Using New Sockets.TcpClient("127.0.0.1", 8189)
-                               End Using
-                               Return True
-                           Catch ex As Sockets.SocketException
-                               Return False
-                           End Try
-                       End Function)
+        Return StartWebStandIn(8189, Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data.xml"))
     End Function
 End Module

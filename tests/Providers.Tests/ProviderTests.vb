@@ -8,28 +8,8 @@ Public Class ProviderTests
     Private Shared ReadOnly Started As New Lazy(Of Boolean)(AddressOf StartStandIn)
 
     Private Shared Function StartStandIn() As Boolean
-        Dim server As New Threading.Thread(Sub()
-                                               Try
-                                                   WebStandIn.WebStandIn.Main({"8189", IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data.xml")})
-                                               Catch ex As Sockets.SocketException ' the port is taken: a stand-in already runs there
-                                               End Try
-                                           End Sub)
-        server.IsBackground = True
-        server.Start()
-        WebRequest.DefaultWebProxy = New WebProxy("http://127.0.0.1:8189/")
-        ' as belnebex.exe.config: the providers leave their responses open
-        ServicePointManager.DefaultConnectionLimit = 100
         IO.Directory.CreateDirectory(Temp)
-        For i As Integer = 1 To 50
-            Try
-                Using New Sockets.TcpClient("127.0.0.1", 8189)
-                End Using
-                Return True
-            Catch ex As Sockets.SocketException
-                Threading.Thread.Sleep(100)
-            End Try
-        Next
-        Return False
+        Return StartWebStandIn(8189, IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data.xml"))
     End Function
 
     Public Sub New()
