@@ -39,8 +39,8 @@ internal partial class Module
 		((int*)m)[1] = 0;
 		((int*)m)[2] = 0;
 		((int*)m)[3] = 0;
-		// Flag value 2 asks for apartment-threaded COM; the result is not checked, and the
-		// destructor always calls CoUninitialize to pair with it.
+		// Flag value 2 asks for apartment-threaded COM; the result is not checked here, and the
+		// destructor calls CoUninitialize only when the apartment mode matches.
 		CoInitializeEx(null, 2u);
 		return m;
 	}
@@ -50,7 +50,13 @@ internal partial class Module
 		// Interfaces are released before COM is uninitialized; releasing them after CoUninitialize
 		// would call into a torn-down COM runtime.
 		DvdControllerReleaseInterfaces(m);
-		CoUninitialize();
+		// A repeat initialization with the same mode succeeds only if the constructor's call did;
+		// its extra reference is dropped together with the constructor's one.
+		if (CoInitializeEx(null, 2u) >= 0)
+		{
+			CoUninitialize();
+			CoUninitialize();
+		}
 	}
 
 	public unsafe static void DvdControllerSetDvdPath(DvdController* m, sbyte* pszDvdPath)
