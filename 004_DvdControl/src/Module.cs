@@ -22,7 +22,7 @@ internal partial class Module
 
 	[SuppressUnmanagedCodeSecurity]
 	[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
-	public static unsafe partial void* @new(uint num1);
+	public static unsafe partial void* @new(uint size);
 
 	[SuppressUnmanagedCodeSecurity]
 	[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
@@ -35,7 +35,7 @@ internal partial class Module
 	[SpecialName]
 	public unsafe static DvdController* DvdControllerConstruct(DvdController* m)
 	{
-		*(int*)(void*)m = 0;
+		*(int*)m = 0;
 		((int*)m)[1] = 0;
 		((int*)m)[2] = 0;
 		((int*)m)[3] = 0;

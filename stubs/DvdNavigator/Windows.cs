@@ -33,10 +33,10 @@ internal partial class Module
 		return s.Length;
 	}
 
-	public static unsafe partial void* @new(uint num1)
+	public static unsafe partial void* @new(uint size)
 	{
-		byte* p = (byte*)Marshal.AllocHGlobal((int)num1);
-		for (uint i = 0; i < num1; i++) p[i] = 0;
+		byte* p = (byte*)Marshal.AllocHGlobal((int)size);
+		for (uint i = 0; i < size; i++) p[i] = 0;
 		return p;
 	}
 

@@ -10,36 +10,36 @@ public partial class ManagedDvdController
 	public unsafe ManagedDvdController()
 	{
 		// 536 bytes covers the 16 header bytes, the 518-byte path buffer and the remaining fields.
-		DvdController* ptr = (DvdController*)(void*)Module.@new(536u);
-		bool flag = false;
-		DvdController* pDvdController_;
+		DvdController* ptr = (DvdController*)Module.@new(536u);
+		bool constructed = false;
+		DvdController* controller;
 		try
 		{
 			if (ptr != null)
 			{
-				pDvdController_ = Module.DvdControllerConstruct(ptr);
-				flag = true;
+				controller = Module.DvdControllerConstruct(ptr);
+				constructed = true;
 			}
 			else
 			{
-				pDvdController_ = null;
-				flag = true;
+				controller = null;
+				constructed = true;
 			}
 		}
 		finally
 		{
 			// Frees the block only if construction threw before the flag was set.
-			if (!flag)
+			if (!constructed)
 			{
 				Module.delete(ptr);
 			}
 		}
-		m_pDvdController = pDvdController_;
+		m_pDvdController = controller;
 	}
 
 	public unsafe int InitializeInterfaces()
 	{
-		if ((IntPtr)m_pDvdController != (IntPtr)0)
+		if (m_pDvdController != null)
 		{
 			return Module.DvdControllerInitializeInterfaces(m_pDvdController);
 		}
@@ -50,7 +50,7 @@ public partial class ManagedDvdController
 
 	public unsafe void ReleaseInterfaces()
 	{
-		if ((IntPtr)m_pDvdController != (IntPtr)0)
+		if (m_pDvdController != null)
 		{
 			Module.DvdControllerReleaseInterfaces(m_pDvdController);
 		}
@@ -58,7 +58,7 @@ public partial class ManagedDvdController
 
 	public unsafe long GetDiscID()
 	{
-		if ((IntPtr)m_pDvdController != (IntPtr)0)
+		if (m_pDvdController != null)
 		{
 			return (long)Module.DvdControllerGetDiscID(m_pDvdController);
 		}
@@ -68,12 +68,10 @@ public partial class ManagedDvdController
 
 	public unsafe void SetDvdDrive(string path)
 	{
-		if ((IntPtr)m_pDvdController != (IntPtr)0)
+		if (m_pDvdController != null)
 		{
 			// The ANSI copy is allocated with HGlobal and is not freed here.
-			IntPtr intPtr = Marshal.StringToHGlobalAnsi(path);
-			sbyte* pszDvdPath = (sbyte*)intPtr.ToPointer();
-			Module.DvdControllerSetDvdPath(m_pDvdController, pszDvdPath);
+			Module.DvdControllerSetDvdPath(m_pDvdController, (sbyte*)Marshal.StringToHGlobalAnsi(path).ToPointer());
 		}
 	}
 
