@@ -15,6 +15,18 @@ Friend Module WebStandInHost
         WebRequest.DefaultWebProxy = New WebProxy("http://127.0.0.1:" & intPort & "/")
         ' as belnebex.exe.config: the code leaves its responses and cover downloads open
         ServicePointManager.DefaultConnectionLimit = 100
+        Return WaitForListener(intPort)
+    End Function
+
+    Friend Function FreePort() As Integer
+        Dim l As New Sockets.TcpListener(IPAddress.Loopback, 0)
+        l.Start()
+        FreePort = CType(l.LocalEndpoint, IPEndPoint).Port
+        l.Stop()
+    End Function
+
+    ' Waits until something listens on the port (at most 5 s); False when nothing does.
+    Friend Function WaitForListener(ByVal intPort As Integer) As Boolean
         For i As Integer = 1 To 50
             Try
                 Using New Sockets.TcpClient("127.0.0.1", intPort)

@@ -1,5 +1,4 @@
 Imports System.Data.OleDb
-Imports System.Net
 Imports System.Reflection
 
 ' The windows share one database and one registry: the tests run one after the other.
@@ -48,7 +47,7 @@ Friend Module Installed
                 Assert.True(c.ExitCode = 0, strError)
             End Using
             IO.File.Copy(Dir & "belnebex.mdb", Temp & "BelneBex.clean.mdb")
-            StartWebStandIn()
+            StartWebStandIn(FreePort(), Root & "/stubs/WebStandIn/data.xml")
             ' the culture the start script gives the program: English with day/month dates, as Allocine writes them
             Globalization.CultureInfo.DefaultThreadCurrentCulture = New Globalization.CultureInfo("en-GB")
             Application.SetUnhandledExceptionMode(UnhandledExceptionMode.CatchException)
@@ -56,36 +55,6 @@ Friend Module Installed
         End SyncLock
         Return Dir
     End Function
-
-    Private Sub StartWebStandIn()
-        Dim intPort = FreePort()
-        Dim t As New Threading.Thread(Sub() WebStandIn.WebStandIn.Main({intPort.ToString(), Root & "/stubs/WebStandIn/data.xml"})) With {.IsBackground = True}
-        t.Start()
-        WebRequest.DefaultWebProxy = New WebProxy("http://127.0.0.1:" & intPort & "/")
-        ' as belnebex.exe.config: the providers leave their responses open
-        ServicePointManager.DefaultConnectionLimit = 100
-        WaitForListener(intPort)
-    End Sub
-
-    Friend Function FreePort() As Integer
-        Dim l As New Sockets.TcpListener(IPAddress.Loopback, 0)
-        l.Start()
-        FreePort = CType(l.LocalEndpoint, IPEndPoint).Port
-        l.Stop()
-    End Function
-
-    ' Waits until something listens on the port (at most 5 s).
-    Friend Sub WaitForListener(ByVal intPort As Integer)
-        For i = 1 To 50
-            Try
-                Using New Sockets.TcpClient("127.0.0.1", intPort)
-                End Using
-                Exit For
-            Catch ex As Sockets.SocketException
-                Threading.Thread.Sleep(100)
-            End Try
-        Next
-    End Sub
 
     ' The addresses the browser was given so far (waits for the n-th).
     Friend Function Opened(ByVal n As Integer) As String()

@@ -12,10 +12,10 @@ Public Class ProviderUpdateTests
         x.Root.<providers>.@modules = Installed.Dir & "Modules/"
         x.Root.<providers>.<provider>.First(Function(p) p.@module = "OFDB.dll").@moduleversion = "101"
         x.Save(Installed.Temp & "update.xml")
-        Dim intPort = Installed.FreePort()
+        Dim intPort = FreePort()
         ' a process of its own: the stand-in keeps its data in shared fields, which the other tests' stand-in uses
         Dim standIn = Process.Start(New ProcessStartInfo("mono", """" & Installed.Root & "/stubs/WebStandIn/bin/WebStandIn.exe"" " & intPort & " """ & Installed.Temp & "update.xml""") With {.UseShellExecute = False})
-        Installed.WaitForListener(intPort)
+        WaitForListener(intPort)
         Dim proxy = WebRequest.DefaultWebProxy
         WebRequest.DefaultWebProxy = New WebProxy("http://127.0.0.1:" & intPort & "/")
         Try

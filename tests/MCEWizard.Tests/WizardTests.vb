@@ -170,20 +170,7 @@ Public Class WizardTests
     <Fact> Public Sub RefreshLooksUpTheAddresses()
         If RanInChild() Then Return
         ' the web stand-in, as the start script starts it for the wizard, answers whatismyip.com with the address it sees
-        Dim l As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0) : l.Start()
-        Dim port = CType(l.LocalEndpoint, Net.IPEndPoint).Port : l.Stop()
-        Dim t As New Threading.Thread(Sub() WebStandIn.WebStandIn.Main({port.ToString(), Path.Combine(Root, "stubs/WebStandIn/data.xml")})) With {.IsBackground = True}
-        t.Start()
-        For i = 1 To 50
-            Try
-                Using New Net.Sockets.TcpClient("127.0.0.1", port)
-                End Using
-                Exit For
-            Catch ex As Net.Sockets.SocketException
-                Threading.Thread.Sleep(100)
-            End Try
-        Next
-        Net.WebRequest.DefaultWebProxy = New Net.WebProxy("http://127.0.0.1:" & port & "/")
+        StartWebStandIn(FreePort(), Path.Combine(Root, "stubs/WebStandIn/data.xml"))
         Dim f = Open()
         Ctl(f, "ip_label").Text = "" : Ctl(f, "host_link").Text = "" : Ctl(f, "internal_host_link").Text = ""
         Handle(f, "Button2_Click")
