@@ -87,9 +87,8 @@ Public Class AmazonDE
         Dim xmlSource As New XmlDocument
 
         Try
-            ' Encoding.Default encodes the title in the machine's ANSI code page, not UTF-8,
-            ' so umlauts are sent as those bytes.
-            xmlSource.Load("http://webservices.amazon.de/onca/xml?Service=AWSECommerceService&SubscriptionId=YOUR_SUBSCRIPTION_ID&Operation=ItemSearch&Keywords=" & HttpUtility.UrlEncode(strTitle, System.Text.Encoding.Default) & "&SearchIndex=DVD")
+            ' The title is encoded as UTF-8, so umlauts are sent as multi-byte sequences.
+            xmlSource.Load("http://webservices.amazon.de/onca/xml?Service=AWSECommerceService&SubscriptionId=YOUR_SUBSCRIPTION_ID&Operation=ItemSearch&Keywords=" & HttpUtility.UrlEncode(strTitle, System.Text.Encoding.UTF8) & "&SearchIndex=DVD")
         Catch objException As Exception
             ' A failed search shows a message box and returns Nothing instead of an empty
             ' Titles list.
@@ -183,6 +182,7 @@ Public Class AmazonDE
             xmlSource.Load("http://webservices.amazon.de/onca/xml?Service=AWSECommerceService&SubscriptionId=YOUR_SUBSCRIPTION_ID&Operation=ItemLookup&ItemId=" & strIdentifier & "&ResponseGroup=Large")
         Catch objException As Exception
             strCurrentProcessDescription = "Download failed."
+            strLastError = objException.Message
             ' Marking the process complete on failure lets a caller polling ProcessCompleted
             ' stop waiting. Callers must handle a Nothing result.
             bolProcessCompleted = True
@@ -448,7 +448,7 @@ Public Class AmazonDE
 
                 Try
                     strCurrentProcessDescription = "Downloading cover image."
-                    Dim streamImage As Stream = DownloadWebDataStream(strImage)
+                    Using streamImage As Stream = DownloadWebDataStream(strImage)
                     ' Progress moves to step 2 only once a stream has been obtained.
                     intCurrentProcessNumber = 2
                     If Not streamImage Is Nothing Then
@@ -482,6 +482,7 @@ Public Class AmazonDE
                     Else
                         strCurrentProcessDescription = "Download image failed: " & strImage
                     End If
+                    End Using
                 Catch objException As Exception
                     ' DownloadWebDataStream throws after its last retry. The failure shows
                     ' only in CurrentProcessDescription, and the title is still returned,
