@@ -585,7 +585,7 @@ Imports Microsoft.Win32
                             regAppEntry.SetValue("ThumbnailUrl", TargetDir & "belnebex.png")
                             regAppEntry.SetValue("ImageUrl", TargetDir & "belnebex.png")
                             regAppEntry.SetValue("BackgroundColor", "RGB(15,74,150)")
-                            regAppEntry.SetValue("TimeStamp", "DWORD:086f4354")
+                            regAppEntry.SetValue("TimeStamp", &H86F4354, RegistryValueKind.DWord)
 
                         End If
 
