@@ -88,7 +88,7 @@ Public Class Allocine
         Dim myWebClient As New System.Net.WebClient
         Dim sContent As String = ""
         Try
-            sContent = DownloadWebDataString("http://www.allocine.fr/recherche/?motcle=" + strTitle)
+            sContent = DownloadWebDataString("http://www.allocine.fr/recherche/?motcle=" + System.Uri.EscapeDataString(strTitle))
         Catch ex As Exception
             strLastError = "SearchTitle Exception: " & ex.Message
             bolProcessCompleted = True
@@ -349,7 +349,7 @@ Public Class Allocine
                     If intIndex > 0 Then
                         sTagLine = Mid(sSource, intIndex, intIndex2 - intIndex)
                     End If
-                    sTagLine = Replace(sTagLine, "&quote;", """")
+                    sTagLine = Replace(sTagLine, "&quot;", """")
                 End If
                 xmlTagLineField = xmlDoc.CreateElement("Description")
                 xmlTagLineField.InnerText = sTagLine
@@ -693,10 +693,10 @@ Public Class Allocine
                                                     xmlCharacter = xmlDoc.CreateElement("Character")
                                                     xmlCharacter.InnerText = sTempCharacter
                                                     xmlActor.AppendChild(xmlCharacter)
+
+                                                    xmlDirectorsField.AppendChild(xmlActor)
                                                 End If
                                             End If
-
-                                            xmlDirectorsField.AppendChild(xmlActor)
                                         End If
                                         intIndexStopper = intIndexStopper + 1
                                     Else
@@ -798,6 +798,8 @@ Public Class Allocine
                     Catch ex As Exception
                         strCurrentProcessDescription = "Download image failed."
                         'Continue without the poster image
+                    Finally
+                        If Not FileStreams Is Nothing Then FileStreams.Close()
                     End Try
 
                 End If
@@ -817,11 +819,14 @@ Public Class Allocine
 
         xmlDoc.AppendChild(xmlTitle)
 
-        ' Hashtable.Add throws if this identifier is already stored, so ReleaseTitle must be
-        ' called before the same film is retrieved again. Persons use the same table, so a
-        ' person and a film that share an identifier also collide. This line is outside the
-        ' Try, so that exception reaches the caller and ProcessCompleted stays False.
-        hshReleaseFileTitles.Add(strIdentifier, aryFiles)
+        ' When this identifier is already stored, the new files are added to its existing
+        ' list, so one ReleaseTitle call deletes them all. Persons use the same table, so a
+        ' person and a film that share an identifier share one list.
+        If hshReleaseFileTitles.ContainsKey(strIdentifier) Then
+            CType(hshReleaseFileTitles.Item(strIdentifier), System.Collections.ArrayList).AddRange(aryFiles)
+        Else
+            hshReleaseFileTitles.Add(strIdentifier, aryFiles)
+        End If
 
         strCurrentProcessDescription = "Téléchargement terminé"
         bolProcessCompleted = True
@@ -974,6 +979,8 @@ Public Class Allocine
                             End If
                         Catch ex As Exception
                             'Continue without the poster image
+                        Finally
+                            If Not FileStreams Is Nothing Then FileStreams.Close()
                         End Try
                     End If
                 End If
@@ -991,7 +998,11 @@ Public Class Allocine
 
         xmlDoc.AppendChild(xmlPerson)
 
-        hshReleaseFileTitles.Add(strIdentifier, aryFiles)
+        If hshReleaseFileTitles.ContainsKey(strIdentifier) Then
+            CType(hshReleaseFileTitles.Item(strIdentifier), System.Collections.ArrayList).AddRange(aryFiles)
+        Else
+            hshReleaseFileTitles.Add(strIdentifier, aryFiles)
+        End If
 
         bolProcessCompleted = True
 
@@ -1034,13 +1045,13 @@ Public Class Allocine
             Return "Crime"
         ElseIf Genre.IndexOf("Thriller") > -1 Then
             Return "Suspense/Thriller"
-        ElseIf Genre.IndexOf("Comédie") > -1 Then
-            Return "Comedy"
         ElseIf Genre.IndexOf("Comédie musicale") > -1 Then
             Return "Musical"
-        ElseIf Genre.IndexOf("Drame") > -1 Then
-            Return "Drama"
         ElseIf Genre.IndexOf("Comédie dramatique") > -1 Then
+            Return "Drama"
+        ElseIf Genre.IndexOf("Comédie") > -1 Then
+            Return "Comedy"
+        ElseIf Genre.IndexOf("Drame") > -1 Then
             Return "Drama"
         ElseIf Genre.IndexOf("Romance") > -1 Then
             Return "Romance"
@@ -1122,7 +1133,10 @@ Public Class Allocine
             objEncoding = System.Text.Encoding.GetEncoding(28591)
             objReader = New System.IO.StreamReader(objStream, objEncoding)
             If Not objResponse Is Nothing Then
-                Return objReader.ReadToEnd()
+                Dim strData As String = objReader.ReadToEnd()
+                objReader.Close()
+                objResponse.Close()
+                Return strData
             End If
             Dim exNoData As New Exception("Could not load data from URL: " + strUrl)
             Throw exNoData
