@@ -40,13 +40,13 @@ Public Class Form1
 
     Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
-        ' Errors from the external setup commands are ignored so the form still loads and the
+        ' Errors from the external setup commands are reported, and the form still loads and the
         ' steps below still run.
         Try
             setExternalSettings()
 
         Catch ex As Exception
-
+            MsgBox("There was an error applying the system settings:" + ControlChars.NewLine + ex.Message, MsgBoxStyle.Critical)
         End Try
 
 
@@ -64,7 +64,7 @@ Public Class Form1
     Private Shared Sub InitThemes()
 
         If Environment.OSVersion.Platform = PlatformID.Win32NT Then
-            If Environment.OSVersion.Version.Major >= 5 AndAlso Environment.OSVersion.Version.Minor > 0 Then
+            If Environment.OSVersion.Version.Major > 5 OrElse (Environment.OSVersion.Version.Major = 5 AndAlso Environment.OSVersion.Version.Minor > 0) Then
                 If (System.Windows.Forms.OSFeature.Feature.IsPresent(OSFeature.Themes)) Then
                     Application.EnableVisualStyles()
                 End If
@@ -84,12 +84,11 @@ Public Class Form1
 
         Shell("cacls.exe """ + Directory.GetParent(Application.StartupPath).FullName + "\web.config"" /E /G ASPNET:F", AppWinStyle.Hide)
 
-        ' The first check looks in the wizard folder. The ".." path resolves against the current
-        ' directory, not the startup path.
+        ' The first check looks in the wizard folder. The second looks in its parent folder.
         If File.Exists(Application.StartupPath + "\dcomperm.exe") Then
             Shell(Application.StartupPath + "\dcomperm -al {FA018B44-5E9F-4875-B127-5085A1B02ABD} set aspnet permit level:la", AppWinStyle.Hide)
-        ElseIf File.Exists("..\dcomperm.exe") Then
-            Shell("..\dcomperm -al {FA018B44-5E9F-4875-B127-5085A1B02ABD} set aspnet permit level:la", AppWinStyle.Hide)
+        ElseIf File.Exists(Directory.GetParent(Application.StartupPath).FullName + "\dcomperm.exe") Then
+            Shell("""" + Directory.GetParent(Application.StartupPath).FullName + "\dcomperm.exe"" -al {FA018B44-5E9F-4875-B127-5085A1B02ABD} set aspnet permit level:la", AppWinStyle.Hide)
         Else
             MsgBox("Couldn't find 'dcomperm.exe', which should be in the Wizard folder.")
         End If
@@ -254,6 +253,7 @@ Public Class Form1
                     Shell("net share ""Recorded TV""=""" & key.GetValue("RecordPath") & """", AppWinStyle.Hide, True)
                 End If
             End If
+            key.Close()
 
 
             getShare()
@@ -275,6 +275,7 @@ Public Class Form1
 
             share_label.Text = "It appears the your recorded TV shows are saved to this folder: " + ControlChars.NewLine
             share_label.Text &= key.GetValue("RecordPath") & ControlChars.NewLine
+            key.Close()
 
             share_label.Text += "If you click the button below, the folder will be shared on your network as 'Recorded TV'."
 
@@ -391,11 +392,10 @@ Public Class Form1
         If media_folder_dialog.SelectedPath = "" Then
             media_folder_dialog.SelectedPath = Environment.GetFolderPath(Environment.SpecialFolder.Personal)
         End If
-        media_folder_dialog.ShowDialog(Me)
-
-        ' SelectedPath is copied back even when the dialog is cancelled, so an empty box receives
-        ' the starting folder.
-        video_folder.Text = media_folder_dialog.SelectedPath
+        ' SelectedPath is copied back only when the dialog is confirmed.
+        If media_folder_dialog.ShowDialog(Me) = DialogResult.OK Then
+            video_folder.Text = media_folder_dialog.SelectedPath
+        End If
 
         ' This is cleared so the next folder button does not start from this path.
         media_folder_dialog.SelectedPath = ""
@@ -412,9 +412,9 @@ Public Class Form1
             media_folder_dialog.SelectedPath = Environment.GetFolderPath(Environment.SpecialFolder.MyPictures)
         End If
 
-        media_folder_dialog.ShowDialog(Me)
-
-        picture_folder.Text = media_folder_dialog.SelectedPath
+        If media_folder_dialog.ShowDialog(Me) = DialogResult.OK Then
+            picture_folder.Text = media_folder_dialog.SelectedPath
+        End If
 
         media_folder_dialog.SelectedPath = ""
 
@@ -427,9 +427,9 @@ Public Class Form1
             media_folder_dialog.SelectedPath = Environment.GetFolderPath(Environment.SpecialFolder.MyMusic)
         End If
 
-        media_folder_dialog.ShowDialog(Me)
-
-        music_folder.Text = media_folder_dialog.SelectedPath
+        If media_folder_dialog.ShowDialog(Me) = DialogResult.OK Then
+            music_folder.Text = media_folder_dialog.SelectedPath
+        End If
 
         media_folder_dialog.SelectedPath = ""
 

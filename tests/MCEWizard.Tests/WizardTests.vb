@@ -20,6 +20,8 @@ Public Class WizardTests
         Using key = Registry.LocalMachine.CreateSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion\Media Center\Service\Recording")
             key.SetValue("RecordPath", Recorded) : key.Flush()
         End Using
+        ' aspnet_regiis laid as the start script lays it for every wizard Load: its name as written in the working folder, and /Windows/...
+        Process.Start("sh", "-c ""mkdir -p /Windows/Microsoft.NET/Framework/v1.1.4322 && for l in /Windows/Microsoft.NET/Framework/v1.1.4322/ '\Windows\Microsoft.NET\Framework\v1.1.4322\aspnet_regiis.exe'; do ln -sf '" & Root & "/stubs/WindowsTools/aspnet_regiis.exe' $l; done""").WaitForExit()
         GetType(WizardTests).GetMethod(args(0)).Invoke(New WizardTests, Nothing)
     End Sub
 
@@ -157,8 +159,6 @@ Public Class WizardTests
 
     <Fact> Public Sub LoadPreparesTheHostThroughTheWindowsTools()
         If RanInChild() Then Return
-        ' aspnet_regiis laid as the start script lays it: its name as written in the working folder, and /Windows/...
-        Process.Start("sh", "-c ""mkdir -p /Windows/Microsoft.NET/Framework/v1.1.4322 && for l in /Windows/Microsoft.NET/Framework/v1.1.4322/ '\Windows\Microsoft.NET\Framework\v1.1.4322\aspnet_regiis.exe'; do ln -sf '" & Root & "/stubs/WindowsTools/aspnet_regiis.exe' $l; done""").WaitForExit()
         Dim log = Path.Combine(Site, "host-setup")
         File.Delete(log)
         Open()
