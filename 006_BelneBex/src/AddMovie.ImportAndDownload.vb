@@ -29,7 +29,7 @@ Partial Public Class AddMovie
     Private Sub mitUpdates_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mitUpdates.Click
         Dim strWebBelneBexVersion As String = ""
         Dim strLocalBelneBexVersion As String
-        Dim intWebBelneBexVersion As Integer = 0
+        Dim intWebBelneBexVersion As Double = 0
 
         ' Get the version of this version of BelneBex
         Dim strAssemblyVersion As String = System.Reflection.Assembly.GetExecutingAssembly().GetName().Version.ToString
@@ -48,8 +48,7 @@ Partial Public Class AddMovie
         End Try
         If strWebBelneBexVersion = "" Then
         Else
-            ' Same scaling as the local version, but the result is stored in an Integer, so the
-            ' fractional part is rounded away before comparing.
+            ' Same scaling as the local version, keeping the fractional part for the comparison.
             intWebBelneBexVersion = (Integer.Parse(strWebBelneBexVersion.Replace(".", "")) / 10) - 100
 
             ' Only a strictly higher server number offers the download. Equal or lower shows the
@@ -287,7 +286,7 @@ Partial Public Class AddMovie
                     For Each strFile In astrFiles
                         ' Extension is the text from the last dot to the end, lowercased, e.g.
                         ' "Movie.ISO" gives ".iso".
-                        strExtension = LCase(Mid(strFile, InStrRev(strFile, ".", -1), Len(strFile) - (InStrRev(strFile, ".", -1) - 1)))
+                        strExtension = LCase(Path.GetExtension(strFile))
 
                         Common.WriteLog("Checking if file '" & strFile & "' with extention '" & strExtension & "' is a valid mountable image file.")
 
@@ -310,7 +309,7 @@ Partial Public Class AddMovie
                     ' Both passes return True. Checking images first only decides which kind is
                     ' logged when a folder has both.
                     For Each strFile In astrFiles
-                        strExtension = LCase(Mid(strFile, InStrRev(strFile, ".", -1), Len(strFile) - (InStrRev(strFile, ".", -1) - 1)))
+                        strExtension = LCase(Path.GetExtension(strFile))
 
                         Common.WriteLog("Checking if file '" & strFile & "' with extention '" & strExtension & "' is a playlist file.")
 
@@ -426,6 +425,7 @@ Partial Public Class AddMovie
                 End If
 
             Loop While Not strLineFromFile Is Nothing
+            textFile.Close()
 
             WriteImportStatusLog(LocalizationString(10276, ""))
 
@@ -446,9 +446,10 @@ Partial Public Class AddMovie
     Private Sub DownloadFile(ByVal strUrl As String, ByVal strFileName As String, Optional ByVal intRetryTimes As Integer = 5, Optional ByVal intWaitTime As Integer = 1000, Optional ByVal intRetryNumber As Integer = 0)
         ' Up to intRetryTimes + 1 attempts. Each failure waits intWaitTime ms, and DoEvents keeps
         ' the window repainting meanwhile.
+        Dim WebResponse1 As WebResponse = Nothing
+        Dim WriteStream As FileStream = Nothing
         Try
             Dim LHttpRequest As HttpWebRequest
-            Dim WebResponse1 As WebResponse
             Dim ResponseStream As Stream
             Dim response As Integer
             Dim size As Integer
@@ -482,13 +483,17 @@ Partial Public Class AddMovie
                     response += thisSize
                     'We deduct the amount of file size read
                     size -= thisSize
+                    If size = 0 Then
+                        ReDim Preserve file(file.Length * 2 - 1)
+                        size = file.Length - response
+                    End If
                     'If the size still > 0 then repeat the read again
                 End While
                 'Now we have had the file within our memory, sent it out to client such
                 'as write into a hard disk
                 'Let's create a file stream and write the file
                 'content.
-                Dim WriteStream As New FileStream(strFileName, FileMode.OpenOrCreate, FileAccess.Write)
+                WriteStream = New FileStream(strFileName, FileMode.Create, FileAccess.Write)
                 ' Only the bytes actually read are written.
                 WriteStream.Write(file, 0, response)
                 'Close all thing, finished.
@@ -500,6 +505,8 @@ Partial Public Class AddMovie
             End If
 
         Catch ex As Exception
+            If Not WriteStream Is Nothing Then WriteStream.Close()
+            If Not WebResponse1 Is Nothing Then WebResponse1.Close()
             If intRetryNumber = intRetryTimes Then
                 sbpStatus.Text = ""
                 Throw New Exception("Could not download file from URL: " & strUrl)
@@ -528,9 +535,9 @@ Partial Public Class AddMovie
     ''' </remarks>
     Private Function DownloadWebDataString(ByVal strUrl As String, Optional ByVal intRetryTimes As Integer = 5, Optional ByVal intWaitTime As Integer = 1000, Optional ByVal intRetryNumber As Integer = 0) As String
 
+        Dim WebResponse1 As WebResponse = Nothing
         Try
             Dim LHttpRequest As HttpWebRequest
-            Dim WebResponse1 As WebResponse
             Dim ResponseStream As Stream
             Dim reader As StreamReader
 
@@ -552,11 +559,14 @@ Partial Public Class AddMovie
 
             If Not WebResponse1 Is Nothing Then
                 DownloadWebDataString = reader.ReadToEnd()
+                reader.Close()
+                WebResponse1.Close()
             Else
                 Throw New Exception("Could not load data from URL: " & strUrl)
             End If
 
         Catch ex As Exception
+            If Not WebResponse1 Is Nothing Then WebResponse1.Close()
             If intRetryNumber = intRetryTimes Then
                 sbpStatus.Text = ""
                 Throw New Exception("Could not load data from URL: " & strUrl)
