@@ -413,7 +413,10 @@ Partial Public Class AddMovie
                 If drdDatabaseCommand.Read Then
                     ' If the read-back finds no row, the function falls through and returns
                     ' Nothing.
-                    Return New ListItem(strCategory, drdDatabaseCommand.GetValue(0))
+                    Dim itmNewCategory As New ListItem(strCategory, drdDatabaseCommand.GetValue(0))
+                    drdDatabaseCommand.Close()
+                    cnnDatabaseConnection.Close()
+                    Return itmNewCategory
                 End If
             Else
                 drdDatabaseCommand.Close()
@@ -614,6 +617,8 @@ Partial Public Class AddMovie
                 'Get data
                 intPort = hkChanger.GetValue("COM")
 
+                hkChanger.Close()
+
                 'Insert Item
                 itmChanger = New ChangerListItem(strKey, strType, intPort)
                 lstChangers.Items.Add(itmChanger)
@@ -626,8 +631,9 @@ Partial Public Class AddMovie
             ' The key is created on OK only, so just opening and cancelling the dialog writes
             ' nothing to the registry.
             If hkDVDChangers Is Nothing Then
-                hkDVDChangers = hkBelneBex.OpenSubKey("Software\BelneBex", True)
-                hkDVDChangers = hkDVDChangers.CreateSubKey("DVD Changers")
+                hkBelneBex = hkBelneBex.OpenSubKey("Software\BelneBex", True)
+                hkDVDChangers = hkBelneBex.CreateSubKey("DVD Changers")
+                hkBelneBex.Close()
             End If
 
             'Delete existing ones
@@ -640,7 +646,12 @@ Partial Public Class AddMovie
                 hkChanger = hkDVDChangers.CreateSubKey(itmChanger.Name)
                 hkChanger.SetValue("Type", itmChanger.Type)
                 hkChanger.SetValue("COM", itmChanger.Port)
+                hkChanger.Close()
             Next
+        End If
+
+        If Not hkDVDChangers Is Nothing Then
+            hkDVDChangers.Close()
         End If
     End Sub
 
