@@ -60,7 +60,7 @@ Partial Public Class AddMovie
             Dim objImportStatus As ImportStatus
 
             ' Open import file
-            Dim streamReader As StreamReader = New StreamReader(FileImport.strImportFile)
+            Using streamReader As StreamReader = New StreamReader(FileImport.strImportFile)
 
             ' Init status string
             strImportStatus = ""
@@ -174,6 +174,7 @@ Partial Public Class AddMovie
                 End If
 
             Loop Until strLine Is Nothing
+            End Using
 
             ' Log end of import
 
@@ -412,7 +413,7 @@ Partial Public Class AddMovie
 
 
         ' Open database
-        Dim cnnConnection As New OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & GetDatabasePath() & "belnebex.mdb;")
+        Using cnnConnection As New OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & GetDatabasePath() & "belnebex.mdb;")
         cnnConnection.Open()
 
         ' Initialize frmAddRemoveItems form
@@ -461,6 +462,8 @@ Partial Public Class AddMovie
 
         End If
 
+        End Using
+
     End Sub
 
     Private Sub btnLocalTrailer_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnLocalTrailer.Click
@@ -498,7 +501,8 @@ Partial Public Class AddMovie
 
                 ' Get extension of file
 
-                Dim strExtension As String = LCase(Mid(SelectFile.FileName, InStrRev(SelectFile.FileName, "."), _
+                Dim strExtension As String = ""
+                If InStrRev(SelectFile.FileName, ".") > 0 Then strExtension = LCase(Mid(SelectFile.FileName, InStrRev(SelectFile.FileName, "."), _
                                                     Len(SelectFile.FileName) - (InStrRev(SelectFile.FileName, ".") - 1)))
 
                 ' Perceive file type

@@ -5,6 +5,7 @@
 Namespace Global.System.Data.OleDb
 
     Public Class OleDbConnection
+        Implements IDisposable
         Friend Inner As Mono.Data.Sqlite.SqliteConnection
         Public Property ConnectionString As String
 
@@ -27,6 +28,10 @@ Namespace Global.System.Data.OleDb
         Public Sub Close()
             If Inner IsNot Nothing Then Inner.Dispose()
             Inner = Nothing
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            Close()
         End Sub
 
         Public Function CreateCommand() As OleDbCommand
