@@ -387,6 +387,7 @@ Partial Public Class AddMovie
                             ' lock Image.FromFile holds on the provider's file. The memory stream
                             ' must stay open as long as picCover shows the image.
                             imgCover.Save(msBinaryImage, System.Drawing.Imaging.ImageFormat.Jpeg)
+                            msBinaryImage.Position = 0
                             imgCover.Dispose()
 
                             If Not picCover.Image Is Nothing Then
@@ -525,9 +526,9 @@ Partial Public Class AddMovie
                     bolLocalTrailerExists = False
                 Else
                     Dim strTempExtension As String
-                    ' Takes the text from the last dot onward in lower case, e.g. "C:\t\Clip.AVI"
+                    ' Takes the file's extension in lower case, e.g. "C:\t\Clip.AVI"
                     ' gives ".avi".
-                    strTempExtension = LCase(Mid(txtLocalTrailer.Text, InStrRev(txtLocalTrailer.Text, "."), Len(txtLocalTrailer.Text) - (InStrRev(txtLocalTrailer.Text, ".") - 1)))
+                    strTempExtension = LCase(Path.GetExtension(txtLocalTrailer.Text))
                     ' A file trailer is accepted only if its extension's perceived type is Video.
                     If Not GetPerceivedType(strTempExtension) = "Video" Then
                         bolLocalTrailerFound = False
