@@ -39,6 +39,7 @@ Partial Public Class AddMovie
         For Each strFile In strFiles
             objReader = New StreamReader(strFile)
             strContent &= objReader.ReadToEnd
+            objReader.Close()
         Next
 
         For Each strFile In Directory.GetFiles("D:\Localization Files")
@@ -46,7 +47,11 @@ Partial Public Class AddMovie
             objLocaleDoc.Load(strFile)
 
             objNodeList = objLocaleDoc.SelectNodes("localization/str")
+            Dim aryNodes As New ArrayList
             For Each objNode In objNodeList
+                aryNodes.Add(objNode)
+            Next
+            For Each objNode In aryNodes
                 ' A node whose id cannot be read keeps strId empty and is never removed.
                 strId = ""
                 Try
@@ -128,6 +133,8 @@ Partial Public Class AddMovie
         End If
         ' return
         '
+        g.Dispose()
+        tempLabel.Dispose()
         Return returnStr
 
     End Function
@@ -262,9 +269,13 @@ Partial Public Class AddMovie
                 End If
                 If Not objMovieReader.IsDBNull(6) Then
                     txtRating.Text = objMovieReader.GetInt32(6)
+                Else
+                    txtRating.Text = ""
                 End If
                 If Not objMovieReader.IsDBNull(7) Then
                     txtRuntime.Text = objMovieReader.GetInt32(7)
+                Else
+                    txtRuntime.Text = ""
                 End If
                 
                 ' Image.FromFile keeps the file open until the image is disposed, so the previous
