@@ -41,7 +41,8 @@ Partial Public Class AddMovie
                 If Not (disc.LocationType = LocationTypes.DriveLetter Or disc.LocationType = LocationTypes.NetworkPath) Then
                     bolReturnCount = False
                     strDiscLabels += disc.Label & ", "
-                ElseIf disc.LocationType = LocationTypes.NetworkChanger Then
+                End If
+                If disc.LocationType = LocationTypes.NetworkChanger Then
                     bolReturnChangers = False
                 End If
             Next
