@@ -11,7 +11,7 @@ Partial Public Class AddMovie
 #End Region
 
     Private Sub btnImportCover_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnImportCover.Click
-        Dim importCoverForm As New ImportCover
+        Using importCoverForm As New ImportCover
         Dim ctrlItem As Control
 
         If importCoverForm.ShowDialog(Me) = DialogResult.OK Then
@@ -40,6 +40,7 @@ Partial Public Class AddMovie
                 OpenCoverFile.FileName = ""
             End If
         End If
+        End Using
     End Sub
 
 #Region "Private functions"
@@ -81,6 +82,7 @@ Partial Public Class AddMovie
 
         strDataProviderName = CType(cmbProvider.Items(cmbProvider.SelectedIndex), String)
         itmListItem = CType(lstResults.SelectedItem, ListItem)
+        If itmListItem Is Nothing Then Exit Sub
         strDataProviderId = CStr(itmListItem.Item)
 
         LoadData(strDataProviderName, strDataProviderId)
