@@ -119,6 +119,7 @@ Partial Public Class AddMovie
                     Dim ocdConnection As New OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & GetDatabasePath & "belnebex.mdb;")
                     Dim ocmCommand As OleDbCommand = ocdConnection.CreateCommand
                     ocdConnection.Open()
+                    Try
                     xdoBelneBex = New XmlDocument
                     ' With no resolver, external DTDs and entities referenced by the file are not
                     ' fetched.
@@ -451,6 +452,7 @@ Partial Public Class AddMovie
                                                 discKey = regKey.OpenSubKey("Software\BelneBex\DVD Changers\" & strLocation)
                                                 If Not discKey Is Nothing Then
                                                     intItemType = 4
+                                                    discKey.Close()
                                                 End If
                                             End If
 
@@ -665,6 +667,7 @@ Partial Public Class AddMovie
                                                 ocmCommand = ocdConnection.CreateCommand
                                                 ocmCommand.CommandText = "UPDATE tblDirectors SET nvcImage = '" & strPhoto & "', intImageWidth = " & CType(intDirectorImageWidth, String) & ", intImageHeight = " & CType(intDirectorImageHeight, String) & " WHERE intId = " & CType(lngDirectorId, String)
                                                 ocmCommand.ExecuteNonQuery()
+                                                director.Dispose()
                                             End If
                                         Else
                                             drTemp.Close()
@@ -705,6 +708,7 @@ Partial Public Class AddMovie
                                                         ocmCommand = ocdConnection.CreateCommand
                                                         ocmCommand.CommandText = "UPDATE tblDirectors SET nvcImage = '" & strPhoto & "', intImageWidth = " & CType(intDirectorImageWidth, String) & ", intImageHeight = " & CType(intDirectorImageHeight, String) & " WHERE intId = " & CType(lngDirectorId, String)
                                                         ocmCommand.ExecuteNonQuery()
+                                                        director.Dispose()
                                                     End If
                                                 End If
                                             End If
@@ -751,6 +755,7 @@ Partial Public Class AddMovie
                                                 intCoverWidth = cover.Width
                                                 intCoverHeight = cover.Height
                                                 SaveTitleImages(strCoverImage, cover)
+                                                cover.Dispose()
                                             End If
                                         End If
 
@@ -900,6 +905,7 @@ Partial Public Class AddMovie
                                                         ocmCommand = ocdConnection.CreateCommand
                                                         ocmCommand.CommandText = "UPDATE tblActors SET nvcImage = '" & strPhoto & "', intImageWidth = " & CType(intActorImageWidth, String) & ", intImageHeight = " & CType(intActorImageHeight, String) & " WHERE intId = " & CType(intActor, String)
                                                         ocmCommand.ExecuteNonQuery()
+                                                        actor.Dispose()
                                                     End If
                                                 End If
                                             Else
@@ -933,6 +939,7 @@ Partial Public Class AddMovie
                                                         ocmCommand = ocdConnection.CreateCommand
                                                         ocmCommand.CommandText = "UPDATE tblActors SET nvcImage = '" & strPhoto & "', intImageWidth = " & CType(intActorImageWidth, String) & ", intImageHeight = " & CType(intActorImageHeight, String) & " WHERE intId = " & CType(intActor, String)
                                                         ocmCommand.ExecuteNonQuery()
+                                                        actor.Dispose()
                                                     End If
                                                 Else
                                                     drTemp.Close()
@@ -1074,7 +1081,12 @@ Partial Public Class AddMovie
                     Application.DoEvents()
 
                     CleanUnusedCovers(ocdConnection)
+                    Finally
+                        If drTemp IsNot Nothing Then drTemp.Close()
+                        If drNonUsedTitles IsNot Nothing Then drNonUsedTitles.Close()
+                        If dccNonUsedTitles IsNot Nothing Then dccNonUsedTitles.Close()
                     ocdConnection.Close()
+                    End Try
                     If strMessage <> "" Then
                         MsgBox(LocalizationString(10487, "") & " " & vbNewLine & strMessage)
                     End If
