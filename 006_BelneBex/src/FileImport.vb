@@ -66,7 +66,7 @@ Public Class FileImport
             Dim str() As String
             Dim movietitle As String
             Dim discid As Integer
-            Dim objStreamReader As StreamReader = New StreamReader(strImportFile)
+            Using objStreamReader As StreamReader = New StreamReader(strImportFile)
             line = Nothing
             Do
                 line = objStreamReader.ReadLine()
@@ -78,7 +78,11 @@ Public Class FileImport
                     ' UBound guards lines with no tab. Non-numeric disc text leaves discid at 0:
                     ' "Alien<tab>3" shows "Alien (Disc 3)", "Alien<tab>x" shows "Alien".
                     If UBound(str) > 0 AndAlso IsNumeric(str(1)) Then
-                        discid = CInt(str(1))
+                        Try
+                            discid = CInt(str(1))
+                        Catch ex As OverflowException
+                            discid = 0
+                        End Try
                     End If
                     ' Blank lines and lines starting with a tab are skipped.
                     If Not movietitle = "" Then
@@ -92,6 +96,7 @@ Public Class FileImport
                 End If
             Loop Until line Is Nothing
             objStreamReader.Close()
+            End Using
         End If
     End Sub
 
