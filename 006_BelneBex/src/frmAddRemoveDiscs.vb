@@ -61,7 +61,9 @@ Public Class frmAddRemoveDiscs
                 Dim strDisplayName As String = strSubKey
                 Dim lstChangerItem As ListItem = New ListItem(strDisplayName, strDisplayName)
                 cmbChangers.Items.Add(lstChangerItem)
+                If Not strCommonTypeName Is Nothing Then strCommonTypeName.Close()
             Next
+            objBelneBexKey.Close()
         End If
         ' The caller fills lstAvailable before the form loads. With an empty list nothing is
         ' selected and the edit controls stay disabled.
@@ -107,6 +109,7 @@ Public Class frmAddRemoveDiscs
             txtLocation.Text = objDisc.Location
 
             Dim objLocationType As ListItem
+            cmbLocationType.SelectedIndex = -1
             For Each objLocationType In cmbLocationType.Items
                 If objLocationType.Item = objDisc.LocationType Then
                     cmbLocationType.SelectedItem = objLocationType
@@ -116,6 +119,7 @@ Public Class frmAddRemoveDiscs
             ' For a changer, Location holds the changer name and txtLocation shows the slot.
             If objDisc.LocationType = 4 Then
                 Dim objChanger As ListItem
+                cmbChangers.SelectedIndex = -1
                 For Each objChanger In cmbChangers.Items
                     If objChanger.Item = objDisc.Location Then
                         cmbChangers.SelectedItem = objChanger
@@ -177,7 +181,7 @@ Public Class frmAddRemoveDiscs
                     txtLocation.Location = New Point(216, 144)
                     If bolIgnoreChange = True Then
                         If objDisc.LocationType = 4 Then
-                            txtLocation.Text = objDisc.Location
+                            txtLocation.Text = objDisc.Slot
                         Else
                             txtLocation.Text = ""
                         End If
@@ -244,6 +248,7 @@ Public Class frmAddRemoveDiscs
     End Sub
 
     Private Sub btnDeleteItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnDeleteItem.Click
+        intCurrentSelection = -1
         If lstAvailable.SelectedIndex > -1 Then lstAvailable.Items.RemoveAt(lstAvailable.SelectedIndex)
         txtName.Text = ""
         cmbLocationType.SelectedIndex = -1
@@ -291,8 +296,8 @@ Public Class frmAddRemoveDiscs
                 objItem.Location = txtLocation.Text
                 objItem.Slot = ""
                 Dim objLocation As ListItem = cmbLocationType.SelectedItem
-                objItem.LocationType = objLocation.Item
-                If objLocation.Item = 4 Then
+                If Not objLocation Is Nothing Then objItem.LocationType = objLocation.Item
+                If Not objLocation Is Nothing AndAlso objLocation.Item = 4 Then
                     ' For example changer "A" with slot "12" gives Location "A" and Slot "12".
                     objItem.Location = cmbChangers.SelectedItem.ToString
                     objItem.Slot = txtLocation.Text
