@@ -114,7 +114,7 @@ Public Class frmConfigureChangers
             changerItem.Type = lstItem.Item
 
             lstItem = CType(cmbComPort.SelectedItem, ListItem)
-            changerItem.Port = lstItem.Item
+            If lstItem IsNot Nothing Then changerItem.Port = lstItem.Item
 
             ' The list does not redraw an item changed in place; re-adding it refreshes its text
             ' and moves it to the end.
