@@ -32,6 +32,11 @@ Partial Public Class Collection
         End If
     End Function
     '
+    Private Shared Function GetLowerFileType(ByVal strFile As String) As String
+        If InStrRev(strFile, ".") = 0 Then Return ""
+        Return LCase(Mid(strFile, InStrRev(strFile, "."), Len(strFile) - (InStrRev(strFile, ".") - 1)))
+    End Function
+    '
     Public Function LoadChangerDisc(ByVal strChangerName As String, ByVal strSlot As String) As String
         Try
             ' Handlers load lazily on the first call; while the table stays empty, every call
@@ -49,6 +54,7 @@ Partial Public Class Collection
                 ' A missing Type value becomes "", and Hashtable lookup of an unknown key yields
                 ' Nothing, which falls through to "Handler not found".
                 Dim changerType As String = CStr(regKey.GetValue("Type", ""))
+                regKey.Close()
                 WriteLog("Looking for changer handler type: " & changerType)
                 Dim handler As Object
                 handler = hshDVDChangerHandlers.Item(changerType)
@@ -126,7 +132,7 @@ Partial Public Class Collection
                     For Each strFile As String In strFiles
                         ' Takes everything from the last dot on, lowercased. For "D:\M\a.AVI"
                         ' (length 10, dot at 7) this is Mid(s, 7, 4) = ".avi".
-                        Dim fileType As String = LCase(Mid(strFile, InStrRev(strFile, "."), Len(strFile) - (InStrRev(strFile, ".") - 1)))
+                        Dim fileType As String = GetLowerFileType(strFile)
                         ' An existing playlist in the folder wins over building one from the video
                         ' files.
                         If fileType = ".m3u" Or fileType = ".wpl" Then
@@ -155,7 +161,7 @@ Partial Public Class Collection
                         & "</body>" _
                         & "</smil>"
                     For Each strFile As String In strFiles
-                        Dim fileType As String = LCase(Mid(strFile, InStrRev(strFile, "."), Len(strFile) - (InStrRev(strFile, ".") - 1)))
+                        Dim fileType As String = GetLowerFileType(strFile)
                         If fileType = ".dvr-ms" Or fileType = ".dvr" Or GetPerceivedType(fileType) = "Video" Then
                             intTracks += 1
                             ' Paths are XML-escaped so characters such as & or < in file names
@@ -179,7 +185,7 @@ Partial Public Class Collection
 
                     Dim filetypeTemp As String
                     For Each strFile As String In strFiles
-                        filetypeTemp = LCase(Mid(strFile, InStrRev(strFile, "."), Len(strFile) - (InStrRev(strFile, ".") - 1)))
+                        filetypeTemp = GetLowerFileType(strFile)
                         If filetypeTemp = ".dvr-ms" Or filetypeTemp = ".dvr" Then
                             Return strFile
                         ElseIf GetPerceivedType(filetypeTemp) = "Video" Then
@@ -196,7 +202,7 @@ Partial Public Class Collection
                     strFiles = Directory.GetFiles(strFolder)
                     Array.Sort(strFiles)
                     For Each strFile As String In strFiles
-                        Dim fileType As String = LCase(Mid(strFile, InStrRev(strFile, "."), Len(strFile) - (InStrRev(strFile, ".") - 1)))
+                        Dim fileType As String = GetLowerFileType(strFile)
                         If fileType = ".dvr-ms" Or fileType = ".dvr" Then
                             WriteLog("Found a compatible file, returning: " & strFile)
                             Return strFile
@@ -236,7 +242,7 @@ Partial Public Class Collection
                 Array.Sort(strFiles)
                 '
                 For Each strFile As String In strFiles
-                    Dim fileType As String = LCase(Mid(strFile, InStrRev(strFile, "."), Len(strFile) - (InStrRev(strFile, ".") - 1)))
+                    Dim fileType As String = GetLowerFileType(strFile)
                     If fileType = ".m3u" Or fileType = ".wpl" Then
                         Return strFile
                     End If
@@ -264,7 +270,7 @@ Partial Public Class Collection
                     & "</smil>"
                 '
                 For Each strFile As String In strFiles
-                    Dim fileType As String = LCase(Mid(strFile, InStrRev(strFile, "."), Len(strFile) - (InStrRev(strFile, ".") - 1)))
+                    Dim fileType As String = GetLowerFileType(strFile)
                     If fileType = ".dvr-ms" Or fileType = ".dvr" Or GetPerceivedType(fileType) = "Video" Then
                         intTracks += 1
                         playlistBody = playlistBody & String.Format(playlistTrackTemplate, System.Security.SecurityElement.Escape(strFile))
@@ -284,7 +290,7 @@ Partial Public Class Collection
                 '
                 'check for images
                 For Each strFile As String In strFiles
-                    Dim fileType As String = LCase(Mid(strFile, InStrRev(strFile, "."), Len(strFile) - (InStrRev(strFile, ".") - 1)))
+                    Dim fileType As String = GetLowerFileType(strFile)
                     If fileType = ".img" Or fileType = ".cue" _
                     Or fileType = ".iso" Or fileType = ".bwt" _
                     Or fileType = ".cdi" Or fileType = ".b5t" _
@@ -297,7 +303,7 @@ Partial Public Class Collection
 
                 Dim filetypeTemp As String
                 For Each strFile As String In strFiles
-                    filetypeTemp = LCase(Mid(strFile, InStrRev(strFile, "."), Len(strFile) - (InStrRev(strFile, ".") - 1)))
+                    filetypeTemp = GetLowerFileType(strFile)
                     If filetypeTemp = ".dvr-ms" Or filetypeTemp = ".dvr" Then
                         Return strFile
                     ElseIf GetPerceivedType(filetypeTemp) = "Video" Then
@@ -364,7 +370,7 @@ Partial Public Class Collection
                 End If
                 If Not regHandlers Is Nothing Then
                     Dim regMyTvApp As Microsoft.Win32.RegistryKey
-                    regMyTvApp = regMediaCenter.OpenSubKey("BelneBex", True)
+                    regMyTvApp = regHandlers.OpenSubKey("BelneBex", True)
                     If regMyTvApp Is Nothing Then
                         ' The handler key holds the menu text (Action) and the MCL file that Media
                         ' Center launches (InvokeMCL).
@@ -478,7 +484,7 @@ Partial Public Class Collection
                 End If
                 If Not regHandlers Is Nothing Then
                     Dim regMyTvApp As Microsoft.Win32.RegistryKey
-                    regMyTvApp = regMediaCenter.OpenSubKey("BelneBexCopy", True)
+                    regMyTvApp = regHandlers.OpenSubKey("BelneBexCopy", True)
                     If regMyTvApp Is Nothing Then
                         regMyTvApp = regHandlers.CreateSubKey("BelneBexCopy")
                     End If
@@ -549,12 +555,12 @@ Partial Public Class Collection
         regHKLM = Microsoft.Win32.Registry.LocalMachine
         regMediaCenter = regHKLM.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Media Center")
         If Not regMediaCenter Is Nothing Then
-            regAutoPlayHandlers = regMediaCenter.OpenSubKey("AutoPlayHandlers", True)
+            regAutoPlayHandlers = regMediaCenter.OpenSubKey("AutoPlayHandlers")
             If Not regAutoPlayHandlers Is Nothing Then
-                regHandlers = regAutoPlayHandlers.OpenSubKey("Handlers", True)
+                regHandlers = regAutoPlayHandlers.OpenSubKey("Handlers")
                 If Not regHandlers Is Nothing Then
                     Dim regMyTvApp As Microsoft.Win32.RegistryKey
-                    regMyTvApp = regHandlers.OpenSubKey("BelneBexCopy", True)
+                    regMyTvApp = regHandlers.OpenSubKey("BelneBexCopy")
                     If Not regMyTvApp Is Nothing Then
                         'Key Exists - continue
                         WriteLog("CheckCopy - Return True")
