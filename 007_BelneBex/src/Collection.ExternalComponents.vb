@@ -24,7 +24,7 @@ Partial Public Class Collection
             Dim strMediaCenter As String = Common.LocalizationString(99998, "", False)
 
             Dim rkMachine As RegistryKey = Registry.LocalMachine
-            Dim rkMediaCenter As RegistryKey = rkMachine.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Media Center")
+            Dim rkMediaCenter As RegistryKey = rkMachine.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Media Center", True)
 
             If Not rkMediaCenter Is Nothing Then
 
@@ -94,7 +94,7 @@ Partial Public Class Collection
 
                         rkMCML.SetValue("BackgroundColor", "RGB(15,74,150)")
 
-                        rkMCML.SetValue("TimeStamp", "DWORD:086f4354")
+                        rkMCML.SetValue("TimeStamp", &H86F4354, RegistryValueKind.DWord)
 
                     End If
 
@@ -198,7 +198,7 @@ Partial Public Class Collection
 
             If Not rkMediaCenter Is Nothing Then
 
-                Dim rkExtensibility As RegistryKey = rkMediaCenter.OpenSubKey("Extensibility", True)
+                Dim rkExtensibility As RegistryKey = rkMediaCenter.OpenSubKey("Extensibility")
 
                 If rkExtensibility Is Nothing Then
                     rkExtensibility = rkMediaCenter.CreateSubKey("Extensibility")
@@ -206,17 +206,17 @@ Partial Public Class Collection
 
                 If Not rkExtensibility Is Nothing Then
 
-                    Dim rkApplications As RegistryKey = rkExtensibility.OpenSubKey("Applications", True)
+                    Dim rkApplications As RegistryKey = rkExtensibility.OpenSubKey("Applications")
                     If Not rkApplications Is Nothing Then
 
-                        Dim rkCategories As RegistryKey = rkExtensibility.OpenSubKey("Categories", True)
+                        Dim rkCategories As RegistryKey = rkExtensibility.OpenSubKey("Categories")
                         If Not rkCategories Is Nothing Then
 
-                            Dim rkStartMenu As RegistryKey = rkCategories.OpenSubKey("Start Menu", True)
+                            Dim rkStartMenu As RegistryKey = rkCategories.OpenSubKey("Start Menu")
                             If Not rkStartMenu Is Nothing Then
 
                                 'Check {efaec6d1-c426-4be7-8882-c6d807304cdb} key
-                                Dim rkBelneBex As RegistryKey = rkApplications.OpenSubKey("{efaec6d1-c426-4be7-8882-c6d807304cdb}", True)
+                                Dim rkBelneBex As RegistryKey = rkApplications.OpenSubKey("{efaec6d1-c426-4be7-8882-c6d807304cdb}")
                                 If Not rkBelneBex Is Nothing Then
                                     WriteLog("CheckStartMenuLink - Return True")
                                     Return True
@@ -383,6 +383,7 @@ Partial Public Class Collection
         ' Connect to mdb with ADO
         Dim datConnection As New OleDb.OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & GetDatabasePath() & "belnebex.mdb;")
         datConnection.Open()
+        Try
 
         Dim datCommand As OleDb.OleDbCommand = datConnection.CreateCommand
         ' Sets bitWatched to the given integer for the single title whose intId matches. A
@@ -390,8 +391,10 @@ Partial Public Class Collection
         datCommand.CommandText = "UPDATE tblTitles SET bitWatched = " & intWatched & " WHERE intId = " & intTitle
         datCommand.ExecuteNonQuery()
 
+        Finally
         ' close connection
         datConnection.Close()
+        End Try
 
     End Function
 
@@ -426,7 +429,8 @@ Partial Public Class Collection
             localHWDLaunchInfoMountDaemon = Process.Start(HWDLaunchInfoMountDaemon)
             localHWDLaunchInfoMountDaemon.WaitForExit()
         Catch localEx
-            Throw New Exception("Could not start ImageMounter", localEx)
+            WriteLog("Could not start ImageMounter: " & localEx.Message)
+            Return
         End Try
 
         WriteLog("Starting mount thread for file '" & strMountFile & "': '" & String.Format(GetUserConfiguration("ParmsMount", "ImageMounter", ""), strMountFile) & "'")
@@ -443,7 +447,7 @@ Partial Public Class Collection
             ' The mount process is not waited on, so the thread ends as soon as it is launched.
             Process.Start(HWDLaunchInfoMountDaemon)
         Catch localEx
-            Throw New Exception("Could not start ImageMounter", localEx)
+            WriteLog("Could not start ImageMounter: " & localEx.Message)
         End Try
 
     End Sub
@@ -495,8 +499,7 @@ Partial Public Class Collection
         Catch ex As Exception
             WriteLog("Could not start external player - exception: " & ex.Message)
             ' This runs on the worker thread after StartExternalPlayer has already returned, so
-            ' that caller never sees this exception.
-            Throw New Exception("Could not start external player.", ex)
+            ' the failure is only logged.
         End Try
 
     End Sub
@@ -529,6 +532,7 @@ Partial Public Class Collection
                 End If
 
                 datReader.Close()
+                datConnection.Close()
 
                 Return intDatabaseVersion
 
@@ -582,6 +586,7 @@ Partial Public Class Collection
                 ' Connect to mdb with ADO.net
                 Dim datConnection As New OleDb.OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & GetDatabasePath() & "belnebex.mdb;")
                 datConnection.Open()
+                Try
                 Dim datCommand As OleDb.OleDbCommand = datConnection.CreateCommand
 
                 'If user views category filtered collection then add it to select
@@ -599,10 +604,11 @@ Partial Public Class Collection
                 ' set max to 50
                 If intSearchResultsCount > 50 Then intSearchResultsCount = 50
 
+                Return intSearchResultsCount
+                Finally
                 ' close connection
                 datConnection.Close()
-
-                Return intSearchResultsCount
+                End Try
 
             Case "Actors"
 
@@ -681,7 +687,7 @@ Partial Public Class Collection
                     Try
                         Select Case strSearchMode
                             Case "Trailers"
-                                xmlTrailers.Load(strWebService & "trailerSearch.aspx?title=" & strSearchString)
+                                xmlTrailers.Load(strWebService & "trailerSearch.aspx?title=" & Uri.EscapeDataString(strSearchString))
                             Case "RecentTrailers"
                                 xmlTrailers.Load(strWebService & "trailerSearch.aspx?type=latest")
                             Case "PopularTrailers"
@@ -706,6 +712,7 @@ Partial Public Class Collection
                     Return intTrailerCount
 
                 Else
+                    xmlTrailers = Nothing
                     Return 0
                 End If
 
