@@ -33,6 +33,7 @@ Partial Public Class Collection
 
         ' Open the db connection
         objConnection = New OleDb.OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & GetDatabasePath() & "belnebex.mdb;")
+        Try
         objConnection.Open()
         objCommand = objConnection.CreateCommand()
 
@@ -397,8 +398,10 @@ Partial Public Class Collection
                 xmlTrailers = Nothing
         End Select
 
-        ' Close the db connection
-        objConnection.Close()
+        Finally
+            ' Close the db connection
+            objConnection.Close()
+        End Try
 
         ' Removes the trailing "|" left by the last row. No results give "".
         If Not strRows = "" Then Return Mid(strRows, 1, Len(strRows) - 1)
