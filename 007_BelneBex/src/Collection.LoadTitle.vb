@@ -451,6 +451,7 @@ Partial Public Class Collection
         'Add the filter and get the new filter id
         Dim conMain As New OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & Common.GetDatabasePath() & "belnebex.mdb;")
         conMain.Open()
+        Try
         Dim comMain As OleDbCommand = conMain.CreateCommand
         comMain.CommandText = "INSERT INTO tblFilters (nvcName, intOnline, intWatched, intLentOut, intMinProductionYear, intMaxProductionYear, intMinRuntime, intMaxRuntime, intMinRating, intMaxRating, intMinCertification, intMaxCertification) VALUES ('" & Common.SecureSQL(strName) & "'," & intOnline & "," & intWatched & "," & intLentOut & "," & intMinProductionYear & ", " & intMaxProductionYear & ", " & intMinRuntime & ", " & intMaxRuntime & ", " & intMinRating & ", " & intMaxRating & ", " & intMinCertification & ", " & intMaxCertification & ")"
         comMain.ExecuteNonQuery()
@@ -489,6 +490,9 @@ Partial Public Class Collection
 
         ' The result is always True; failures surface only as exceptions.
         Return True
+        Finally
+            conMain.Close()
+        End Try
     End Function
 
     Function RemoveFilter(ByVal intItemId As Integer) As Boolean
