@@ -77,7 +77,7 @@ Partial Public Class Collection
     Private hshDVDChangerHandlers As Hashtable = New Hashtable
     Private nodListItemTemplate As XmlNode
 
-    Private Declare Sub keybd_event Lib "user32" (ByVal bVk As Byte, ByVal bScan As Byte, ByVal dwFlags As Long, ByVal dwExtraInfo As Long)
+    Private Declare Sub keybd_event Lib "user32" (ByVal bVk As Byte, ByVal bScan As Byte, ByVal dwFlags As Integer, ByVal dwExtraInfo As Integer)
     Private Declare Function CreateHardLink Lib "kernel32.dll" Alias "CreateHardLinkA" (ByVal lpFileName As String, ByVal lpExistingFileName As String, ByRef lpSecurityAttributes As Long) As Long
 
     ''' <summary>
@@ -519,11 +519,13 @@ Partial Public Class Collection
             cmdOleDBCommand.Connection = objConnection
             cmdOleDBCommand.CommandText = "SELECT nvcName FROM tblCategories WHERE intId = " & intCategoryRestrict
             drrDataReader = cmdOleDBCommand.ExecuteReader
+            Dim strName As String = ""
             If drrDataReader.Read Then
-                Return drrDataReader.GetString(0)
-            Else
-                Return ""
+                strName = drrDataReader.GetString(0)
             End If
+            drrDataReader.Close()
+            objConnection.Close()
+            Return strName
         End If
 
         Return ""
@@ -589,11 +591,13 @@ Partial Public Class Collection
             strSubKeys = objRegistryKey.GetSubKeyNames
             For Each strKey In strSubKeys
                 objRegistryExtenderKey = objRegistryKey.OpenSubKey(strKey)
-                strDeviceName = objRegistryExtenderKey.GetValue("DvcFN")
-                strDeviceUser = objRegistryExtenderKey.GetValue("DvcUserAcct")
-                strDevice = "new Array('" & strDeviceName & "','" & strDeviceUser & "')"
+                strDeviceName = objRegistryExtenderKey.GetValue("DvcFN", "")
+                strDeviceUser = objRegistryExtenderKey.GetValue("DvcUserAcct", "")
+                objRegistryExtenderKey.Close()
+                strDevice = "new Array('" & EscapeJavaScript(strDeviceName) & "','" & EscapeJavaScript(strDeviceUser) & "')"
                 strDevices = strDevices & strDevice & "|"
             Next
+            objRegistryKey.Close()
 
         End If
 
@@ -639,6 +643,7 @@ Partial Public Class Collection
                 strMPAARating = ""
             End If
             drrDataReader.Close()
+            objConnection.Close()
 
             'Check if the user can view this title
             If LCase(strMPAARating) <> "unrated" Then
@@ -667,6 +672,7 @@ Partial Public Class Collection
             ' When no title row is found, nothing is returned explicitly, so the result is the
             ' Boolean default, False.
             drrDataReader.Close()
+            objConnection.Close()
         End If
 
     End Function
@@ -696,6 +702,7 @@ Partial Public Class Collection
         objRegistryKey = Microsoft.Win32.Registry.ClassesRoot.OpenSubKey("TheaterTek.playback\shell\open\command")
         If Not objRegistryKey Is Nothing Then
             strCommand = objRegistryKey.GetValue("")
+            objRegistryKey.Close()
             Return strCommand.Replace(" %1", "")
         Else
             Return Nothing
