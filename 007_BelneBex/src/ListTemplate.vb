@@ -135,7 +135,7 @@ Partial Public Class ListTemplate
 
                     ' Ceiling and Floor differ only when ItemIndex + 1 is not a multiple of
                     ' the column count, that is, when the item is not in the last column.
-                    If Math.Ceiling((container.ItemIndex + 1) / intColumns) <> Math.Floor((container.ItemIndex + 1) / intColumns) Then
+                    If Math.Ceiling((container.ItemIndex + 1) / intColumns) <> Math.Floor((container.ItemIndex + 1) / intColumns) And container.ItemIndex + 1 < intItems Then
                         intButtonRight = container.ItemIndex + intFirstItemNumber + 1
                     End If
 
