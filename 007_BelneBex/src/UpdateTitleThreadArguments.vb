@@ -289,16 +289,6 @@ Partial Public Class Collection
                     'Update the title.
                     Dim strSQL As String
 
-                    cmdCommand = cnnDatabase.CreateCommand
-                    ' All genre and actor links of this title are removed here, before the title
-                    ' row is updated. Only the links rebuilt further down remain afterwards.
-                    cmdCommand.CommandText = "DELETE FROM tblTitleGenre WHERE intTitle = " & intTitleId
-                    cmdCommand.ExecuteNonQuery()
-
-                    cmdCommand = cnnDatabase.CreateCommand
-                    cmdCommand.CommandText = "DELETE FROM tblTitleActor WHERE intTitle = " & intTitleId
-                    cmdCommand.ExecuteNonQuery()
-
                     Try
                         cmdCommand = cnnDatabase.CreateCommand
                         ' Most text fields are cut to 255 characters with Left, but the
@@ -311,11 +301,28 @@ Partial Public Class Collection
                     Catch ex As Exception
                         ' The message is kept for the caller, and the rest of the refresh is
                         ' skipped.
+                        cnnDatabase.Close()
+                        Try
+                            objDataProvider.ReleaseTitle(strIdentifier)
+                        Catch exc As Exception
+                        End Try
+
                         bolFailed = True
                         strProcessDescription = "Fail: " & ex.Message
+                        bolFinished = True
 
                         Exit Sub
                     End Try
+
+                    cmdCommand = cnnDatabase.CreateCommand
+                    ' All genre and actor links of this title are removed here, after the title
+                    ' row is updated. Only the links rebuilt further down remain afterwards.
+                    cmdCommand.CommandText = "DELETE FROM tblTitleGenre WHERE intTitle = " & intTitleId
+                    cmdCommand.ExecuteNonQuery()
+
+                    cmdCommand = cnnDatabase.CreateCommand
+                    cmdCommand.CommandText = "DELETE FROM tblTitleActor WHERE intTitle = " & intTitleId
+                    cmdCommand.ExecuteNonQuery()
 
                     Dim intTitle As Integer
                     Dim xmnlGenres As Xml.XmlNodeList
