@@ -14,9 +14,12 @@ Public Class DVD
       fs = New FileStream(strFileName, FileMode.Open, FileAccess.Read)
       Dim byteRegionMask As Byte()
       byteRegionMask = New Byte() {0}
-      fs.Seek(35, SeekOrigin.Begin)
-      fs.Read(byteRegionMask, 0, 1)
-      fs.Close()
+      Try
+        fs.Seek(35, SeekOrigin.Begin)
+        fs.Read(byteRegionMask, 0, 1)
+      Finally
+        fs.Close()
+      End Try
       Dim bit As Object = byteRegionMask.GetValue(0)
       If bit = 192 OrElse bit = 0 Then
         Return 0
@@ -50,9 +53,12 @@ Public Class DVD
       fs = New FileStream(strFileName, FileMode.Open, FileAccess.Read)
       Dim byteLanguage As Byte()
       byteLanguage = New Byte(31) {}
-      fs.Seek(64, SeekOrigin.Begin)
-      fs.Read(byteLanguage, 0, 32)
-      fs.Close()
+      Try
+        fs.Seek(64, SeekOrigin.Begin)
+        fs.Read(byteLanguage, 0, 32)
+      Finally
+        fs.Close()
+      End Try
       Return Trim(ASCIIEncoding.ASCII.GetString(byteLanguage))
     Catch err As Exception
       Return ""
