@@ -428,10 +428,11 @@ Public Class OFDB
             Dim strFilename As String = IO.Path.Combine(mTemporaryStorage, Guid.NewGuid.ToString & ".jpg")
             ' Throws once all retries fail. The catch below then records the path in
             ' mLastError and returns False.
-            Dim stmImage As IO.Stream = DownloadWebDataStream("http://www.ofdb.de/" & ImagePath, 5, 1000)
-            Dim objImage As Image = Image.FromStream(stmImage)
-            objImage.Save(strFilename, Imaging.ImageFormat.Jpeg)
-            objImage.Dispose()
+            Using stmImage As IO.Stream = DownloadWebDataStream("http://www.ofdb.de/" & ImagePath, 5, 1000)
+                Using objImage As Image = Image.FromStream(stmImage)
+                    objImage.Save(strFilename, Imaging.ImageFormat.Jpeg)
+                End Using
+            End Using
             ' Only a file confirmed on disk is listed for deletion and referenced in the XML.
             If IO.File.Exists(strFilename) Then
                 mTemporaryFiles.Add(strFilename)
@@ -496,8 +497,11 @@ Public Class OFDB
                 objRequest.Timeout = 10000
 
                 ' Page bytes are read with the system ANSI code page.
-                stmRead = New System.IO.StreamReader(objRequest.GetResponse.GetResponseStream, System.Text.Encoding.Default)
-                strOutput = stmRead.ReadToEnd
+                Using objResponse As WebResponse = objRequest.GetResponse
+                    stmRead = New System.IO.StreamReader(objResponse.GetResponseStream, System.Text.Encoding.Default)
+                    strOutput = stmRead.ReadToEnd
+                    stmRead.Close()
+                End Using
             Catch
                 Threading.Thread.Sleep(WaitTime)
             End Try
@@ -616,11 +620,11 @@ Public Class OFDB
         If Genre.IndexOf("dokumentation") > -1 Then Return "Documentary"
         If Genre.IndexOf("familie") > -1 Then Return "Family"
         If Genre.IndexOf("trickfilm") > -1 Then Return "Animation"
+        If Genre.IndexOf("kampfsport") > -1 Then Return "Martial Arts"
         If Genre.IndexOf("sport") > -1 Then Return "Sports"
         If Genre.IndexOf("kurzfilm") > -1 Then Return "Short"
         ' Both substrings may appear anywhere, in either order.
         If Genre.IndexOf("sci") > -1 AndAlso Genre.IndexOf("fi") > -1 Then Return "Science-Fiction"
-        If Genre.IndexOf("kampfsport") > -1 Then Return "Martial Arts"
         If Genre.IndexOf("romantik") > -1 Then Return "Romance"
         If Genre.IndexOf("liebe") > -1 Then Return "Romance"
         If Genre.IndexOf("musik") > -1 Then Return "Music"
