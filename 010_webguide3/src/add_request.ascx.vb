@@ -136,7 +136,7 @@ Public Class add_request
 
         ' populate frequency drop down
         frequency_list.Items.Add(New ListItem(GetString(Application, "request_add_frequency_once"), 0))
-        frequency_list.Items.Add(New ListItem(GetString(Application, "request_add_frequency_every_day"), 1))
+        frequency_list.Items.Add(New ListItem(GetString(Application, "request_add_frequency_every_day"), 127))
         ' 62 is Monday to Friday added up: 2+4+8+16+32.
         frequency_list.Items.Add(New ListItem(GetString(Application, "request_add_frequency_every_weekday"), 62))
         ' 65 is Sunday plus Saturday: 1+64.
