@@ -42,7 +42,7 @@ Public Class _default
     Private g As Microsoft.Ehome.Epg.Guide
 
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        If Not (Session("logged_in") = 1) And Not (InStr(Configuration.ConfigurationSettings.AppSettings("exclude_ips"), Request.UserHostAddress) <> 0) And Not (Configuration.ConfigurationSettings.AppSettings("password") = "") Then
+        If Not (Session("logged_in") = 1) And Not isExcludedIp(Request.UserHostAddress) And Not (Configuration.ConfigurationSettings.AppSettings("password") = "") Then
             Me.SmartNavigation = False
             Response.Redirect("password.aspx")
         End If
@@ -86,13 +86,22 @@ Public Class _default
             Response.Write("<!-- Error: " & ex.ToString & " -->")
             items_placeholder.Controls.Add(New LiteralControl("<tr class=""search_header""><td colspan=2 >"))
             items_placeholder.Controls.Add(New LiteralControl("Error loading data from MCE"))
-            items_placeholder.Controls.Add(New LiteralControl("</td><tr>"))
+            items_placeholder.Controls.Add(New LiteralControl("</td></tr>"))
             items_placeholder.Controls.Add(New LiteralControl("<tr><td width=100% class=""search_row"" colspan=2 >"))
             items_placeholder.Controls.Add(New LiteralControl("View source for details"))
             items_placeholder.Controls.Add(New LiteralControl("</td></tr>"))
         End Try
     End Sub
 
+
+    Private Function isExcludedIp(ByVal ip As String) As Boolean
+        Dim list As String = Configuration.ConfigurationSettings.AppSettings("exclude_ips")
+        If list Is Nothing OrElse ip Is Nothing OrElse ip = "" Then Return False
+        For Each entry As String In System.Text.RegularExpressions.Regex.Split(list, "[^0-9A-Fa-f.:]+")
+            If entry.Trim() = ip Then Return True
+        Next
+        Return False
+    End Function
 
     Function checkWrite() As Boolean
         Dim s As New DataSet
@@ -190,7 +199,7 @@ Public Class _default
         End If
         items_placeholder.Controls.Add(New LiteralControl("<tr class=""search_header""><td colspan=2 >"))
         items_placeholder.Controls.Add(New LiteralControl(header))
-        items_placeholder.Controls.Add(New LiteralControl("</td><tr>"))
+        items_placeholder.Controls.Add(New LiteralControl("</td></tr>"))
         Dim count As Integer = 0
         For Each i As DataRowView In view
             If count < max_rows Then
