@@ -38,9 +38,9 @@ Public Class epg_channel
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         ' The gate applies only when all three hold: the session is not logged in, the client
-        ' address is not found by substring search in the exclude_ips setting, and a password is
+        ' address is not listed as a whole entry in the exclude_ips setting, and a password is
         ' configured. An empty password turns the gate off.
-        If (Not (Session("logged_in") = 1) And InStr(ConfigurationSettings.AppSettings("exclude_ips"), Request.UserHostAddress) = 0 And Not ConfigurationSettings.AppSettings("password") = "") Then
+        If (Not (Session("logged_in") = 1) And Not isExcludedIp(Request.UserHostAddress) And Not ConfigurationSettings.AppSettings("password") = "") Then
             Me.SmartNavigation = False
             Response.Redirect("password.aspx")
         End If
@@ -78,6 +78,11 @@ Public Class epg_channel
         End Try
     End Sub
 
+    Private Function isExcludedIp(ByVal addr As String) As Boolean
+        Dim ips() As String = System.Text.RegularExpressions.Regex.Split(ConfigurationSettings.AppSettings("exclude_ips") & "", "[^0-9A-Fa-f.:%]+")
+        Return Array.IndexOf(ips, addr) >= 0
+    End Function
+
     Sub loadChannel(ByVal channel_id As Integer)
 
         If rec Is Nothing Then loadRec()
@@ -93,6 +98,7 @@ Public Class epg_channel
         Dim epg_guide As Guide = Guide.CurrentEPG
 
         Dim current_channel As ehiProxy.Channel = epg_guide.GetChannelByNumber(channel_id)
+        If current_channel Is Nothing Then Exit Sub
 
         header_label.Text = current_channel.Number & " - " & current_channel.DefaultService.Name
         If Not current_channel.DefaultService.Affiliation = "" Then
@@ -177,7 +183,7 @@ Public Class epg_channel
 
                 Dim rec_sched As String
                 rec_sched = ""
-                Dim i_rec As ehiProxy.IRecordingScheduleItem
+                Dim i_rec As ehiProxy.IRecordingScheduleItem = Nothing
                 Try
                     i_rec = rec.RecordingScheduleItems.ItemWithScheduleEntry(sched_entry.Id)
                 Catch e As Exception
@@ -201,7 +207,7 @@ Public Class epg_channel
                         Next
                         ' xxxxx is replaced with the image name. Manual and one-time requests get
                         ' the single variant, and all other requests get the series variant.
-                        rec_sched = "<img src='images/xxxxx.gif' align=middle title='Schedule conflicts with:" & conflict_info & "'>"
+                        rec_sched = "<img src='images/xxxxx.gif' align=middle title='Schedule conflicts with:" & Server.HtmlEncode(conflict_info).Replace("'", "&#39;") & "'>"
                         If recording_utils.isManualRequest(i_rec.RecordingRequest) Or recording_utils.isOneTimeRequest(i_rec.RecordingRequest) Then
                             rec_sched = rec_sched.Replace("xxxxx", "warning_single")
                         Else
