@@ -267,14 +267,18 @@ Public Class epg_grid_mobile
 
     End Sub
     Public Sub time_forward_Click(ByVal sender As Object, ByVal e As System.EventArgs)
-        Session("grid_start") = CDate(Session("grid_start")).AddMinutes(move_minutes)
-        Session("grid_end") = CDate(Session("grid_end")).AddMinutes(move_minutes)
+        If IsDate(Session("grid_start")) Then
+            Session("grid_start") = CDate(Session("grid_start")).AddMinutes(move_minutes)
+            Session("grid_end") = CDate(Session("grid_end")).AddMinutes(move_minutes)
+        End If
         loadGrid()
     End Sub
 
     Public Sub time_back_Click(ByVal sender As Object, ByVal e As System.EventArgs)
-        Session("grid_start") = CDate(Session("grid_start")).AddMinutes(-move_minutes)
-        Session("grid_end") = CDate(Session("grid_end")).AddMinutes(-move_minutes)
+        If IsDate(Session("grid_start")) Then
+            Session("grid_start") = CDate(Session("grid_start")).AddMinutes(-move_minutes)
+            Session("grid_end") = CDate(Session("grid_end")).AddMinutes(-move_minutes)
+        End If
         loadGrid()
     End Sub
     Public Sub up_button_Click(ByVal sender As Object, ByVal e As System.EventArgs)
