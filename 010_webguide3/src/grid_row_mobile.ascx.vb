@@ -75,7 +75,7 @@ Public Class grid_row_mobile
                     Dim new_row As DataRow = programs.NewRow
                     new_row("record_mode") = 0
 
-                    Dim tsrs As ehiProxy.IRecordingScheduleItem
+                    Dim tsrs As ehiProxy.IRecordingScheduleItem = Nothing
                     Try
                         ' A failed lookup leaves tsrs as Nothing, which keeps record mode 0.
                         tsrs = rec.RecordingScheduleItems.ItemWithScheduleEntry(ss.Id)
