@@ -9,8 +9,8 @@ Public Class programRecDateCompareClass
 
     Public Function Compare(ByVal x As Object, ByVal y As Object) As Integer Implements IComparer.Compare
         Try
-            ' CInt(True) is -1 in VB, so this gives -1 when x starts earlier, otherwise 0.
-            Return CInt(DateTime.Compare(CType(x, ehiProxy.IRecordingScheduleItem).StartTime, CType(y, ehiProxy.IRecordingScheduleItem).StartTime) < 0)
+            ' Gives a negative value when x starts earlier, positive when later, otherwise 0.
+            Return DateTime.Compare(CType(x, ehiProxy.IRecordingScheduleItem).StartTime, CType(y, ehiProxy.IRecordingScheduleItem).StartTime)
         Catch ex As Exception
 
             ' Items that fail the cast count as equal.
