@@ -90,7 +90,7 @@ Public Class program_info
 
     ''' <summary>
     ''' On failure rec stays Nothing and the error goes only into an HTML comment. Later calls that
-    ''' read rec.RecordingScheduleItems then throw into their callers' Try blocks.
+    ''' find rec still Nothing treat the entry as not scheduled.
     ''' </summary>
     Public Sub loadRec()
 
@@ -166,8 +166,8 @@ Public Class program_info
             credits.Text = ""
             Try
 
-                ' Skips the year-1 default date, recognised by its short-date text.
-                If sched.Program.OriginalAirDate.ToShortDateString <> "1/1/0001" Then air_date.Text &= " (" & sched.Program.OriginalAirDate.ToShortDateString & ")"
+                ' Skips the year-1 default date, recognised by its date value.
+                If sched.Program.OriginalAirDate.Date <> Date.MinValue Then air_date.Text &= " (" & sched.Program.OriginalAirDate.ToShortDateString & ")"
 
                 ' A weekday and date prefix is added only when the programme does not start today
                 ' in local time. ToLocalTime treats the stored times as UTC.
@@ -228,6 +228,7 @@ Public Class program_info
 
     Private Function isScheduled(ByVal se As String) As Boolean
         If rec Is Nothing Then loadRec()
+        If rec Is Nothing Then Return False
         Dim r As ehiProxy.IRecordingScheduleItem = rec.RecordingScheduleItems.ItemWithScheduleEntry(se)
         If r Is Nothing Then
             Return False
@@ -268,6 +269,7 @@ Public Class program_info
         edit_row.Visible = False
 
         If rec Is Nothing Then loadRec()
+        If rec Is Nothing Then Exit Sub
         Dim ri As ehiProxy.IRecordingScheduleItem = rec.RecordingScheduleItems.ItemWithScheduleEntry(se)
         If Not ri Is Nothing Then
 
