@@ -42,7 +42,7 @@ Public Class recommend
         If Not CBool(ConfigurationSettings.AppSettings("schedule_exchange")) Then
         End If
 
-        If Not Session.Item("logged_in") = 1 And InStr(ConfigurationSettings.AppSettings("exclude_ips"), Request.UserHostAddress) = 0 And Not (CStr(ConfigurationSettings.AppSettings("password")) = "") Then
+        If Not Session.Item("logged_in") = 1 And Not isExcludedIp(CStr(ConfigurationSettings.AppSettings("exclude_ips")), Request.UserHostAddress) And Not (CStr(ConfigurationSettings.AppSettings("password")) = "") Then
             Me.SmartNavigation = False
             Response.Redirect("password.aspx")
         End If
@@ -165,7 +165,7 @@ Public Class recommend
                     End If
                     items_placeholder.Controls.Add(New LiteralControl("<tr class=""search_header""><td colspan=2 >"))
                     items_placeholder.Controls.Add(label)
-                    items_placeholder.Controls.Add(New LiteralControl("</td><tr>"))
+                    items_placeholder.Controls.Add(New LiteralControl("</td></tr>"))
                     lastTitle = prog.Program.Title
                 End If
 
@@ -255,6 +255,21 @@ Public Class recommend
 
     End Sub
 
+    Private Function isExcludedIp(ByVal list As String, ByVal ip As String) As Boolean
+        If list Is Nothing OrElse ip Is Nothing OrElse ip = "" Then Return False
+        Dim pos As Integer = list.IndexOf(ip)
+        While pos > -1
+            Dim after As Integer = pos + ip.Length
+            If (pos = 0 OrElse Not isAddressChar(list.Chars(pos - 1))) AndAlso (after = list.Length OrElse Not isAddressChar(list.Chars(after))) Then Return True
+            pos = list.IndexOf(ip, pos + 1)
+        End While
+        Return False
+    End Function
+
+    Private Function isAddressChar(ByVal c As Char) As Boolean
+        Return Char.IsLetterOrDigit(c) OrElse c = "."c OrElse c = ":"c
+    End Function
+
     Private Sub group_by_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles group_by.SelectedIndexChanged
         Me.loadData()
     End Sub
@@ -268,7 +283,7 @@ Public Class recommend
 
         Public Function Compare(ByVal x As Object, ByVal y As Object) As Integer Implements System.Collections.IComparer.Compare
             Try
-                Return CType(x.StartTime < y.StartTime, Integer)
+                Return Comparer.Default.Compare(x.StartTime, y.StartTime)
             Catch e As Exception
                 Return -1
             End Try
@@ -282,7 +297,7 @@ Public Class recommend
             Try
                 If x.program.Title = y.program.Title Then
                     If x.program.EpisodeTitle = y.program.EpisodeTitle Then
-                        Return CType(x.StartTime < y.StartTime, Integer)
+                        Return Comparer.Default.Compare(x.StartTime, y.StartTime)
                     Else
                         Return (New CaseInsensitiveComparer).Compare(x.program.EpisodeTitle, y.program.EpisodeTitle)
                     End If
