@@ -62,6 +62,10 @@ Public Class recording_utils
 				lastError &= "Didn't schedule due to conflict"
 				result = False
 				oneTime.CommitRequest()
+			ElseIf Not scheduleresult Then
+				lastError &= "Didn't schedule for unknown reason."
+				result = False
+				rec.CompleteRollback()
 			Else
 				result = True
 				oneTime.CommitRequest()
@@ -234,6 +238,10 @@ Public Class recording_utils
 				lastError &= "Didn't schedule due to conflict"
 				result = False
 				mRequest.CommitRequest()
+			ElseIf Not scheduleresult Then
+				lastError &= "Didn't schedule for unknown reason."
+				result = False
+				rec.CompleteRollback()
 			Else
 				result = True
 				mRequest.CommitRequest()
@@ -339,6 +347,10 @@ Public Class recording_utils
 				lastError &= "Didn't schedule due to conflict"
 				result = False
 				wlRequest.CommitRequest()
+			ElseIf Not scheduleresult Then
+				lastError &= "Didn't schedule for unknown reason."
+				result = False
+				rec.CompleteRollback()
 			Else
                 ' The schedule limit is checked only when there is no conflict. Exceeding it rolls
                 ' everything back instead of committing.
@@ -380,12 +392,12 @@ Public Class recording_utils
                         resMgr.StopRecording(recSchItem.Id)
                     End If
                     resMgr = Nothing
-                    ' The return value of RemoveRequest is not checked, so True is returned once
-                    ' this line runs without an exception.
-                    recSchItem.RecordingRequest.RemoveRequest()
+                    ' The return value of RemoveRequest becomes the result of this method.
+                    Dim didRemove As Boolean = recSchItem.RecordingRequest.RemoveRequest()
 
                     recSchItem = Nothing
-                    result = True
+                    result = didRemove
+                    If Not didRemove Then lastError = "Error removing request"
 
                 End If
             End If
