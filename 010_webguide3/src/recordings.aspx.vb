@@ -29,7 +29,7 @@ Public Class recordings
 #End Region
 
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        If Not Session("logged_in") = 1 And InStr(System.Configuration.ConfigurationSettings.AppSettings("exclude_ips"), Request.UserHostAddress) = 0 And Not (System.Configuration.ConfigurationSettings.AppSettings("password") = "") Then
+        If Not Session("logged_in") = 1 And Not isExcludedIp(Request.UserHostAddress) And Not (System.Configuration.ConfigurationSettings.AppSettings("password") = "") Then
             Me.SmartNavigation = False
             Response.Redirect("password.aspx")
         End If
@@ -59,7 +59,7 @@ Public Class recordings
                 Response.Write("<!-- Error: " & ex.ToString & " -->")
                 recorded_items_placeholder.Controls.Add(New LiteralControl("<tr class=""search_header""><td colspan=2 >"))
                 recorded_items_placeholder.Controls.Add(New LiteralControl("Error loading data from MCE"))
-                recorded_items_placeholder.Controls.Add(New LiteralControl("</td><tr>"))
+                recorded_items_placeholder.Controls.Add(New LiteralControl("</td></tr>"))
                 recorded_items_placeholder.Controls.Add(New LiteralControl("<tr><td width=100% class=""search_row"" colspan=2 >"))
                 recorded_items_placeholder.Controls.Add(New LiteralControl("View source for details"))
                 recorded_items_placeholder.Controls.Add(New LiteralControl("</td></tr>"))
@@ -69,6 +69,10 @@ Public Class recordings
 
 
     End Sub
+    Private Function isExcludedIp(ByVal address As String) As Boolean
+        Dim list As String = System.Configuration.ConfigurationSettings.AppSettings("exclude_ips") & ""
+        Return address <> "" And Array.IndexOf(System.Text.RegularExpressions.Regex.Split(list, "[^0-9A-Fa-f.:]+"), address) >= 0
+    End Function
     Public Sub loadRec()
         Try
             Dim rd As IRecordingDispatcher
@@ -87,6 +91,11 @@ Public Class recordings
         ViewState("recent") = recent
         If rec Is Nothing Then
             loadRec()
+        End If
+        If rec Is Nothing Then
+            header_label.Text = "Error"
+            recorded_items_placeholder.Controls.Add(New LiteralControl("<tr class=""search_header""><td colspan=2 >Error loading data from MCE</td></tr>"))
+            Exit Sub
         End If
         If Request("remove_all") = "1" Then
             rec.RecordingScheduleItems.RemoveAll()
@@ -134,7 +143,7 @@ Public Class recordings
                 Dim image As String = ""
                 For Each conflict_current As IRecordingScheduleItem In current.Conflicts
 
-                    tooltip = tooltip & ControlChars.CrLf & conflict_current.Title & " - "
+                    tooltip = tooltip & ControlChars.CrLf & conflict_current.Title.Replace("'", "") & " - "
 
                     If Not conflict_current.EpisodeTitle = "" Then tooltip = tooltip & """" & conflict_current.EpisodeTitle.Replace("'", "") & """ "
 
@@ -213,7 +222,7 @@ Public Class recordings
                 items.Controls.Add(New LiteralControl("<tr class=""search_header""><td colspan=2 >"))
                 items.Controls.Add(Li2)
 
-                items.Controls.Add(New LiteralControl("</td><tr>"))
+                items.Controls.Add(New LiteralControl("</td></tr>"))
 
                 title = row("title")
 
