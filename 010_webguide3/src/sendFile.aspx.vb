@@ -30,7 +30,7 @@ Public Class sendFile
     Private Sub SendFile(ByVal file As String, ByVal stream As Boolean)
         ' An empty or missing session value sends nothing, leaving a blank response.
         If file = "" Then Return
-        Response.ContentType = "video/x-ms-" & New System.IO.FileInfo(file).Extension
+        Response.ContentType = "video/x-ms-" & New System.IO.FileInfo(file).Extension.TrimStart("."c)
         If stream Then
             ' Without "attachment" the browser may play the file inline instead of saving it.
             Response.AddHeader("Content-Disposition", "filename=" & New System.IO.FileInfo(file).Name)
@@ -75,8 +75,10 @@ Public Class sendFile
                 End If
             End While
             Response.End()
+        Catch ex As System.Threading.ThreadAbortException
+            ' Raised by Response.End on normal completion; it is rethrown automatically.
         Catch ex As Exception
-            Response.Write("Error : " & ex.ToString)
+            Trace.Warn("sendFile", "Error", ex)
         Finally
             If Not IsNothing(iStream) Then
                 GC.Collect()
