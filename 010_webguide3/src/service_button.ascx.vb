@@ -63,13 +63,13 @@ Public Class header
         End If
 
         If Session("last_se_update") Is Nothing And CBool(System.Configuration.ConfigurationSettings.AppSettings("schedule_exchange")) Then
+            Session("last_se_update") = Now()
             Threading.ThreadPool.QueueUserWorkItem(AddressOf doUpdate)
         End If
 
     End Sub
     Private Sub doUpdate(ByVal obj As Object)
         Threading.Thread.Sleep(500)
-        Session("last_se_update") = Now()
         Dim chlist As New TopList
         Try
             chlist.sendList(False, Nothing)
