@@ -203,7 +203,7 @@ Public Class settings
                     End If
                     list.Controls.Add(New LiteralControl("<tr class=""search_header""><td colspan=2 >"))
                     list.Controls.Add(l_date)
-                    list.Controls.Add(New LiteralControl("</td><tr>"))
+                    list.Controls.Add(New LiteralControl("</td></tr>"))
                     currentDate = l_date.Text
                 End If
 
@@ -237,13 +237,13 @@ Public Class settings
                 list.Controls.Add(New LiteralControl("</td><td   class=""search_row"" width=15% nowrap align=right style=""cursor:default"">"))
                 list.Controls.Add(New LiteralControl(Server.HtmlEncode(cell) + "&nbsp;</td></tr>"))
             Catch ex As Exception
-                Response.Write("<-- Error: " + ex.ToString() + " -->")
+                Response.Write("<!-- Error: " + ex.ToString() + " -->")
             End Try
         Next
     End Sub
 
     Sub buildShare()
-        share_test.Text = "\\" + Dns.GetHostName + "\" + recorded_tv_share.Text
+        share_test.Text = Server.HtmlEncode("\\" + Dns.GetHostName + "\" + recorded_tv_share.Text)
         share_test.NavigateUrl = "\\" + Dns.GetHostName + "\" + recorded_tv_share.Text
         If Directory.Exists("\\" + Dns.GetHostName + "\" + recorded_tv_share.Text) = False Then
         End If
@@ -279,6 +279,7 @@ Public Class settings
             ds.WriteXml(Server.MapPath("web.config"))
         Catch ex As Exception
             error_row.Visible = True
+            Return
         End Try
         Response.Redirect("./")
     End Sub
@@ -342,6 +343,7 @@ Public Class settings
     Private Sub clear_history_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles clear_history_button.Click
         Dim log As New RecordingObjects.RecordingEventLog()
         RecordingObjects.RecordingEventLog.Clear()
+        list.Controls.Clear()
         loadLog()
     End Sub
 
