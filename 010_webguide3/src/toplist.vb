@@ -31,6 +31,7 @@ Public Class TopList
             Return tl.GetScheduleItems
 
         Catch ex As Exception
+            lastError = ex.ToString
             If Not response Is Nothing Then
                 response.Write(ex.ToString)
             End If
@@ -44,6 +45,7 @@ Public Class TopList
             Return tl.GetScheduleItemsByRegion(region)
 
         Catch ex As Exception
+            lastError = ex.ToString
             If Not response Is Nothing Then
                 response.Write(ex.ToString)
             End If
@@ -92,6 +94,7 @@ Public Class TopList
         country = CStr(rk.GetValue("country"))
         geoid = CStr(rk.GetValue("geoid"))
         Dim languageid As String = CStr(rk.GetValue("languageid"))
+        rk.Close()
 
         dr = dt.NewRow()
 
@@ -149,9 +152,11 @@ Public Class TopList
             Return ws.SetScheduleItems(clientid, sw.ToString)
 
         Catch ex As Exception
+            lastError = ex.ToString
             If Not response Is Nothing Then
                 response.Write(ex.ToString)
             End If
+            Return lastError
         End Try
 
 
