@@ -29,6 +29,12 @@ Public Class PlaybackTests
         Assert.Equal(Dir & "extender/a.mpg", c.GetFirstCompatibleVideo(Folder("extender", "b.avi", "a.mpg"), True, False, False))
     End Sub
 
+    ' A file without an extension (in a path without a dot) does not stop the search for the video.
+    <Fact> Public Sub GetFirstCompatibleVideoSkipsAFileWithoutExtension()
+        Dim c = NewCollection()
+        Assert.Equal(Dir & "noext/film.avi", c.GetFirstCompatibleVideo(Folder("noext", "README", "film.avi"), False, False, False))
+    End Sub
+
     <Fact> Public Sub StartExternalPlayerPlaysUntilThePlayerExits()
         Dim c = NewCollection()
         c.SetUserConfigurationCommon("ExternalPlayerParms", "/play {0}")
@@ -84,6 +90,19 @@ Public Class PlaybackTests
         Assert.True(WaitFor(Function() File.Exists(Dir & "ImageMounter/ImageMounter.log") AndAlso File.ReadAllText(Dir & "ImageMounter/ImageMounter.log").Split(vbLf).Length = 5))
         Assert.Equal({"-unmount 0", "-mount 0," & strImage}, File.ReadAllLines(Dir & "ImageMounter/ImageMounter.log").Where(Function(l) l.StartsWith("-")))
         Assert.Equal(bytIfo, File.ReadAllBytes(Dir & "ImageMounter/drive0:/VIDEO_TS/VIDEO_TS.IFO"))
+    End Sub
+
+    ' A mounter that cannot be started is logged; the program goes on.
+    <Fact> Public Sub MountISOFileLogsAMounterThatCannotStart()
+        Dim c = NewCollection()
+        File.WriteAllText(Dir & "mounter.txt", "")
+        c.SetUserConfigurationCommon("Path", Dir & "mounter.txt", "ImageMounter")
+        Assert.Equal("", c.MountISOFile(Dir & "image/film.iso"))
+        Assert.True(WaitFor(Function()
+                                Using r As New StreamReader(New FileStream(Install & "belnebex.log.txt", FileMode.OpenOrCreate, FileAccess.Read, FileShare.ReadWrite))
+                                    Return r.ReadToEnd().Contains("Could not start ImageMounter")
+                                End Using
+                            End Function))
     End Sub
 
     ' The changers as the DVD Changers dialog stores them.
