@@ -88,7 +88,7 @@ Public Class mobile_program_info
 
     ''' <summary>
     ''' Failures are only written as an HTML comment, and rec stays Nothing. Later uses of rec then
-    ''' throw, and the callers' Try blocks catch that.
+    ''' treat the entry as not scheduled.
     ''' </summary>
     Sub loadRec()
         Try
@@ -174,6 +174,7 @@ Public Class mobile_program_info
     ''' </summary>
     Private Function isScheduled(ByVal se As String) As Boolean
         If rec Is Nothing Then loadRec()
+        If rec Is Nothing Then Return False
         Dim ri As ehiProxy.IRecordingScheduleItem = rec.RecordingScheduleItems.ItemWithScheduleEntry(se)
         If ri Is Nothing Then
             Return False
@@ -211,6 +212,7 @@ Public Class mobile_program_info
         dont_record_series_row.Visible = False
 
         If rec Is Nothing Then loadRec()
+        If rec Is Nothing Then Exit Sub
         Dim sched As ehiProxy.IRecordingScheduleItem = rec.RecordingScheduleItems.ItemWithScheduleEntry(se)
         If Not sched Is Nothing Then
             If sched.State = ehiProxy.DVRSTATE.DVRSTATE_RECORDED Or sched.State = ehiProxy.DVRSTATE.DVRSTATE_RECORDING Then
