@@ -178,7 +178,7 @@ Public Class recommend
 
                 Dim state_string As String = ""
                 'check if this prog/ep has a scheduleitem
-                Dim sched_item As ehiProxy.IRecordingScheduleItem
+                Dim sched_item As ehiProxy.IRecordingScheduleItem = Nothing
                 Try
                     sched_item = rec.RecordingScheduleItems.ItemWithScheduleEntry(prog.Id)
                 Catch ex As Exception
