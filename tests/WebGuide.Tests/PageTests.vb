@@ -77,6 +77,25 @@ Public Class PageTests
         Assert.Contains("Harbor Lights", U.Get("recordings.aspx"))
     End Sub
 
+    ' exclude_ips exempts the addresses it lists, not an address that is only part of a listed one.
+    <Fact> Sub Login_AskedOfAddressInsideAnExcludedOne()
+        Dim edit As String = Regex.Match(Popup(Site.Entry(5, 4, 6), "button_record"), "request_edit.aspx\?req_id=\d+").Value
+        Dim cfg As String = Path.Combine(S.Root, "site", "web.config"), old As String = File.ReadAllText(cfg)
+        File.WriteAllText(cfg, old.Replace("key=""exclude_ips"" value=""""", "key=""exclude_ips"" value=""127.0.0.10"""))
+        Try
+            Restarted()
+            For Each page As String In {"recordings.aspx", "recommend.aspx", "request_add.aspx", edit, "media.aspx"}
+                Dim b As New Session()
+                b.Get(page)
+                Assert.EndsWith("/password.aspx", b.LastUrl)
+            Next
+        Finally
+            File.WriteAllText(cfg, old)
+            Restarted()
+            S.Login()
+        End Try
+    End Sub
+
     <Fact> Sub RequestAdd_SchedulesManualRecording()
         Dim p As String = U.Get("request_add.aspx")
         U.Post(p, "Add_request1$save_button", "Add_request1$recording_title", "Garden Time", "Add_request1$channel_list", "7",
