@@ -40,4 +40,19 @@ Public Class RecordingRulesTests
         Assert.Null(Rec.RecordingScheduleItems.ItemWithScheduleEntry(Site.Entry(7, 4, 11)))
         Assert.NotNull(Rec.RecordingScheduleItems.ItemWithScheduleEntry(Site.Entry(7, 5, 11)))
     End Sub
+
+    <Fact> Sub ManualRecording_ThatGetsNoAiringIsReportedAsFailed()
+        Dim ru As New webguide3.recording_utils()
+        Assert.False(ru.createManualRecording("Garden Time", "", "", 7, Date.Today.AddDays(-2).AddHours(9).ToUniversalTime(), 60))
+        Assert.Equal("Didn't schedule for unknown reason.", ru.lastError)
+    End Sub
+
+    <Fact> Sub RecordingDateComparer_PutsLaterItemAfterEarlier()
+        Dim ru As New webguide3.recording_utils()
+        Assert.True(ru.createOneTimeRecording(Site.Entry(11, 6, 0)) And ru.createOneTimeRecording(Site.Entry(11, 6, 2)))
+        Dim early As Object = Rec.RecordingScheduleItems.ItemWithScheduleEntry(Site.Entry(11, 6, 0)), late As Object = Rec.RecordingScheduleItems.ItemWithScheduleEntry(Site.Entry(11, 6, 2))
+        Dim c As New webguide3.programRecDateCompareClass(Nothing)
+        Assert.True(c.Compare(late, early) > 0)
+        Assert.True(c.Compare(early, late) < 0)
+    End Sub
 End Class
