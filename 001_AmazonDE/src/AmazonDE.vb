@@ -507,10 +507,14 @@ Public Class AmazonDE
 
         xmlResult.AppendChild(nodTitleRoot)
 
-        ' Hashtable.Add throws if this identifier is already registered, so a title must be
-        ' released before it is retrieved again. Only the success path reaches here; earlier
-        ' returns register no files.
-        hshReleaseFileTitles.Add(strIdentifier, arrNewFiles)
+        ' A title retrieved again before its release adds its files to the registered list, so
+        ' one release deletes them all. Only the success path reaches here; earlier returns
+        ' register no files.
+        If hshReleaseFileTitles.ContainsKey(strIdentifier) Then
+            CType(hshReleaseFileTitles.Item(strIdentifier), ArrayList).AddRange(arrNewFiles)
+        Else
+            hshReleaseFileTitles.Add(strIdentifier, arrNewFiles)
+        End If
 
         strCurrentProcessDescription = "Download finished."
         bolProcessCompleted = True
