@@ -358,10 +358,13 @@ Public Class OFDB
 
         'Output data
         xdoOut.AppendChild(nodTitle)
-        ' Hashtable.Add throws on a duplicate key. ReleaseTitle must therefore run before the
-        ' same Identifier is retrieved again. This line is outside the Try, so the exception
-        ' reaches the caller.
-        mFilesPerMovie.Add(Identifier, mTemporaryFiles)
+        ' A title retrieved again before its release adds its files to the listed ones, so one
+        ' ReleaseTitle deletes them all.
+        If mFilesPerMovie.ContainsKey(Identifier) Then
+            CType(mFilesPerMovie(Identifier), ArrayList).AddRange(mTemporaryFiles)
+        Else
+            mFilesPerMovie.Add(Identifier, mTemporaryFiles)
+        End If
         SetCurrentProcess(mCurrentProcessNumber, "Download beendet", True)
         Return xdoOut
     End Function
