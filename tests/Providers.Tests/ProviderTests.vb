@@ -82,6 +82,29 @@ Public Class ProviderTests
         Assert.False(covers.Any(AddressOf IO.File.Exists))
     End Sub
 
+    ' Retrieved again before its release, a title (and an Allocine person) still completes; one release deletes both sets of files.
+    <Fact>
+    Public Sub Retrieve_SameIdTwice_CompletesAndReleaseDeletesAll()
+        Dim cases As Object(,) = {{New AmazonDE.AmazonDE, "B000SI0003"}, {New allocine.Allocine, "5003"}, {New BelneBex.OFDB, "7003"}}
+        For i As Integer = 0 To 2
+            Dim provider As Object = cases(i, 0)
+            provider.TemporaryStorage = Temp
+            Dim covers As New List(Of String)
+            For n As Integer = 1 To 2
+                provider.ProcessCompleted = False
+                covers.AddRange(Files(provider.RetrieveTitle(cases(i, 1)), "Title/Images/Image/Location"))
+                Assert.True(provider.ProcessCompleted)
+            Next
+            Assert.NotEmpty(covers)
+            provider.ReleaseTitle(cases(i, 1))
+            Assert.False(covers.Any(AddressOf IO.File.Exists))
+        Next
+        Dim allocine As New allocine.Allocine With {.TemporaryStorage = Temp}
+        Dim photos As String() = Files(allocine.RetrievePerson("2006"), "Person/Images/Image/Location").Concat(Files(allocine.RetrievePerson("2006"), "Person/Images/Image/Location")).ToArray()
+        allocine.ReleasePerson("2006")
+        Assert.False(photos.Any(AddressOf IO.File.Exists))
+    End Sub
+
     <Fact>
     Public Sub Search_NoMatch_GivesEmptyTitles()
         For Each provider As Object In {New AmazonDE.AmazonDE, New allocine.Allocine, New BelneBex.OFDB}
