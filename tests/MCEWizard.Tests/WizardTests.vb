@@ -137,6 +137,14 @@ Public Class WizardTests
         Next
     End Sub
 
+    <Fact> Public Sub FolderPickerCancelLeavesAnEmptyBoxEmpty()
+        If RanInChild() Then Return
+        Dim f = Open()
+        Ctl(f, "video_folder").Text = ""
+        Answer("Cancel", Sub() Handle(f, "video_folder_button_Click"))
+        Assert.Equal("", Ctl(f, "video_folder").Text)
+    End Sub
+
     <Fact> Public Sub ShareFolderSharesTheRecordedTvFolder()
         If RanInChild() Then Return
         Dim f = Open()
