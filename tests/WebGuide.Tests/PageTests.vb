@@ -24,6 +24,24 @@ Public Class PageTests
         Assert.Contains("Recently recorded", p)
     End Sub
 
+    ' An exclusion list holding another machine's address (127.0.0.10) does not excuse this client (127.0.0.1).
+    <Fact> Sub Password_AskedOfAClientThatOnlyBeginsAnExcludedAddress()
+        Dim cfg As String = Path.Combine(S.Root, "site", "web.config"), given As String = File.ReadAllText(cfg)
+        File.WriteAllText(cfg, given.Replace("key=""exclude_ips"" value=""""", "key=""exclude_ips"" value=""127.0.0.10"""))
+        Try
+            Restarted()
+            Dim b As New Session()
+            For Each page As String In {"default.aspx", "about.aspx", "epg_channel.aspx?id=4", "epg_search.aspx"}
+                b.Get(page)
+                Assert.EndsWith("/password.aspx", b.LastUrl)
+            Next
+        Finally
+            File.WriteAllText(cfg, given)
+            Restarted()
+            S.Login()
+        End Try
+    End Sub
+
     <Fact> Sub Home_ShowsRecordingsAndConflictIcon()
         Popup(Site.Entry(2, 1, 6), "button_record")
         Assert.Contains("Didn't schedule due to conflict", Popup(Site.Entry(4, 1, 6), "button_record"))
@@ -46,6 +64,10 @@ Public Class PageTests
         Assert.Contains("epg_channel.aspx?id=2", p)
         Assert.Contains("epg_channel.aspx?id=5", p)
         Assert.Contains("getInfo(&#39;" & Site.Entry(4, 1, 20) & "&#39;,false)", p)
+    End Sub
+
+    <Fact> Sub Channel_UnknownNumberShowsAnEmptyPage()
+        Assert.Contains("header_label", U.Get("epg_channel.aspx?id=3"))
     End Sub
 
     <Fact> Sub ProgramDetails_RecordOnceSeriesAndCancel()
@@ -102,6 +124,14 @@ Public Class PageTests
                "Add_request1$record_date", Date.Today.AddDays(4).ToShortDateString(), "Add_request1$starttime_hour", "9", "Add_request1$starttime_minute", "00",
                "Add_request1$endtime_hour", "10", "Add_request1$endtime_minute", "00", "Add_request1$frequency_list", "0")
         Assert.Contains("Garden Time", U.Get("recordings.aspx?scheduled=1"))
+    End Sub
+
+    <Fact> Sub RequestAdd_EveryDayRecordsOnEachDay()
+        Dim p As String = U.Get("request_add.aspx")
+        U.Post(p, "Add_request1$save_button", "Add_request1$recording_title", "Night Time", "Add_request1$channel_list", "11",
+               "Add_request1$record_date", Date.Today.AddDays(1).ToShortDateString(), "Add_request1$starttime_hour", "4", "Add_request1$starttime_minute", "00",
+               "Add_request1$endtime_hour", "5", "Add_request1$endtime_minute", "00", "Add_request1$frequency_list", Regex.Match(p, "value=""(\d+)"">Every day<").Groups(1).Value)
+        Assert.True(Regex.Matches(U.Get("recordings.aspx?scheduled=1"), """Ch 11 ").Count >= 7, "a week of daily recordings")
     End Sub
 
     <Fact> Sub RequestEdit_SavesPadding()
