@@ -97,10 +97,13 @@ Partial Public Class AddMovie
                     If UBound(aryLine) > 0 Then
                         ' A value of 0 counts as no number, and a number is then generated
                         ' further down. CInt rounds halves to even, so "12.5" gives 12 and
-                        ' "13.5" gives 14. A numeric text outside the Integer range makes CInt
-                        ' throw, which ends the import.
+                        ' "13.5" gives 14. A numeric text outside the Integer range counts as no number.
                         If IsNumeric(aryLine(1)) Then
-                            intNumber = CInt(aryLine(1))
+                            Try
+                                intNumber = CInt(aryLine(1))
+                            Catch ex As OverflowException
+                                intNumber = 0
+                            End Try
                         End If
                     End If
 
