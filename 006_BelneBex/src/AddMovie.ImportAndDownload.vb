@@ -381,7 +381,11 @@ Partial Public Class AddMovie
                         ' A missing or non-numeric number stays 0, and the next free collection
                         ' number is used instead.
                         If IsNumeric(strFields(1)) Then
-                            intFieldCollectionNumber = CInt(strFields(1))
+                            Try
+                                intFieldCollectionNumber = CInt(strFields(1))
+                            Catch ex As OverflowException
+                                intFieldCollectionNumber = 0
+                            End Try
                         End If
                     End If
 
