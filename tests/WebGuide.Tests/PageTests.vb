@@ -26,12 +26,13 @@ Public Class PageTests
 
     ' An exclusion list holding another machine's address (127.0.0.10) does not excuse this client (127.0.0.1).
     <Fact> Sub Password_AskedOfAClientThatOnlyBeginsAnExcludedAddress()
+        Dim edit As String = Regex.Match(Popup(Site.Entry(5, 4, 6), "button_record"), "request_edit.aspx\?req_id=\d+").Value
         Dim cfg As String = Path.Combine(S.Root, "site", "web.config"), given As String = File.ReadAllText(cfg)
         File.WriteAllText(cfg, given.Replace("key=""exclude_ips"" value=""""", "key=""exclude_ips"" value=""127.0.0.10"""))
         Try
             Restarted()
-            Dim b As New Session()
-            For Each page As String In {"default.aspx", "about.aspx", "epg_channel.aspx?id=4", "epg_search.aspx"}
+            For Each page As String In {"default.aspx", "about.aspx", "epg_channel.aspx?id=4", "epg_search.aspx", "recordings.aspx", "recommend.aspx", "request_add.aspx", edit, "media.aspx"}
+                Dim b As New Session()
                 b.Get(page)
                 Assert.EndsWith("/password.aspx", b.LastUrl)
             Next
@@ -97,25 +98,6 @@ Public Class PageTests
         Dim p As String = U.Get("recordings.aspx?scheduled=1&remove_all=1")
         Assert.DoesNotContain("getInfo", p)
         Assert.Contains("Harbor Lights", U.Get("recordings.aspx"))
-    End Sub
-
-    ' exclude_ips exempts the addresses it lists, not an address that is only part of a listed one.
-    <Fact> Sub Login_AskedOfAddressInsideAnExcludedOne()
-        Dim edit As String = Regex.Match(Popup(Site.Entry(5, 4, 6), "button_record"), "request_edit.aspx\?req_id=\d+").Value
-        Dim cfg As String = Path.Combine(S.Root, "site", "web.config"), old As String = File.ReadAllText(cfg)
-        File.WriteAllText(cfg, old.Replace("key=""exclude_ips"" value=""""", "key=""exclude_ips"" value=""127.0.0.10"""))
-        Try
-            Restarted()
-            For Each page As String In {"recordings.aspx", "recommend.aspx", "request_add.aspx", edit, "media.aspx"}
-                Dim b As New Session()
-                b.Get(page)
-                Assert.EndsWith("/password.aspx", b.LastUrl)
-            Next
-        Finally
-            File.WriteAllText(cfg, old)
-            Restarted()
-            S.Login()
-        End Try
     End Sub
 
     <Fact> Sub RequestAdd_SchedulesManualRecording()
