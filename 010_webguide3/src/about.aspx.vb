@@ -44,7 +44,7 @@ Public Class about
 
     Private Sub Page_Load(ByVal Sender As Object, ByVal E As EventArgs) Handles MyBase.Load
         If CBool(Not Session("logged_in") = 1 And _
-        Not IsExcludedIp(System.Configuration.ConfigurationSettings.AppSettings("exclude_ips"), Request.UserHostAddress) And _
+        Not isExcludedAddress(Request.UserHostAddress) And _
         Not System.Configuration.ConfigurationSettings.AppSettings("password") = "") Then
             SmartNavigation = False
             Response.Redirect("password.aspx")
@@ -80,19 +80,6 @@ Public Class about
         region_label.Text = RegionInfo.CurrentRegion.DisplayName & " (" & RegionInfo.CurrentRegion.TwoLetterISORegionName & ")"
 
     End Sub
-
-    Private Function IsExcludedIp(ByVal list As String, ByVal addr As String) As Boolean
-        If list Is Nothing OrElse addr Is Nothing OrElse addr = "" Then Return False
-        Dim i As Integer = list.IndexOf(addr)
-        While i >= 0
-            Dim j As Integer = i + addr.Length
-            Dim before As Boolean = (i = 0) OrElse Not (Char.IsLetterOrDigit(list.Chars(i - 1)) OrElse list.Chars(i - 1) = "."c OrElse list.Chars(i - 1) = ":"c)
-            Dim after As Boolean = (j = list.Length) OrElse Not (Char.IsLetterOrDigit(list.Chars(j)) OrElse list.Chars(j) = "."c OrElse list.Chars(j) = ":"c)
-            If before AndAlso after Then Return True
-            i = list.IndexOf(addr, i + 1)
-        End While
-        Return False
-    End Function
 
     Sub getIP()
         Dim wc As New WebClient

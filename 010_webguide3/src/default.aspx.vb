@@ -42,7 +42,7 @@ Public Class _default
     Private g As Microsoft.Ehome.Epg.Guide
 
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        If Not (Session("logged_in") = 1) And Not isExcludedIp(Request.UserHostAddress) And Not (Configuration.ConfigurationSettings.AppSettings("password") = "") Then
+        If Not (Session("logged_in") = 1) And Not isExcludedAddress(Request.UserHostAddress) And Not (Configuration.ConfigurationSettings.AppSettings("password") = "") Then
             Me.SmartNavigation = False
             Response.Redirect("password.aspx")
         End If
@@ -93,15 +93,6 @@ Public Class _default
         End Try
     End Sub
 
-
-    Private Function isExcludedIp(ByVal ip As String) As Boolean
-        Dim list As String = Configuration.ConfigurationSettings.AppSettings("exclude_ips")
-        If list Is Nothing OrElse ip Is Nothing OrElse ip = "" Then Return False
-        For Each entry As String In System.Text.RegularExpressions.Regex.Split(list, "[^0-9A-Fa-f.:]+")
-            If entry.Trim() = ip Then Return True
-        Next
-        Return False
-    End Function
 
     Function checkWrite() As Boolean
         Dim s As New DataSet

@@ -40,7 +40,7 @@ Public Class epg_channel
         ' The gate applies only when all three hold: the session is not logged in, the client
         ' address is not listed as a whole entry in the exclude_ips setting, and a password is
         ' configured. An empty password turns the gate off.
-        If (Not (Session("logged_in") = 1) And Not isExcludedIp(Request.UserHostAddress) And Not ConfigurationSettings.AppSettings("password") = "") Then
+        If (Not (Session("logged_in") = 1) And Not isExcludedAddress(Request.UserHostAddress) And Not ConfigurationSettings.AppSettings("password") = "") Then
             Me.SmartNavigation = False
             Response.Redirect("password.aspx")
         End If
@@ -77,11 +77,6 @@ Public Class epg_channel
             Response.Write("<!-- Error: " & e.ToString() & " -->")
         End Try
     End Sub
-
-    Private Function isExcludedIp(ByVal addr As String) As Boolean
-        Dim ips() As String = System.Text.RegularExpressions.Regex.Split(ConfigurationSettings.AppSettings("exclude_ips") & "", "[^0-9A-Fa-f.:%]+")
-        Return Array.IndexOf(ips, addr) >= 0
-    End Function
 
     Sub loadChannel(ByVal channel_id As Integer)
 

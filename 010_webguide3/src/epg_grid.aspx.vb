@@ -115,19 +115,6 @@ End If
     reload_button.Attributes.Add("onclick", "show_wait()")
 End Sub
 
-'CHECK WHETHER AN ADDRESS IS IN THE EXCLUDED LIST
-Private Function isExcludedAddress(ByVal address As String) As Boolean
-    Dim list As String = System.Configuration.ConfigurationSettings.AppSettings("exclude_ips")
-    ' A missing exclude list or an empty client address never counts as excluded.
-    If list Is Nothing OrElse address Is Nothing OrElse address = "" Then Return False
-    ' Any run of characters other than hex digits, dots and colons separates entries. Commas,
-    ' spaces and semicolons all work. Matching is exact and ignores case, with no ranges.
-    For Each entry As String In System.Text.RegularExpressions.Regex.Split(list, "[^0-9A-Fa-f.:]+")
-        If entry <> "" AndAlso String.Compare(entry, address, True) = 0 Then Return True
-    Next
-    Return False
-End Function
-
 'LOAD RECORDING OBJECT
 Public Sub loadRec()
 Try

@@ -5,7 +5,6 @@ Imports System.Configuration
 Imports System.Data
 Imports System.Drawing
 Imports System.Text
-Imports System.Text.RegularExpressions
 Imports System.IO
 Imports System.Linq
 Imports System.Web
@@ -61,7 +60,7 @@ Public Class epg_search
     Protected WithEvents subcategory_list As System.Web.UI.WebControls.DataList
 
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        If Session("logged_in") <> 1 And Not isExcludedIp(Request.UserHostAddress) And Not StrComp(ConfigurationSettings.AppSettings("password"), "") = 0 Then
+        If Session("logged_in") <> 1 And Not isExcludedAddress(Request.UserHostAddress) And Not StrComp(ConfigurationSettings.AppSettings("password"), "") = 0 Then
             SmartNavigation = False
             Response.Redirect("password.aspx")
         End If
@@ -105,14 +104,6 @@ Public Class epg_search
         Me.search_button.Attributes.Add("onclick", "wait_div.style.display='block';")
         Page.RegisterOnSubmitStatement("wait_div", "document.all.wait_div.style.display='block';")
     End Sub
-    Private Function isExcludedIp(ByVal ip As String) As Boolean
-        Dim list As String = ConfigurationSettings.AppSettings("exclude_ips")
-        If list Is Nothing OrElse ip Is Nothing OrElse ip.Length = 0 Then Return False
-        For Each entry As String In Regex.Split(list, "[^0-9A-Fa-f.:]+")
-            If entry.Length > 0 AndAlso String.Compare(entry, ip, True) = 0 Then Return True
-        Next
-        Return False
-    End Function
     Private Sub populateCategories()
         System.Environment.CurrentDirectory = (New System.IO.DirectoryInfo(utility.GetFolderPath _
             (System.Environment.SpecialFolder.System))).Parent.FullName & "\ehome"

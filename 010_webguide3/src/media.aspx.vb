@@ -28,7 +28,7 @@ Public Class media
 #End Region
 
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        If Not Session.Item("logged_in") = 1 And Not isExcludedIp(Request.UserHostAddress) And System.Configuration.ConfigurationSettings.AppSettings.Item("password") <> "" Then
+        If Not Session.Item("logged_in") = 1 And Not isExcludedAddress(Request.UserHostAddress) And System.Configuration.ConfigurationSettings.AppSettings.Item("password") <> "" Then
             Me.SmartNavigation = False
             Response.Redirect("password.aspx")
         End If
@@ -77,10 +77,6 @@ Public Class media
             Me.SmartNavigation = False
         End If
     End Sub
-    Private Function isExcludedIp(ByVal address As String) As Boolean
-        Dim list As String = System.Configuration.ConfigurationSettings.AppSettings.Item("exclude_ips") & ""
-        Return address <> "" And Array.IndexOf(System.Text.RegularExpressions.Regex.Split(list, "[^0-9A-Fa-f.:]+"), address) >= 0
-    End Function
 
     Public Sub loadData(ByVal folder As String)
         If ViewState("area") = "videos" Then

@@ -42,7 +42,7 @@ Public Class recommend
         If Not CBool(ConfigurationSettings.AppSettings("schedule_exchange")) Then
         End If
 
-        If Not Session.Item("logged_in") = 1 And Not isExcludedIp(CStr(ConfigurationSettings.AppSettings("exclude_ips")), Request.UserHostAddress) And Not (CStr(ConfigurationSettings.AppSettings("password")) = "") Then
+        If Not Session.Item("logged_in") = 1 And Not isExcludedAddress(Request.UserHostAddress) And Not (CStr(ConfigurationSettings.AppSettings("password")) = "") Then
             Me.SmartNavigation = False
             Response.Redirect("password.aspx")
         End If
@@ -254,21 +254,6 @@ Public Class recommend
         Next
 
     End Sub
-
-    Private Function isExcludedIp(ByVal list As String, ByVal ip As String) As Boolean
-        If list Is Nothing OrElse ip Is Nothing OrElse ip = "" Then Return False
-        Dim pos As Integer = list.IndexOf(ip)
-        While pos > -1
-            Dim after As Integer = pos + ip.Length
-            If (pos = 0 OrElse Not isAddressChar(list.Chars(pos - 1))) AndAlso (after = list.Length OrElse Not isAddressChar(list.Chars(after))) Then Return True
-            pos = list.IndexOf(ip, pos + 1)
-        End While
-        Return False
-    End Function
-
-    Private Function isAddressChar(ByVal c As Char) As Boolean
-        Return Char.IsLetterOrDigit(c) OrElse c = "."c OrElse c = ":"c
-    End Function
 
     Private Sub group_by_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles group_by.SelectedIndexChanged
         Me.loadData()

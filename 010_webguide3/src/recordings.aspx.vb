@@ -29,7 +29,7 @@ Public Class recordings
 #End Region
 
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        If Not Session("logged_in") = 1 And Not isExcludedIp(Request.UserHostAddress) And Not (System.Configuration.ConfigurationSettings.AppSettings("password") = "") Then
+        If Not Session("logged_in") = 1 And Not isExcludedAddress(Request.UserHostAddress) And Not (System.Configuration.ConfigurationSettings.AppSettings("password") = "") Then
             Me.SmartNavigation = False
             Response.Redirect("password.aspx")
         End If
@@ -69,10 +69,6 @@ Public Class recordings
 
 
     End Sub
-    Private Function isExcludedIp(ByVal address As String) As Boolean
-        Dim list As String = System.Configuration.ConfigurationSettings.AppSettings("exclude_ips") & ""
-        Return address <> "" And Array.IndexOf(System.Text.RegularExpressions.Regex.Split(list, "[^0-9A-Fa-f.:]+"), address) >= 0
-    End Function
     Public Sub loadRec()
         Try
             Dim rd As IRecordingDispatcher

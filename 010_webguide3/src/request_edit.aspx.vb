@@ -21,7 +21,7 @@ Public Class request_edit
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' Redirects to the password page unless the session is logged in, the client address
         ' is listed as an entry of the exclude_ips setting, or the password setting is empty.
-        If (Not Session("logged_in") = 1) And (Not IsExcludedIp(Request.UserHostAddress)) And Not (System.Configuration.ConfigurationSettings.AppSettings("password") = "") Then
+        If (Not Session("logged_in") = 1) And (Not isExcludedAddress(Request.UserHostAddress)) And Not (System.Configuration.ConfigurationSettings.AppSettings("password") = "") Then
             SmartNavigation = False
             Response.Redirect("password.aspx")
         End If
@@ -34,14 +34,5 @@ Public Class request_edit
         ' Hands req_id from the request to the user control as an attribute.
         edit_request1.Attributes.Add("req_id", Request("req_id"))
     End Sub
-
-    Private Function IsExcludedIp(ByVal addr As String) As Boolean
-        Dim list As String = System.Configuration.ConfigurationSettings.AppSettings("exclude_ips")
-        If list Is Nothing OrElse addr Is Nothing OrElse addr = "" Then Return False
-        For Each entry As String In System.Text.RegularExpressions.Regex.Split(list, "[^0-9A-Fa-f.:]+")
-            If entry <> "" AndAlso String.Compare(entry, addr, True) = 0 Then Return True
-        Next
-        Return False
-    End Function
 
 End Class
