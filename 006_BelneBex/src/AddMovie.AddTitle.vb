@@ -248,10 +248,9 @@ Partial Public Class AddMovie
         dtrActors.Close()
 
         ' Check if no values are entered for production year, runtime or rating, if so, set them to a default value
-        If Me.txtProductionYear.Text = "" Then
+        If Not IsNumeric(Me.txtProductionYear.Text) Then
             ' Defaults are written back into the text boxes, so the form shows them afterwards.
-            ' Production year goes through CInt and throws on non-numeric text, unlike rating and
-            ' runtime.
+            ' A production year that is no number is stored as the unknown year 1900.
             Me.txtProductionYear.Text = "1900"
         End If
 

@@ -122,7 +122,7 @@ Partial Public Class AddMovie
         End If
         objRead.Close()
 
-        If txtProductionYear.Text = "" Then
+        If Not IsNumeric(txtProductionYear.Text) Then
             txtProductionYear.Text = "1900"
         End If
         If txtRuntime.Text = "" Then
@@ -152,8 +152,8 @@ Partial Public Class AddMovie
                              "intDirector = " & intDirectorId & ", " & _
                              "intProductionYear = " & CInt(txtProductionYear.Text) & ", " & _
                              "datDVDRelease = " & strDVDRelease & ", " & _
-                             "intRating = " & CInt(txtRating.Text) & ", " & _
-                             "intRuntime = " & CInt(txtRuntime.Text) & ", " & _
+                             "intRating = " & CInt(Val(txtRating.Text)) & ", " & _
+                             "intRuntime = " & CInt(Val(txtRuntime.Text)) & ", " & _
                              "nvcCover = '" & strCoverImageFile & "', " & _
                              "intCoverWidth = " & intCoverWidth & ", " & _
                              "intCoverHeight = " & intCoverHeight & ", " & _

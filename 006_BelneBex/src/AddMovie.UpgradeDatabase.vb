@@ -296,7 +296,7 @@ Partial Public Class AddMovie
                             intCast = InStr(LCase(strHtml), "cast:")
                         End If
                         Dim intStart, intEnd As Integer
-                        Do Until blnStop Or intNumbersGetted >= 100
+                        Do Until blnStop Or intCast = 0 Or intNumbersGetted >= 100
                             intStart = InStr(InStr(intCast, strHtml, "<a href=") + 1, strHtml, ">") + 1
                             If intStart > 0 Then
                                 intEnd = InStr(intStart, strHtml, "<")
@@ -924,7 +924,7 @@ Partial Public Class AddMovie
                             intNumThumbNotFound = intNumThumbNotFound + 1
                         End If
                     Else
-                        If Len(strThumb) = "36" AndAlso (Not File.Exists(GetDatabasePath() & "Photos\" & strThumb & ".jpg") And Not File.Exists(GetDatabasePath() & "Photos\" & strThumb & ".jpg")) Then
+                        If Len(strThumb) = "36" AndAlso (Not File.Exists(GetDatabasePath() & "Photos\" & strThumb & ".jpg") And Not File.Exists(GetDatabasePath() & "Photos\" & strThumb)) Then
                             intNumThumbNotFound = intNumThumbNotFound + 1
                         End If
                     End If
@@ -954,7 +954,7 @@ Partial Public Class AddMovie
                             intNumThumbNotFound = intNumThumbNotFound + 1
                         End If
                     Else
-                        If Len(strThumb) = "36" AndAlso (Not File.Exists(GetDatabasePath() & "Photos\" & strThumb & ".jpg") And Not File.Exists(GetDatabasePath() & "Photos\" & strThumb & ".jpg")) Then
+                        If Len(strThumb) = "36" AndAlso (Not File.Exists(GetDatabasePath() & "Photos\" & strThumb & ".jpg") And Not File.Exists(GetDatabasePath() & "Photos\" & strThumb)) Then
                             intNumThumbNotFound = intNumThumbNotFound + 1
                         End If
                     End If

@@ -104,7 +104,7 @@ Public Class frmEditPerson
 
             Try
                 ' This frees the previous image and its file lock before loading. A file that
-                ' cannot be read is ignored.
+                ' cannot be read leaves no picture and no change to save.
                 If picPhoto.Image IsNot Nothing Then
                     picPhoto.Image.Dispose()
                     picPhoto.Image = Nothing
@@ -113,6 +113,7 @@ Public Class frmEditPerson
                 picPhoto.Image = Image.FromFile(SelectFile.FileName)
                 bolPictureChanged = True
             Catch ex As Exception
+                bolPictureChanged = False
             End Try
         End If
     End Sub

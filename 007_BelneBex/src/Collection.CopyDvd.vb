@@ -380,58 +380,65 @@ Partial Public Class Collection
     ''' </summary>
     Private Shared Sub CopyThread()
         Common.WriteLog("CopyThread")
+        Try
 
-        'Get range of files
-        Dim arrFiles() As String
-        Dim strSourceFile As String
+            'Get range of files
+            Dim arrFiles() As String
+            Dim strSourceFile As String
 
-        'Dim
-        Dim strSourceDrive As String = strSourceDriveShared
-        Dim strTargetFolder As String = strTargetFolderShared
+            'Dim
+            Dim strSourceDrive As String = strSourceDriveShared
+            Dim strTargetFolder As String = strTargetFolderShared
 
-        Dim strSourcePath As String = strSourceDrive & "\VIDEO_TS"
-        Common.WriteLog("CopyThread - CreateDirectory '" & strTargetFolder & "\VIDEO_TS'")
-        ' Files go into a VIDEO_TS subfolder of the target, mirroring the disc layout.
-        Directory.CreateDirectory(strTargetFolder & "\VIDEO_TS")
-        strTargetFolder = strTargetFolder & "\VIDEO_TS"
+            Dim strSourcePath As String = strSourceDrive & "\VIDEO_TS"
+            Common.WriteLog("CopyThread - CreateDirectory '" & strTargetFolder & "\VIDEO_TS'")
+            ' Files go into a VIDEO_TS subfolder of the target, mirroring the disc layout.
+            Directory.CreateDirectory(strTargetFolder & "\VIDEO_TS")
+            strTargetFolder = strTargetFolder & "\VIDEO_TS"
 
-        'Get file links
-        intTotalSourceBytes = 0
+            'Get file links
+            intTotalSourceBytes = 0
 
-        Dim strFile As String
-        ' Lists only the files directly in VIDEO_TS. Subfolders are neither sized nor copied.
-        arrFiles = Directory.GetFiles(strSourcePath)
-        For Each strFile In arrFiles
-            Dim objFileInfo As New FileInfo(strFile)
-            intTotalSourceBytes = intTotalSourceBytes + objFileInfo.Length
-        Next
-        Common.WriteLog("CopyThread - Total File Size '" & intTotalSourceBytes.ToString & "'")
+            Dim strFile As String
+            ' Lists only the files directly in VIDEO_TS. Subfolders are neither sized nor copied.
+            arrFiles = Directory.GetFiles(strSourcePath)
+            For Each strFile In arrFiles
+                Dim objFileInfo As New FileInfo(strFile)
+                intTotalSourceBytes = intTotalSourceBytes + objFileInfo.Length
+            Next
+            Common.WriteLog("CopyThread - Total File Size '" & intTotalSourceBytes.ToString & "'")
 
-        'Initialise variables
-        intTotalFinishedBytes = 0
-        ' Progress and the failed flag are reset only after sizing; Copy has cleared IsFinished.
-        datCopyStarted = Now
-        bolFinished = False
-        bolFailed = False
+            'Initialise variables
+            intTotalFinishedBytes = 0
+            ' Progress and the failed flag are reset only after sizing; Copy has cleared IsFinished.
+            datCopyStarted = Now
+            bolFinished = False
+            bolFailed = False
 
-        For Each strSourceFile In arrFiles
-            ' Keeps the file name, e.g. "D:\VIDEO_TS\VTS_01_1.VOB" gives "VTS_01_1.VOB".
-            Dim strFilename = Path.GetFileName(strSourceFile)
-            Common.WriteLog("CopyThread - CopyFile '" & strSourceFile & "' - TargetFolder '" & strTargetFolder & "\" & strFilename & "'")
-            If CopyFile(strSourceFile, strTargetFolder & "\" & strFilename) = False Then
-                Common.WriteLog("CopyThread - Copy Failed")
-                bolFinished = True
-                bolFailed = True
+            For Each strSourceFile In arrFiles
+                ' Keeps the file name, e.g. "D:\VIDEO_TS\VTS_01_1.VOB" gives "VTS_01_1.VOB".
+                Dim strFilename = Path.GetFileName(strSourceFile)
+                Common.WriteLog("CopyThread - CopyFile '" & strSourceFile & "' - TargetFolder '" & strTargetFolder & "\" & strFilename & "'")
+                If CopyFile(strSourceFile, strTargetFolder & "\" & strFilename) = False Then
+                    Common.WriteLog("CopyThread - Copy Failed")
+                    bolFinished = True
+                    bolFailed = True
 
-                Common.WriteLog("CopyThread - Deleting Folder")
-                ' Removes the whole target folder passed to Copy, not only its VIDEO_TS subfolder,
-                ' along with everything else inside it.
-                Directory.Delete(strTargetFolderShared, True)
-                Exit For
-            End If
-        Next
-        Common.WriteLog("CopyThread - Ending")
-        bolFinished = True
+                    Common.WriteLog("CopyThread - Deleting Folder")
+                    ' Removes the whole target folder passed to Copy, not only its VIDEO_TS subfolder,
+                    ' along with everything else inside it.
+                    Directory.Delete(strTargetFolderShared, True)
+                    Exit For
+                End If
+            Next
+            Common.WriteLog("CopyThread - Ending")
+            bolFinished = True
+        Catch ex As Exception
+            ' No disc, an unreadable one or a target that cannot be made ends the copy as failed.
+            Common.WriteLog("CopyThread - " & ex.Message)
+            bolFailed = True
+            bolFinished = True
+        End Try
     End Sub
 
     ''' <summary>

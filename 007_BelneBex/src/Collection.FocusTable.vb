@@ -257,6 +257,7 @@ Partial Public Class Collection
                     intTotalRowsFinal = intTotalRowsFinal + 1
                 End If
             Else
+                conBelneBex.Close()
                 Return ""
             End If
 
@@ -585,6 +586,7 @@ Partial Public Class Collection
                 Next
             Catch exError As Exception
                 Common.WriteLog("GetFocusTable Exception: " & exError.Message & " - " & exError.StackTrace)
+                conBelneBex.Close()
                 Return "" 'An error occurred.
             End Try
             strFocusTableHtml = strFocusTableHtml & xmlBottom.InnerText

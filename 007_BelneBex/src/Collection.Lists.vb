@@ -356,11 +356,13 @@ Partial Public Class Collection
                         Common.WriteLog("Loading XML DVD Meta-Data XML from " & strWebService & " failed.")
                     End Try
 
-                    Try
-                        objXmlDoc.Load("http://metaservices.windowsmedia.com/dvdinfopages/querycrcextendedMCE.aspx?locale=1033&geoId=XX&clientType=MCE&clientVersion=4.0&clientID=1234&DVDID=" & strDiscId)
-                    Catch exMetaServices As Exception
-                        Common.WriteLog("Loading XML DVD Meta-Data XML from http://metaservices.windowsmedia.com failed.")
-                    End Try
+                    If objXmlDoc.DocumentElement Is Nothing OrElse Not objXmlDoc.DocumentElement.HasChildNodes Then
+                        Try
+                            objXmlDoc.Load("http://metaservices.windowsmedia.com/dvdinfopages/querycrcextendedMCE.aspx?locale=1033&geoId=XX&clientType=MCE&clientVersion=4.0&clientID=1234&DVDID=" & strDiscId)
+                        Catch exMetaServices As Exception
+                            Common.WriteLog("Loading XML DVD Meta-Data XML from http://metaservices.windowsmedia.com failed.")
+                        End Try
+                    End If
 
                     If Not objXmlDoc.DocumentElement Is Nothing Then
                         Try

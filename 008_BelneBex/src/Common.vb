@@ -805,7 +805,7 @@ Public Class Common
         Dim cmdUpdate As OleDb.OleDbCommand = cnnDatabase.CreateCommand
 
         cmdUpdate.CommandText = "SELECT nvcCover FROM tblTitles WHERE intId = " & intId
-        strCover = cmdUpdate.ExecuteScalar
+        strCover = Convert.ToString(cmdUpdate.ExecuteScalar)
 
         If strCover Is Nothing = False Then
             If strCover <> "" Then

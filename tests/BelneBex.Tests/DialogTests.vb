@@ -65,9 +65,12 @@ Public Class DialogTests
         Assert.Equal("1 " & strFolder & "|3 Shelf 3|4 changer a 12", String.Join("|", {1, 3, 4}.Select(Function(i) i & " " & Linked("SELECT nvcLocation FROM tblDiscs WHERE intLocation = " & i, intId) & If(i = 4, " " & Linked("SELECT nvcSlot FROM tblDiscs WHERE intLocation = 4", intId), ""))))
     End Sub
 
-    ' New actors (one with photo and biography) given characters, one then edited; then the title's actors filtered, edited and ordered.
+    ' New actors (one with photo and biography) given characters, one then edited; then the title's actors filtered, edited
+    ' (a picture picked, then a file that is no picture) and ordered.
     <Fact> Public Sub ActorsAreCreatedAddedEditedAndOrdered()
         Dim strPhoto = NewFile("nina.jpg")
+        Dim strBroken = Installed.Temp & "files/broken.jpg"
+        IO.File.WriteAllText(strBroken, "no picture")
         Dim create = Sub(d As Form, strName As String, strCharacter As String)
                          Answering(Sub() Handle(d, "btnAddItem_Click"), Use(Of Form)(Sub(p)
                                                                                         Field(p, "txtName").Text = strName
@@ -95,6 +98,9 @@ Public Class DialogTests
                                                                           Answering(Sub() Handle(d, "btnEditItem_Click"), Use(Of Form)(Sub(p)
                                                                                                                                           Assert.NotNull(Field(p, "picPhoto").Image)
                                                                                                                                           Field(p, "txtBiography").Text = "Now on screen."
+                                                                                                                                          ' a picture picked, then a file that is no picture
+                                                                                                                                          Answering(Sub() Handle(p, "btnSelectPicture_Click"), File(strPhoto))
+                                                                                                                                          Answering(Sub() Handle(p, "btnSelectPicture_Click"), File(strBroken))
                                                                                                                                       End Sub))
                                                                           Field(d, "lstAdded").SelectedIndex = 1
                                                                           Handle(d, "btnUp_Click")

@@ -3,7 +3,7 @@ Imports System.Xml.Linq
 Imports BelneBex
 
 ' The main window's jobs on plain input that once went wrong: a title without rating and runtime, trailers named
-' without an extension, a download larger than the read buffer.
+' without an extension, a download larger than the read buffer, year, rating and runtime typed with words.
 Public Class MainWindowRegressionTests
     Inherits WindowTest
 
@@ -15,6 +15,25 @@ Public Class MainWindowRegressionTests
         Pick(f, "cmbMovies", "Rated Title")
         Pick(f, "cmbMovies", "Unrated Title")
         Assert.Equal("|", Text(f, "txtRating") & "|" & Text(f, "txtRuntime"))
+    End Sub
+
+    ' A year, rating and runtime typed with words are saved, added and updated: the rating and runtime as the number
+    ' they begin with, the year as an unknown one.
+    <Fact> Public Sub YearRatingAndRuntimeTypedWithWordsAreSaved()
+        Field(f, "txtLocalTitle").Text = "Worded Title"
+        Dim type = Sub(strRating As String, strRuntime As String)
+                       Field(f, "txtProductionYear").Text = "unknown"
+                       Field(f, "txtRating").Text = strRating
+                       Field(f, "txtRuntime").Text = strRuntime
+                   End Sub
+        type("7 of 10", "101 min")
+        Answering(Sub() Handle(f, "btnAddTitle_Click"), Press("btnButton2"))
+        Dim row = Function() String.Join("|", {"intProductionYear", "intRating", "intRuntime"}.Select(Function(c) Scalar("SELECT " & c & " FROM tblTitles WHERE nvcLocalTitle = 'Worded Title'")))
+        Assert.Equal("1900|7|101", row())
+        Pick(f, "cmbMovies", "Worded Title")
+        type("8 of 10", "95 min")
+        Handle(f, "btnAddTitle_Click")
+        Assert.Equal("1900|8|95", row())
     End Sub
 
     ' A trailer file named without an extension is refused with the message; a folder holding one beside a video

@@ -35,26 +35,36 @@ Public Class MenuTests
     End Sub
 
     ' An early database (before its version table: the tables and columns the upgrade steps go on to add or drop)
-    ' is upgraded through every step to 31, its questions answered, and its title then opened and saved.
+    ' is upgraded through every step to 31, its questions answered, and its title then opened and saved. The title's
+    ' page names no cast; of its four photos only one is missing (two are stored as bare identifiers).
     <Fact> Public Sub DatabaseOpenUpgradesAnEarlyDatabase()
         Dim strOld = Installed.Temp & "early/"
         Directory.CreateDirectory(strOld & "Covers")
         Directory.CreateDirectory(strOld & "Photos")
         IO.File.WriteAllBytes(strOld & "belnebex.mdb", {})
         IO.File.Copy(NewFile("director.jpg"), strOld & "Photos/director.jpg")
+        ' photos stored as a bare identifier, their files named without an extension
+        Dim strBare = {Guid.NewGuid.ToString, Guid.NewGuid.ToString}
+        For Each strId In strBare
+            IO.File.Copy(NewFile("director.jpg"), strOld & "Photos/" & strId)
+        Next
         Dim strPerson = "(intID COUNTER CONSTRAINT PrimaryKey PRIMARY KEY, nvcName TEXT(255), nvcImage TEXT(255), intImageWidth LONG, intImageHeight LONG, nvcUrl TEXT(255), nvcImageUrl TEXT(255))"
         For Each strSql In {"CREATE TABLE tblTitles (intID COUNTER CONSTRAINT PrimaryKey PRIMARY KEY, nvcLocalTitle TEXT(255), nvcOriginalTitle TEXT(255), ntxDescription MEMO, nvcDirector TEXT(255), intDirector LONG, intProductionYear LONG, datDVDRelease DATETIME, intRating LONG, intRuntime LONG, nvcCover TEXT(255), intCoverWidth LONG, intCoverHeight LONG, bitWatched YESNO, nvcUrl TEXT(255), intGenre LONG, nvcFolder TEXT(255), bitOnline YESNO, intOfflineNumber LONG)",
                             "CREATE TABLE tblDirectors " & strPerson, "CREATE TABLE tblActors " & strPerson, "CREATE TABLE tblTitleActor (intID COUNTER CONSTRAINT PrimaryKey PRIMARY KEY, intTitle LONG, intActor LONG)",
                             "CREATE TABLE tblGenres (intID COUNTER CONSTRAINT PrimaryKey PRIMARY KEY, nvcName TEXT(255))", "INSERT INTO tblGenres (nvcName) VALUES ('Komedie')",
                             "INSERT INTO tblDirectors (nvcName, nvcImage) VALUES ('Early Director', 'director.jpg')",
-                            "INSERT INTO tblActors (nvcName, nvcImage) VALUES ('Early Actor', 'gone.jpg')", "INSERT INTO tblTitleActor (intTitle, intActor) VALUES (1, 1)",
+                            "INSERT INTO tblActors (nvcName, nvcImage) VALUES ('Early Actor', 'gone.jpg')",
+                            "INSERT INTO tblDirectors (nvcName, nvcImage) VALUES ('Bare Director', '" & strBare(0) & "')", "INSERT INTO tblActors (nvcName, nvcImage) VALUES ('Bare Actor', '" & strBare(1) & "')", "INSERT INTO tblTitleActor (intTitle, intActor) VALUES (1, 1)",
                             "INSERT INTO tblTitles (nvcLocalTitle, nvcOriginalTitle, ntxDescription, nvcDirector, intDirector, intProductionYear, intRating, intRuntime, nvcCover, bitWatched, nvcUrl, intGenre, bitOnline, intOfflineNumber) " &
-                            "VALUES ('Early Title', 'Early Title', 'Kept.', 'Early Director', 1, 0, 6, -1, '" & NewFile("early cover.jpg") & "', False, 'http://www.imdb.com/title/tt0000001', 1, False, 7)"}
+                            "VALUES ('Early Title', 'Early Title', 'Kept.', 'Early Director', 1, 0, 6, -1, '" & NewFile("early cover.jpg") & "', False, 'http://www.filmcatalog.example/', 1, False, 7)"}
             Scalar(strSql, strOld)
         Next
         Try
-            Answering(Sub() Handle(f, "mitDatabaseOpen_Click"), {File(strOld & "belnebex.mdb")}.Concat(Enumerable.Repeat(Press("OK"), 15)).Concat({Press("Yes")}).Concat(Enumerable.Repeat(Press("OK"), 9)).ToArray())
+            Dim shown As New List(Of String)
+            Answering(Sub() Handle(f, "mitDatabaseOpen_Click"), {File(strOld & "belnebex.mdb")}.Concat(Enumerable.Repeat(Press("OK"), 15)).Concat({Read(shown, "Yes")}).Concat(Enumerable.Repeat(Press("OK"), 9)).ToArray())
             Assert.Equal(31, Scalar("SELECT intVersion FROM tblDatabase"))
+            Assert.Equal({String.Format(CStr(f.LocalizationString(10456)), 1, 4)}, shown)
+            Assert.True(IO.File.Exists(strOld & "Photos/" & strBare(1) & ".jpg"))
             Pick(f, "cmbMovies", "Early Title")
             Assert.Equal("Kept.|Early Director|", Text(f, "txtDescription") & "|" & Text(f, "txtDirector") & "|" & Text(f, "txtProductionYear"))
             Assert.NotNull(Field(f, "picCover").Image)

@@ -2,8 +2,8 @@
 Public Class CopyTests
     Const D As String = Dir & "discs/D:\"
 
-    Private Shared Function CopyAndWait(ByVal c As BelneBex.Collection, ByVal strTarget As String) As Boolean
-        c.Copy(D, strTarget)
+    Private Shared Function CopyAndWait(ByVal c As BelneBex.Collection, ByVal strTarget As String, Optional ByVal strDrive As String = D) As Boolean
+        c.Copy(strDrive, strTarget)
         Assert.True(WaitFor(Function() c.IsFinished()))
         Return c.IsFailed()
     End Function
@@ -28,10 +28,12 @@ Public Class CopyTests
     End Sub
 
     ' Only a video DVD in a CD/DVD drive to an existing folder; a copy that fails after one that did not
-    ' reports it, and leaves no folder.
+    ' reports it, and leaves no folder; a copy from a drive with no disc is reported as failed.
     <Fact> Public Sub CopyRefusesWhatIsNoDvdAndAFailedCopyLeavesNothing()
         Dim c = NewCollection()
         Assert.Equal({-1, -2, -3}, {c.IsValidDVD(Dir & "hdd"), c.IsValidDVD(Dir & "discs/E:\"), c.IsCopyAllowed(D, Dir & "missing")})
+        Assert.False(CopyAndWait(c, Dir & "hdd/Good"))
+        Assert.True(CopyAndWait(c, Dir & "hdd/NoDisc", Dir & "discs/F:\"))
         Assert.False(CopyAndWait(c, Dir & "hdd/Good"))
         Directory.CreateDirectory(Dir & "hdd/Bad/VIDEO_TS/VIDEO_TS.IFO")
         Assert.True(CopyAndWait(c, Dir & "hdd/Bad"))

@@ -1,4 +1,5 @@
 Imports System.Data.OleDb
+Imports System.Net
 Imports System.Text.RegularExpressions
 Imports BelneBex
 
@@ -18,6 +19,17 @@ Public Class DiscTests
         Assert.Equal("http://images.windowsmedia.com/dvdcover/dvd/ea43ed895d71e7dc.jpg", c.ItemCover())
         Assert.Equal({30, 42}, {c.ItemCoverWidth(), c.ItemCoverHeight()})
         Assert.True(File.Exists(Cache & Moon.Replace("|", "-") & ".xml"))
+
+        ' The program's own web service (the WebService setting) answers when Media Center's can't be reached.
+        File.Delete(Cache & Moon.Replace("|", "-") & ".xml")
+        Dim proxy = WebRequest.DefaultWebProxy
+        WebRequest.DefaultWebProxy = New WebProxy(CType(proxy, WebProxy).Address, False, {"metaservices"})
+        Try
+            c.LoadTitle(Dir & "discs/D")
+        Finally
+            WebRequest.DefaultWebProxy = proxy
+        End Try
+        Assert.Equal("The Moon over Lyon", c.ItemTitle())
     End Sub
 
     ' A cached file wins over the service (which does not know G:); no disc ID leaves the volume label.

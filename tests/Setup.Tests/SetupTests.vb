@@ -143,12 +143,14 @@ Public Class JetSqlTests
         Assert.True(strItems.IndexOf("Dora") > 0 And strItems.IndexOf("Dora") < strItems.IndexOf("Abe") And strItems.IndexOf("Abe") < strItems.IndexOf("Zed"), strItems)
     End Sub
 
-    ' Integer columns as Int32, the next collection number, and a title deleted (with its covers) on another
-    ' connection while a reader is open.
+    ' Integer columns as Int32, the next collection number, and titles deleted (with their covers, one without a
+    ' cover) on another connection while a reader is open.
     <Fact> Public Sub NextNumberAndDeleteWhileReading()
         Dim cnn = Open()
         Dim intId = AddTitle(cnn, "Deleted", 900)
         Assert.Equal("901", Common.GetNextCollectionNumber(cnn))
+        Dim intNoCover = AddTitle(cnn, "Deleted without cover", 900)
+        Sql(cnn, "UPDATE tblTitles SET nvcCover = NULL WHERE intId = " & intNoCover)
         File.WriteAllText(Common.GetDatabasePath() & "Covers/tmbDeleted.jpg", "")
         Dim cmd = cnn.CreateCommand()
         cmd.CommandText = "SELECT intId FROM tblTitles WHERE intCollectionNumber = 900"
@@ -157,7 +159,7 @@ Public Class JetSqlTests
             Common.DeleteTitle(r.GetInt32(0))
         End While
         r.Close()
-        Assert.Null(Sql(cnn, "SELECT intId FROM tblTitles WHERE intId = " & intId))
+        Assert.Null(Sql(cnn, "SELECT intId FROM tblTitles WHERE intId IN (" & intId & ", " & intNoCover & ")"))
         Assert.False(File.Exists(Common.GetDatabasePath() & "Covers/tmbDeleted.jpg"))
         cnn.Close()
     End Sub
