@@ -100,8 +100,6 @@ Public Class DialogTests
                                                                                                                                           Field(p, "txtBiography").Text = "Now on screen."
                                                                                                                                           ' a picture picked, then a file that is no picture
                                                                                                                                           Answering(Sub() Handle(p, "btnSelectPicture_Click"), File(strPhoto))
-                                                                                                                                          ' after many windows Mono may leave a file dialog shown a second time unmapped: a new one takes the second pick
-                                                                                                                                          p.GetType().GetProperty("SelectFile", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(p, New OpenFileDialog)
                                                                                                                                           Answering(Sub() Handle(p, "btnSelectPicture_Click"), File(strBroken))
                                                                                                                                       End Sub))
                                                                           Field(d, "lstAdded").SelectedIndex = 1

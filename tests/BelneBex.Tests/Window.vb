@@ -80,9 +80,23 @@ Friend Module Window
                End Sub
     End Function
 
-    ' Picks a file in a file dialog.
+    ' Picks a file in a file dialog. Mono's dialog makes thumbnails of the pictures it lists on a thread that holds a
+    ' lock while it waits for this one, and Open takes that lock: the lock is taken here first, letting the thread's
+    ' waiting calls run, and held while Open is pressed.
     Friend Function File(ByVal strPath As String) As Action(Of Form)
-        Return Type(strPath, "Open")
+        Return Sub(d)
+                   Dim view = Controls(d).First(Function(c) c.GetType().Name = "MWFFileView")
+                   Dim thumbs = view.GetType().GetField("thumbCreator", Members).GetValue(view)
+                   Dim lock = If(thumbs Is Nothing, New Object, thumbs.GetType().GetField("lockobject", Members).GetValue(thumbs))
+                   While Not Threading.Monitor.TryEnter(lock)
+                       Application.DoEvents()
+                   End While
+                   Try
+                       Type(strPath, "Open")(d)
+                   Finally
+                       Threading.Monitor.Exit(lock)
+                   End Try
+               End Sub
     End Function
 
     ' Picks a folder in a folder dialog (Mono's window of a FolderBrowserDialog, which it names its owner).
