@@ -190,6 +190,10 @@ Public MustInherit Class WindowTest
         For Each w In Application.OpenForms.Cast(Of Form).ToList()
             w.Close()
         Next
+        ' the closed windows' fonts are freed now, while no window draws: fontconfig, under Mono's drawing library, may
+        ' free memory twice when the finalizer thread frees a font while this thread draws, and the test run crashes
+        GC.Collect()
+        GC.WaitForPendingFinalizers()
         Assert.Empty(Installed.Errors)
     End Sub
 End Class
